@@ -1,0 +1,8 @@
+Imports System.Windows
+
+''' <summary>
+''' Pairs with the x:Class markup; the generated part supplies InitializeComponent.
+''' </summary>
+Public Class ShowProgressWindow
+
+End Class

@@ -1,0 +1,12 @@
+Namespace Messages
+''' <summary>
+''' Sent on each part-program timer tick with the shared connect view model.
+''' </summary>
+Public Class ConnectToPPMessage
+    Public Sub New(_ViewModel_PCDConnect As Common.PCDConnect.ViewModel.ViewModel_PCDConnect)
+        MyBase.New()
+        Me.VM_PCDConnect = _ViewModel_PCDConnect
+    End Sub
+    Public Property VM_PCDConnect As Common.PCDConnect.ViewModel.ViewModel_PCDConnect
+End Class
+End Namespace

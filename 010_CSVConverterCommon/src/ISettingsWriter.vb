@@ -1,0 +1,8 @@
+Imports Common.ProcessINSFile.ProcessINSFile
+
+''' <summary>
+''' Saves oCSVSettings from ProcessINSFile, not the settings classes in this namespace.
+''' </summary>
+Public Interface ISettingsWriter
+    Function SaveSettings(ByVal _Settings As oCSVSettings) As Boolean
+End Interface
