@@ -1,0 +1,198 @@
+' Stand-in for PC-DMIS's automation interface (PCDLRN): the typed views of a command (feature,
+' alignment, dimension, flow control, comment). Each keeps what is put into it, in memory.
+
+Public Interface IFeatCmd
+    ReadOnly Property ID As String
+    Function GetData(PointData As PointData, DataType As FDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
+    Function PutData(PointData As PointData, DataType As FDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
+End Interface
+
+''' <summary>A feature's data: points and vectors by data type and data set.</summary>
+Partial Public Class FeatCmd
+    Implements IFeatCmd
+
+    Private ReadOnly m_Command As Command
+    ' Keyed by the data type's name and the data set, so that PutPoint/PutVector and
+    ' GetData/PutData reach the same values.
+    Private ReadOnly m_Data As New Dictionary(Of String, Double())
+
+    Friend Sub New(cmd As Command)
+        m_Command = cmd
+    End Sub
+
+    Public ReadOnly Property Command As Command
+        Get
+            Return m_Command
+        End Get
+    End Property
+
+    Public ReadOnly Property ID As String Implements IFeatCmd.ID
+        Get
+            Return m_Command.ID
+        End Get
+    End Property
+
+    Private Shared Function Key(DataType As [Enum], DataSet As FDATA_DATASET) As String
+        Return $"{DataType}|{CInt(DataSet)}"
+    End Function
+
+    Private Function Read(k As String, ByRef x As Double, ByRef y As Double, ByRef z As Double) As Boolean
+        Dim v() As Double = Nothing
+        If Not m_Data.TryGetValue(k, v) Then Return False
+        x = v(0) : y = v(1) : z = v(2)
+        Return True
+    End Function
+
+    Public Function GetData(PointData As PointData, DataType As FDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean Implements IFeatCmd.GetData
+        Dim x, y, z As Double
+        If Not Read(Key(DataType, DataSet), x, y, z) Then Return False
+        PointData.XYZ(x, y, z)
+        Return True
+    End Function
+
+    Public Function PutData(PointData As PointData, DataType As FDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean Implements IFeatCmd.PutData
+        m_Data(Key(DataType, DataSet)) = {PointData.X, PointData.Y, PointData.Z}
+        Return True
+    End Function
+
+    Public Function PutPoint(PointType As FPOINT_TYPES, DataSet As FDATA_DATASET, X As Double, Y As Double, Z As Double) As Boolean
+        m_Data(Key(PointType, DataSet)) = {X, Y, Z}
+        Return True
+    End Function
+
+    Public Function GetPoint(PointType As FPOINT_TYPES, DataSet As FDATA_DATASET, ByRef X As Double, ByRef Y As Double, ByRef Z As Double) As Boolean
+        Return Read(Key(PointType, DataSet), X, Y, Z)
+    End Function
+
+    Public Function PutVector(VectorType As FVECTOR_TYPES, DataSet As FDATA_DATASET, I As Double, J As Double, K As Double) As Boolean
+        m_Data(Key(VectorType, DataSet)) = {I, J, K}
+        Return True
+    End Function
+
+    Public Function GetVector(VectorType As FVECTOR_TYPES, DataSet As FDATA_DATASET, ByRef I As Double, ByRef J As Double, ByRef K As Double) As Boolean
+        Return Read(Key(VectorType, DataSet), I, J, K)
+    End Function
+
+End Class
+
+''' <summary>An alignment: its CAD-to-part and machine-to-part systems.</summary>
+Partial Public Class AlignCmnd
+
+    Private ReadOnly m_Command As Command
+
+    Friend Sub New(cmd As Command)
+        m_Command = cmd
+    End Sub
+
+    Public ReadOnly Property Command As Command
+        Get
+            Return m_Command
+        End Get
+    End Property
+
+    Public ReadOnly Property ID As String
+        Get
+            Return m_Command.ID
+        End Get
+    End Property
+
+    Public Property CadToPartMatrix As New DmisMatrix
+    Public Property MachineToPartMatrix As New DmisMatrix
+
+End Class
+
+''' <summary>A dimension: nominal, tolerances, measured value and the features it refers to.</summary>
+Partial Public Class DimensionCmd
+
+    Private ReadOnly m_Command As Command
+
+    Friend Sub New(cmd As Command)
+        m_Command = cmd
+    End Sub
+
+    Public ReadOnly Property Command As Command
+        Get
+            Return m_Command
+        End Get
+    End Property
+
+    Public ReadOnly Property ID As String
+        Get
+            Return m_Command.ID
+        End Get
+    End Property
+
+    Public Property Nominal As Double
+    Public Property Plus As Double
+    Public Property Minus As Double
+    Public Property Measured As Double
+    Public Property Feat1 As String = ""
+    Public Property Feat2 As String = ""
+
+End Class
+
+''' <summary>A flow-control command; an assignment keeps its two sides.</summary>
+Partial Public Class FlowControlCmd
+
+    Private ReadOnly m_Command As Command
+    Private m_Left As String = ""
+    Private m_Right As String = ""
+
+    Friend Sub New(cmd As Command)
+        m_Command = cmd
+    End Sub
+
+    Public ReadOnly Property Command As Command
+        Get
+            Return m_Command
+        End Get
+    End Property
+
+    Public Function SetLeftSideOfAssignment(Expression As String) As Boolean
+        m_Left = Expression
+        Return True
+    End Function
+
+    Public Function SetRightSideOfAssignment(Expression As String) As Boolean
+        m_Right = Expression
+        Return True
+    End Function
+
+    Public Function GetLeftSideOfAssignment() As String
+        Return m_Left
+    End Function
+
+    Public Function GetRightSideOfAssignment() As String
+        Return m_Right
+    End Function
+
+End Class
+
+''' <summary>A comment: its lines of text.</summary>
+Partial Public Class Comment
+
+    Private ReadOnly m_Command As Command
+    Private ReadOnly m_Lines As New List(Of String)
+
+    Friend Sub New(cmd As Command)
+        m_Command = cmd
+    End Sub
+
+    Public ReadOnly Property Command As Command
+        Get
+            Return m_Command
+        End Get
+    End Property
+
+    Public Function AddLine(Text As String) As Boolean
+        m_Lines.Add(Text)
+        Return True
+    End Function
+
+    Public ReadOnly Property Comment As String
+        Get
+            Return String.Join(vbCrLf, m_Lines)
+        End Get
+    End Property
+
+End Class
