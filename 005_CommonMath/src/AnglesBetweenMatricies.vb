@@ -6,12 +6,12 @@ Imports PCDLRN
 ''' Derives three rotation angles in degrees from the relative rotation between Matrix1 and Matrix2.
 ''' </summary>
 Public Class AnglesBetweenMatricies
-    Private m_matrix1 As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
-    Private m_matrix2 As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
+    Private m_matrix1 As DmisMatrix = New PCDLRN.DmisMatrix
+    Private m_matrix2 As DmisMatrix = New PCDLRN.DmisMatrix
     ' -----------------------------------------------------------------------------
     Public ReadOnly Property AnglesForward As PointData
         Get
-            Dim l_matrix As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
+            Dim l_matrix As DmisMatrix = New PCDLRN.DmisMatrix
             ' Forward angles come from the inverse of Matrix2 times Matrix1; the object created
             ' above is replaced by the product.
             l_matrix = m_matrix2.Inverse.Multiply(m_matrix1)
@@ -24,7 +24,7 @@ Public Class AnglesBetweenMatricies
             ' Stays Nothing if a matrix call throws, so callers get Nothing after the warning box.
             Dim l_point As PointData = Nothing
             Try
-                Dim l_matrix As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
+                Dim l_matrix As DmisMatrix = New PCDLRN.DmisMatrix
                 l_matrix = m_matrix1.Inverse.Multiply(m_matrix2)
                 l_point = GetAngles(l_matrix)
             Catch ex As Exception
@@ -66,7 +66,7 @@ Public Class AnglesBetweenMatricies
             Dim l_kz1 As Double = i_mx.SecondaryAxis.X
             '# fancy footwork  because I'm not sure how they defined their angles,
             '# and don't trust the reference to gimbal lock angles in the PCD documents
-            Dim l_angles As PointData = CreateObject("PCDLRN.PointData")
+            Dim l_angles As PointData = New PCDLRN.PointData
             ' Both X components must be under 1e-10; any larger value takes the general branch.
             If Abs(l_kx) < 0.0000000001 And Abs(l_kz1) < 0.0000000001 Then
                 '# note: I don't think this is quite the right check, but

@@ -6,12 +6,12 @@ Imports PCDLRN
 ''' the matrix calls reach the caller instead of a message box.
 ''' </summary>
 Public Class AnglesBetweenMatricies_New
-    Private m_matrix1 As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
-    Private m_matrix2 As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
+    Private m_matrix1 As DmisMatrix = New PCDLRN.DmisMatrix
+    Private m_matrix2 As DmisMatrix = New PCDLRN.DmisMatrix
     ' -----------------------------------------------------------------------------
     Public ReadOnly Property AnglesForward As PointData
         Get
-            Dim l_matrix As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
+            Dim l_matrix As DmisMatrix = New PCDLRN.DmisMatrix
             l_matrix = m_matrix2.Inverse.Multiply(m_matrix1)
             Return GetAngles(l_matrix)
         End Get
@@ -19,7 +19,7 @@ Public Class AnglesBetweenMatricies_New
     ' -----------------------------------------------------------------------------
     Public ReadOnly Property AnglesReverse As PointData
         Get
-            Dim l_matrix As DmisMatrix = CreateObject("PCDLRN.DmisMatrix")
+            Dim l_matrix As DmisMatrix = New PCDLRN.DmisMatrix
             ' This product is the inverse of the forward one, so its angles are in general not the
             ' forward angles negated.
             l_matrix = m_matrix1.Inverse.Multiply(m_matrix2)

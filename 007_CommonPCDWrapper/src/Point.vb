@@ -74,9 +74,9 @@ Public Class Point
         Dim strFileName As String = $"{NameOf(Point)} - {NameOf(ToPcdPointData)}"
         result = Nothing
         Try
-            ' Created through COM by ProgID. On failure a warning box shows and Nothing is
+            ' On failure a warning box shows and Nothing is
             ' returned.
-            Dim pcdPoint As PCDLRN.PointData = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
+            Dim pcdPoint As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
             pcdPoint.X = X
             pcdPoint.Y = Y
             pcdPoint.Z = Z

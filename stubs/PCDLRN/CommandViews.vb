@@ -2,7 +2,7 @@
 ' alignment, dimension, flow control, comment). Each keeps what is put into it, in memory.
 
 Public Interface IFeatCmd
-    ReadOnly Property ID As String
+    Property ID As String
     Function GetData(PointData As PointData, DataType As FDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
     Function PutData(PointData As PointData, DataType As FDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
 End Interface
@@ -26,11 +26,19 @@ Partial Public Class FeatCmd
         End Get
     End Property
 
-    Public ReadOnly Property ID As String Implements IFeatCmd.ID
+    Public Property ID As String Implements IFeatCmd.ID
         Get
             Return m_Command.ID
         End Get
+        Set(value As String)
+            m_Command.ID = value
+        End Set
     End Property
+
+    ''' <summary>Works the feature out from the data put into it; in memory the data stands as put.</summary>
+    Public Function Evaluate(EvalType As EVALUATION_TYPES) As Boolean
+        Return m_Command.Compute()
+    End Function
 
     Private Shared Function Key(DataType As [Enum], DataSet As FDATA_DATASET) As String
         Return $"{DataType}|{CInt(DataSet)}"
@@ -194,5 +202,18 @@ Partial Public Class Comment
             Return String.Join(vbCrLf, m_Lines)
         End Get
     End Property
+
+End Class
+
+''' <summary>A move command: the position it moves to.</summary>
+Partial Public Class MoveCmd
+
+    Private ReadOnly m_Command As Command
+
+    Friend Sub New(cmd As Command)
+        m_Command = cmd
+    End Sub
+
+    Public Property XYZ As New PointData
 
 End Class

@@ -114,6 +114,7 @@ Partial Public Class Command
     Private m_Dimension As DimensionCmd
     Private m_FlowControl As FlowControlCmd
     Private m_Comment As Comment
+    Private m_Move As MoveCmd
 
     Friend Sub New(parent As Commands, type As OBTYPE)
         m_Parent = parent
@@ -189,6 +190,11 @@ Partial Public Class Command
         Return m_Parent.IndexOf(Me) >= 0
     End Function
 
+    ''' <summary>Recomputes the command; in memory it stays as put, so only its place is checked.</summary>
+    Public Function Compute() As Boolean
+        Return m_Parent.IndexOf(Me) >= 0
+    End Function
+
     Public Function Remove() As Boolean
         m_Parent.Remove(Me)
         Return True
@@ -254,6 +260,14 @@ Partial Public Class Command
             If IsFeature OrElse IsDimension OrElse IsAlignment Then Return Nothing
             If m_FlowControl Is Nothing Then m_FlowControl = New FlowControlCmd(Me)
             Return m_FlowControl
+        End Get
+    End Property
+
+    Public ReadOnly Property MoveCommand As MoveCmd
+        Get
+            If IsFeature OrElse IsDimension OrElse IsAlignment Then Return Nothing
+            If m_Move Is Nothing Then m_Move = New MoveCmd(Me)
+            Return m_Move
         End Get
     End Property
 

@@ -45,3 +45,8 @@ Partial Public Class PointData
     End Sub
 
 End Class
+
+''' <summary>The creatable class of a PointData.</summary>
+Partial Public Class PointDataClass
+    Inherits PointData
+End Class

@@ -30,7 +30,7 @@ Public Class Point
         If cmd.FeatureCommand Is Nothing Then Exit Sub
 
         ' Commandkoordinaten nehmen
-        Dim PointData As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim PointData As PCDLRN.PointData = New PCDLRN.PointData
         If PointData IsNot Nothing Then
             CType(cmd.FeatureCommand, IFeatCmd).GetData(PointData,
            CType(0, PCDLRN.FDATA_TYPES),
@@ -214,7 +214,7 @@ Public Class Point
 
     ' pcdPoint
     Public Function CreatePointData() As PCDLRN.PointData
-        Dim erg As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim erg As PCDLRN.PointData = New PCDLRN.PointData
         erg.X = Me.X
         erg.Y = Me.Y
         erg.Z = Me.Z
@@ -296,7 +296,7 @@ Public Class Point
     End Sub
 
     Public Function ToPCDPointData() As PCDLRN.PointData
-        Dim erg As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim erg As PCDLRN.PointData = New PCDLRN.PointData
         erg.X = Me.X
         erg.Y = Me.Y
         erg.Z = Me.Z

@@ -12,7 +12,7 @@ Public Class Transform
     ''' </summary>
     Public Shared Function PARTtoCAD(ByVal Cmd As PCDLRN.Command, ByVal VectorToTransform As Vektor3) As Vektor3
 
-        Dim pcdPoint As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim pcdPoint As PCDLRN.PointData = New PCDLRN.PointData
         ' Only I, J and K are set and read back; X, Y and Z of the point object are not used.
         pcdPoint.IJK(VectorToTransform.I, VectorToTransform.J, VectorToTransform.K)
 
@@ -42,7 +42,7 @@ CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
     Public Shared Function CADtoPART(ByVal Cmd As PCDLRN.Command, ByVal VectorToTransform As Vektor3) As Vektor3
 
-        Dim pcdPoint As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim pcdPoint As PCDLRN.PointData = New PCDLRN.PointData
         pcdPoint.IJK(VectorToTransform.I, VectorToTransform.J, VectorToTransform.K)
 
         Dim pcdCommands As PCDLRN.Commands = Cmd.Parent
@@ -73,7 +73,7 @@ CType(0, PCDLRN.ENUM_PLANE_TYPE))
     ''' </summary>
     Public Shared Function PARTtoMACHINE(ByVal Cmd As PCDLRN.Command, ByVal VectorToTransform As Vektor3) As Vektor3
 
-        Dim pcdPoint As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim pcdPoint As PCDLRN.PointData = New PCDLRN.PointData
         pcdPoint.IJK(VectorToTransform.I, VectorToTransform.J, VectorToTransform.K)
 
         Dim pcdCommands As PCDLRN.Commands = Cmd.Parent
@@ -100,7 +100,7 @@ CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
     Public Shared Function MACHINEtoPART(ByVal Cmd As PCDLRN.Command, ByVal VectorToTransform As Vektor3) As Vektor3
 
-        Dim pcdPoint As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+        Dim pcdPoint As PCDLRN.PointData = New PCDLRN.PointData
         pcdPoint.IJK(VectorToTransform.I, VectorToTransform.J, VectorToTransform.K)
 
         Dim pcdCommands As PCDLRN.Commands = Cmd.Parent
