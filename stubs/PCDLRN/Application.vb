@@ -1,7 +1,13 @@
 ' Stand-in for PC-DMIS's automation interface (PCDLRN): the host program with its open
 ' measurement routines, held in memory. No COM here: New Application is the connection.
 
+Public Interface IApplication
+    ReadOnly Property ActivePartProgram As PartProgram
+    ReadOnly Property PartPrograms As PartPrograms
+End Interface
+
 Partial Public Class Application
+    Implements IApplication
 
     Private ReadOnly m_PartPrograms As PartPrograms
     Friend m_ActivePartProgram As PartProgram
@@ -10,14 +16,14 @@ Partial Public Class Application
         m_PartPrograms = New PartPrograms(Me)
     End Sub
 
-    Public ReadOnly Property PartPrograms As PartPrograms
+    Public ReadOnly Property PartPrograms As PartPrograms Implements IApplication.PartPrograms
         Get
             Return m_PartPrograms
         End Get
     End Property
 
     ''' <summary>The routine last opened or activated; Nothing when none is open.</summary>
-    Public ReadOnly Property ActivePartProgram As PartProgram
+    Public ReadOnly Property ActivePartProgram As PartProgram Implements IApplication.ActivePartProgram
         Get
             Return m_ActivePartProgram
         End Get
@@ -247,6 +253,15 @@ Partial Public Class PartProgram
     Public ReadOnly Property Application As Application
         Get
             Return m_Parent.Application
+        End Get
+    End Property
+
+    Private m_CadModel As CadModel
+
+    Public ReadOnly Property CadModel As CadModel
+        Get
+            If m_CadModel Is Nothing Then m_CadModel = New CadModel(Me)
+            Return m_CadModel
         End Get
     End Property
 

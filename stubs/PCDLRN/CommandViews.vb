@@ -63,6 +63,31 @@ Partial Public Class FeatCmd
         Return True
     End Function
 
+    ' Hits by number (1-based), hit data type and data set.
+    Private ReadOnly m_Hits As New Dictionary(Of String, Double())
+    Private m_NumHits As Integer
+
+    Public ReadOnly Property NumHits As Integer
+        Get
+            Return m_NumHits
+        End Get
+    End Property
+
+    Public Function SetHit(Index As Integer, HitType As FHITDATA_TYPES, DataSet As FDATA_DATASET, X As Double, Y As Double, Z As Double) As Boolean
+        m_Hits($"{Index}|{CInt(HitType)}|{CInt(DataSet)}") = {X, Y, Z}
+        m_NumHits = System.Math.Max(m_NumHits, Index)
+        Return True
+    End Function
+
+    ''' <summary>The hit as set; Nothing when that hit was never set.</summary>
+    Public Function GetHit(Index As Integer, HitType As FHITDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As PointData
+        Dim v() As Double = Nothing
+        If Not m_Hits.TryGetValue($"{Index}|{CInt(HitType)}|{CInt(DataSet)}", v) Then Return Nothing
+        Dim p As New PointData
+        p.XYZ(v(0), v(1), v(2))
+        Return p
+    End Function
+
     Public Function PutPoint(PointType As FPOINT_TYPES, DataSet As FDATA_DATASET, X As Double, Y As Double, Z As Double) As Boolean
         m_Data(Key(PointType, DataSet)) = {X, Y, Z}
         Return True

@@ -115,6 +115,7 @@ Partial Public Class Command
     Private m_FlowControl As FlowControlCmd
     Private m_Comment As Comment
     Private m_Move As MoveCmd
+    Private m_BasicScan As BasicScanCmd
 
     Friend Sub New(parent As Commands, type As OBTYPE)
         m_Parent = parent
@@ -260,6 +261,15 @@ Partial Public Class Command
             If IsFeature OrElse IsDimension OrElse IsAlignment Then Return Nothing
             If m_FlowControl Is Nothing Then m_FlowControl = New FlowControlCmd(Me)
             Return m_FlowControl
+        End Get
+    End Property
+
+    ''' <summary>The scan settings; a scan is a feature.</summary>
+    Public ReadOnly Property BasicScanCommand As BasicScan
+        Get
+            If Not IsFeature Then Return Nothing
+            If m_BasicScan Is Nothing Then m_BasicScan = New BasicScanCmd()
+            Return m_BasicScan
         End Get
     End Property
 
