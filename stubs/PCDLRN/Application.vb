@@ -199,8 +199,14 @@ Partial Public Class PartPrograms
 
 End Class
 
+Public Interface IPartProgram
+    ReadOnly Property FullName As String
+    ReadOnly Property Commands As Commands
+End Interface
+
 ''' <summary>One measurement routine: its name and its ordered commands.</summary>
 Partial Public Class PartProgram
+    Implements IPartProgram
 
     Private ReadOnly m_Parent As PartPrograms
     Private ReadOnly m_Commands As Commands
@@ -218,7 +224,7 @@ Partial Public Class PartProgram
     End Sub
 
     ''' <summary>Path and file name as given when the routine was made.</summary>
-    Public ReadOnly Property FullName As String
+    Public ReadOnly Property FullName As String Implements IPartProgram.FullName
     Public ReadOnly Property Units As UNITTYPE
     Public ReadOnly Property MachineName As String
     Public ReadOnly Property ProbeFile As String
@@ -238,7 +244,7 @@ Partial Public Class PartProgram
 
     Public Property PartName As String
 
-    Public ReadOnly Property Commands As Commands
+    Public ReadOnly Property Commands As Commands Implements IPartProgram.Commands
         Get
             Return m_Commands
         End Get
@@ -264,6 +270,11 @@ Partial Public Class PartProgram
             Return m_CadModel
         End Get
     End Property
+
+    ''' <summary>The value the routine's last assignment to Name gives; Nothing when there is none.</summary>
+    Public Function GetVariableValue(Name As String) As Variable
+        Return m_Commands.Evaluate(Name, m_Commands.Count)
+    End Function
 
     Public Function Activate() As Boolean
         m_Parent.Application.m_ActivePartProgram = Me

@@ -245,6 +245,12 @@ Partial Public Class CadModel
         End Get
     End Property
 
+    Public ReadOnly Property Parent As PartProgram
+        Get
+            Return m_PartProgram
+        End Get
+    End Property
+
     ''' <summary>A new set of polylines that belongs to this model.</summary>
     Friend Function NewPolyLines() As CadPolyLinesOnSurfaceClass
         Dim s As New CadPolyLinesOnSurfaceClass(Me)

@@ -79,6 +79,11 @@ Partial Public Class FeatCmd
         Return True
     End Function
 
+    ''' <summary>Takes the hits set into the feature; in memory they are in it as set.</summary>
+    Public Function GenerateHits() As Boolean
+        Return m_NumHits > 0
+    End Function
+
     ''' <summary>The hit as set; Nothing when that hit was never set.</summary>
     Public Function GetHit(Index As Integer, HitType As FHITDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As PointData
         Dim v() As Double = Nothing
@@ -191,17 +196,17 @@ Partial Public Class FlowControlCmd
         Return True
     End Function
 
-    Public Function GetLeftSideOfAssignment() As String
+    Public Function GetLeftSideOfExpression() As String
         Return m_Left
     End Function
 
-    Public Function GetRightSideOfAssignment() As String
+    Public Function GetRightSideOfExpression() As String
         Return m_Right
     End Function
 
 End Class
 
-''' <summary>A comment: its lines of text.</summary>
+''' <summary>A comment: its lines of text, 1-based.</summary>
 Partial Public Class Comment
 
     Private ReadOnly m_Command As Command
@@ -217,9 +222,17 @@ Partial Public Class Comment
         End Get
     End Property
 
-    Public Function AddLine(Text As String) As Boolean
-        m_Lines.Add(Text)
+    Public Function SetLine(Index As Integer, Text As String) As Boolean
+        While m_Lines.Count < Index
+            m_Lines.Add("")
+        End While
+        m_Lines(Index - 1) = Text
         Return True
+    End Function
+
+    ''' <summary>The line; an empty string past the last one.</summary>
+    Public Function GetLine(Index As Integer) As String
+        Return If(Index >= 1 AndAlso Index <= m_Lines.Count, m_Lines(Index - 1), "")
     End Function
 
     Public ReadOnly Property Comment As String

@@ -1,19 +1,35 @@
 ' Stand-in for PC-DMIS's automation interface (PCDLRN): the ordered commands of one routine,
-' held in memory, with an insertion point that new commands go after.
+' held in memory, with an insertion point that new commands go after. A Command object is a
+' cursor on one command of the routine: Next and Prev move it to the neighbouring command.
+
+Public Interface ICommands
+    ReadOnly Property Parent As PartProgram
+    ReadOnly Property CurrentCommand As Command
+End Interface
+
+Public Interface ICommand
+    Property ID As String
+    ReadOnly Property Type As OBTYPE
+    ReadOnly Property Parent As Commands
+    ReadOnly Property IsTraceField As Boolean
+    Function GetText(FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As String
+    Function GetToolkitData(Key As String) As Object
+    Function SolveExpression(Expression As String) As Variable
+End Interface
 
 Partial Public Class Commands
-    Implements IEnumerable
+    Implements ICommands, IEnumerable
 
     Private ReadOnly m_Parent As PartProgram
-    Private ReadOnly m_List As New List(Of Command)
+    Friend ReadOnly m_List As New List(Of CommandData)
     ' Nothing: new commands are appended at the end.
-    Private m_InsertAfter As Command
+    Private m_InsertAfter As CommandData
 
     Friend Sub New(parent As PartProgram)
         m_Parent = parent
     End Sub
 
-    Public ReadOnly Property Parent As PartProgram
+    Public ReadOnly Property Parent As PartProgram Implements ICommands.Parent
         Get
             Return m_Parent
         End Get
@@ -31,123 +47,214 @@ Partial Public Class Commands
         End Get
     End Property
 
+    Private Function Cursor(d As CommandData) As Command
+        Return If(d Is Nothing, Nothing, New Command(Me, d))
+    End Function
+
     ''' <summary>Adds a command of Type at the insertion point; AutoPosition moves the point behind it.</summary>
     Public Function Add(Type As OBTYPE, AutoPosition As Boolean) As Command
-        Dim cmd As New Command(Me, Type)
+        Dim d As New CommandData(Type)
         Dim at As Integer = If(m_InsertAfter Is Nothing, m_List.Count, m_List.IndexOf(m_InsertAfter) + 1)
-        m_List.Insert(at, cmd)
-        If AutoPosition Then m_InsertAfter = cmd
-        Return cmd
+        m_List.Insert(at, d)
+        If AutoPosition Then m_InsertAfter = d
+        Return Cursor(d)
     End Function
 
     ''' <summary>By number (1-based) or by ID; Nothing when none matches.</summary>
     Public Function Item(NameOrNum As Object) As Command
         If TypeOf NameOrNum Is String Then
             Dim s As String = CStr(NameOrNum)
-            Return m_List.FirstOrDefault(Function(c) String.Equals(c.ID, s, StringComparison.OrdinalIgnoreCase))
+            Return Cursor(m_List.FirstOrDefault(Function(c) String.Equals(c.ID, s, StringComparison.OrdinalIgnoreCase)))
         End If
         Dim n As Integer = CInt(NameOrNum)
         If n < 1 OrElse n > m_List.Count Then Return Nothing
-        Return m_List(n - 1)
+        Return Cursor(m_List(n - 1))
     End Function
 
+    ''' <summary>The command with the numbers that Command.GetUniqueID gives; Nothing when gone.</summary>
+    Public Function FindByUniqueID(SequenceNumber As Integer, PackageNumber As Integer) As Command
+        If PackageNumber <> PackageNo Then Return Nothing
+        Return Cursor(m_List.FirstOrDefault(Function(c) c.UniqueID = SequenceNumber))
+    End Function
+
+    Friend ReadOnly Property PackageNo As Integer
+        Get
+            Return m_Parent.Parent.Cast(Of PartProgram).ToList().IndexOf(m_Parent) + 1
+        End Get
+    End Property
+
     Public Function InsertionPointAfter(Cmd As Command) As Boolean
-        If Cmd IsNot Nothing AndAlso Not m_List.Contains(Cmd) Then Return False
-        m_InsertAfter = Cmd
+        If Cmd Is Nothing Then
+            m_InsertAfter = Nothing
+            Return True
+        End If
+        If Not m_List.Contains(Cmd.m_Data) Then Return False
+        m_InsertAfter = Cmd.m_Data
         Return True
     End Function
 
     Public ReadOnly Property LastCommand As Command
         Get
-            Return m_List.LastOrDefault()
+            Return Cursor(m_List.LastOrDefault())
         End Get
     End Property
 
     ''' <summary>The command at the insertion point.</summary>
-    Public ReadOnly Property CurrentCommand As Command
+    Public ReadOnly Property CurrentCommand As Command Implements ICommands.CurrentCommand
         Get
-            Return If(m_InsertAfter, LastCommand)
+            Return Cursor(If(m_InsertAfter, m_List.LastOrDefault()))
         End Get
     End Property
 
     ''' <summary>The alignment in force at the insertion point.</summary>
     Public ReadOnly Property CurrentAlignment As Command
         Get
-            Dim cur As Command = CurrentCommand
+            Dim cur As CommandData = If(m_InsertAfter, m_List.LastOrDefault())
             If cur Is Nothing Then Return Nothing
             For n = m_List.IndexOf(cur) To 0 Step -1
-                If m_List(n).Type = OBTYPE.START_ALIGN Then Return m_List(n)
+                If m_List(n).Type = OBTYPE.START_ALIGN Then Return Cursor(m_List(n))
             Next
             Return Nothing
         End Get
     End Property
 
-    Friend Function IndexOf(cmd As Command) As Integer
-        Return m_List.IndexOf(cmd)
+    Friend Function IndexOf(d As CommandData) As Integer
+        Return m_List.IndexOf(d)
     End Function
 
-    Friend Sub Remove(cmd As Command)
-        Dim n As Integer = m_List.IndexOf(cmd)
+    Friend Sub Remove(d As CommandData)
+        Dim n As Integer = m_List.IndexOf(d)
         If n < 0 Then Return
-        If m_InsertAfter Is cmd Then m_InsertAfter = If(n > 0, m_List(n - 1), Nothing)
+        If m_InsertAfter Is d Then m_InsertAfter = If(n > 0, m_List(n - 1), Nothing)
         m_List.RemoveAt(n)
     End Sub
 
+    ''' <summary>
+    ''' Works out an expression as it stands before command number upTo (0-based): a number, a
+    ''' quoted text, or a variable that an assignment above gave a value. Other expressions are
+    ''' not worked out in memory.
+    ''' </summary>
+    Friend Function Evaluate(Expression As String, upTo As Integer) As Variable
+        Dim e As String = Expression.Trim()
+        Dim d As Double
+        If e.Length >= 2 AndAlso e.StartsWith("""") AndAlso e.EndsWith("""") Then
+            Return New Variable(VARIABLE_TYPE_TYPES.VARIABLE_TYPE_STRING, e.Substring(1, e.Length - 2))
+        End If
+        If Double.TryParse(e, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d) Then
+            Dim isLong As Boolean = Not e.Contains(".") AndAlso Not e.ToUpperInvariant().Contains("E")
+            Return New Variable(If(isLong, VARIABLE_TYPE_TYPES.VARIABLE_TYPE_LONG, VARIABLE_TYPE_TYPES.VARIABLE_TYPE_DOUBLE), d)
+        End If
+        For n = System.Math.Min(upTo, m_List.Count) - 1 To 0 Step -1
+            Dim f As FlowControlCmd = m_List(n).FlowControl
+            If f IsNot Nothing AndAlso String.Equals(f.GetLeftSideOfExpression(), e, StringComparison.OrdinalIgnoreCase) Then
+                Return Evaluate(f.GetRightSideOfExpression(), n)
+            End If
+        Next
+        Return Nothing
+    End Function
+
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return m_List.ToList().GetEnumerator()
+        Return m_List.Select(Function(d) Cursor(d)).ToList().GetEnumerator()
     End Function
 
 End Class
 
-''' <summary>One command: its type, ID, fields, and the typed view that fits its type.</summary>
-Partial Public Class Command
+''' <summary>What one command holds: type, ID, fields and its typed views.</summary>
+Friend Class CommandData
 
     Private Shared s_NextUniqueID As Integer
-    Private ReadOnly m_Parent As Commands
-    Private ReadOnly m_Type As OBTYPE
-    Private ReadOnly m_UniqueID As Integer
-    Private ReadOnly m_Texts As New Dictionary(Of String, String)
-    Private ReadOnly m_Toggles As New Dictionary(Of String, Integer)
-    Private ReadOnly m_Expressions As New Dictionary(Of String, String)
-    Private m_Feature As FeatCmd
-    Private m_Alignment As AlignCmnd
-    Private m_Dimension As DimensionCmd
-    Private m_FlowControl As FlowControlCmd
-    Private m_Comment As Comment
-    Private m_Move As MoveCmd
-    Private m_BasicScan As BasicScanCmd
 
-    Friend Sub New(parent As Commands, type As OBTYPE)
-        m_Parent = parent
-        m_Type = type
-        m_UniqueID = Threading.Interlocked.Increment(s_NextUniqueID)
+    Friend Sub New(type As OBTYPE)
+        Me.Type = type
+        UniqueID = Threading.Interlocked.Increment(s_NextUniqueID)
     End Sub
 
-    Public ReadOnly Property Parent As Commands
+    Friend ReadOnly Type As OBTYPE
+    Friend ReadOnly UniqueID As Integer
+    Friend ID As String = ""
+    Friend Marked As Boolean
+    Friend ReadOnly Texts As New Dictionary(Of String, String)
+    Friend ReadOnly Toggles As New Dictionary(Of String, Integer)
+    Friend ReadOnly Expressions As New Dictionary(Of String, String)
+    Friend ReadOnly ToolkitData As New Dictionary(Of String, Object)
+    Friend Feature As FeatCmd
+    Friend Alignment As AlignCmnd
+    Friend Dimension As DimensionCmd
+    Friend FlowControl As FlowControlCmd
+    Friend Comment As Comment
+    Friend Move As MoveCmd
+    Friend BasicScan As BasicScanCmd
+
+End Class
+
+''' <summary>A command of the routine, with the typed view that fits its type.</summary>
+Partial Public Class Command
+    Implements ICommand
+
+    Private ReadOnly m_Parent As Commands
+    Friend m_Data As CommandData
+
+    Friend Sub New(parent As Commands, data As CommandData)
+        m_Parent = parent
+        m_Data = data
+    End Sub
+
+    Public ReadOnly Property Parent As Commands Implements ICommand.Parent
         Get
             Return m_Parent
         End Get
     End Property
 
-    Public ReadOnly Property Type As OBTYPE
+    Public ReadOnly Property Type As OBTYPE Implements ICommand.Type
         Get
-            Return m_Type
+            Return m_Data.Type
         End Get
     End Property
 
     Public ReadOnly Property TypeDescription As String
         Get
-            Return m_Type.ToString()
+            Return m_Data.Type.ToString()
         End Get
     End Property
 
-    Public Property ID As String = ""
+    Public Property ID As String Implements ICommand.ID
+        Get
+            Return m_Data.ID
+        End Get
+        Set(value As String)
+            m_Data.ID = value
+        End Set
+    End Property
+
     Public Property Marked As Boolean
+        Get
+            Return m_Data.Marked
+        End Get
+        Set(value As Boolean)
+            m_Data.Marked = value
+        End Set
+    End Property
+
+    ''' <summary>Moves this object on to the next command; False at the end.</summary>
+    Public Function [Next]() As Boolean
+        Dim n As Integer = m_Parent.IndexOf(m_Data)
+        If n < 0 OrElse n + 1 >= m_Parent.m_List.Count Then Return False
+        m_Data = m_Parent.m_List(n + 1)
+        Return True
+    End Function
+
+    ''' <summary>Moves this object back to the previous command; False at the start.</summary>
+    Public Function Prev() As Boolean
+        Dim n As Integer = m_Parent.IndexOf(m_Data)
+        If n <= 0 Then Return False
+        m_Data = m_Parent.m_List(n - 1)
+        Return True
+    End Function
 
     ''' <summary>Sequence number unique in this session; the package is the routine's place.</summary>
     Public Sub GetUniqueID(ByRef SequenceNumber As Integer, ByRef PackageNumber As Integer)
-        SequenceNumber = m_UniqueID
-        PackageNumber = m_Parent.Parent.Parent.Cast(Of PartProgram).ToList().IndexOf(m_Parent.Parent) + 1
+        SequenceNumber = m_Data.UniqueID
+        PackageNumber = m_Parent.PackageNo
     End Sub
 
     Private Shared Function Key(FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As String
@@ -155,70 +262,95 @@ Partial Public Class Command
     End Function
 
     Public Function PutText(Text As String, FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
-        m_Texts(Key(FieldType, TypeIndex)) = Text
+        m_Data.Texts(Key(FieldType, TypeIndex)) = Text
         Return True
     End Function
 
     ''' <summary>The text put into the field; an empty string when none was.</summary>
-    Public Function GetText(FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As String
+    Public Function GetText(FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As String Implements ICommand.GetText
         Dim s As String = Nothing
-        Return If(m_Texts.TryGetValue(Key(FieldType, TypeIndex), s), s, "")
+        Return If(m_Data.Texts.TryGetValue(Key(FieldType, TypeIndex), s), s, "")
     End Function
 
     ''' <summary>Selects the ToggleIndex-th choice of a toggle field.</summary>
     Public Function SetToggleString(ToggleIndex As Integer, FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
-        m_Toggles(Key(FieldType, TypeIndex)) = ToggleIndex
+        m_Data.Toggles(Key(FieldType, TypeIndex)) = ToggleIndex
         Return True
     End Function
 
     Public Function GetToggleValue(FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As Integer
         Dim n As Integer
-        Return If(m_Toggles.TryGetValue(Key(FieldType, TypeIndex), n), n, 0)
+        Return If(m_Data.Toggles.TryGetValue(Key(FieldType, TypeIndex), n), n, 0)
     End Function
 
     Public Function SetExpression(Expression As String, FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
-        m_Expressions(Key(FieldType, TypeIndex)) = Expression
+        m_Data.Expressions(Key(FieldType, TypeIndex)) = Expression
         Return True
     End Function
 
     Public Function GetExpression(FieldType As ENUM_FIELD_TYPES, TypeIndex As Integer) As String
         Dim s As String = Nothing
-        Return If(m_Expressions.TryGetValue(Key(FieldType, TypeIndex), s), s, "")
+        Return If(m_Data.Expressions.TryGetValue(Key(FieldType, TypeIndex), s), s, "")
     End Function
+
+    Public Function PutToolkitData(Value As Object, Key As String) As Boolean
+        m_Data.ToolkitData(Key) = Value
+        Return True
+    End Function
+
+    ''' <summary>The value put under Key; Nothing when none was.</summary>
+    Public Function GetToolkitData(Key As String) As Object Implements ICommand.GetToolkitData
+        Dim v As Object = Nothing
+        Return If(m_Data.ToolkitData.TryGetValue(Key, v), v, Nothing)
+    End Function
+
+    ''' <summary>Works the expression out at this command (see Commands.Evaluate).</summary>
+    Public Function SolveExpression(Expression As String) As Variable Implements ICommand.SolveExpression
+        Dim v As Variable = m_Parent.Evaluate(Expression, m_Parent.IndexOf(m_Data))
+        If v Is Nothing Then Throw New NotSupportedException($"The PC-DMIS stand-in cannot work out '{Expression}'.")
+        Return v
+    End Function
+
+    Private ReadOnly Property InRoutine As Boolean
+        Get
+            Return m_Parent.IndexOf(m_Data) >= 0
+        End Get
+    End Property
 
     ''' <summary>Redraws the command in the edit window; nothing is drawn in memory.</summary>
     Public Function ReDraw() As Boolean
-        Return m_Parent.IndexOf(Me) >= 0
+        Return InRoutine
     End Function
 
     ''' <summary>Recomputes the command; in memory it stays as put, so only its place is checked.</summary>
     Public Function Compute() As Boolean
-        Return m_Parent.IndexOf(Me) >= 0
+        Return InRoutine
     End Function
 
     Public Function Remove() As Boolean
-        m_Parent.Remove(Me)
+        m_Parent.Remove(m_Data)
         Return True
     End Function
 
     ' Which typed view a command has follows from its type: the names this stand-in gives, and
-    ' for types the parts only give as numbers, the number ranges they use.
+    ' for types the parts only give as numbers, the number ranges they use (12 is the iterative
+    ' alignment).
     Private ReadOnly Property TypeName As String
         Get
-            Return If([Enum].GetName(GetType(OBTYPE), m_Type), "")
+            Return If([Enum].GetName(GetType(OBTYPE), m_Data.Type), "")
         End Get
     End Property
 
     Public ReadOnly Property IsAlignment As Boolean
         Get
-            Return TypeName.Contains("ALIGN") OrElse TypeName.StartsWith("ot")
+            Return TypeName.Contains("ALIGN") OrElse TypeName.StartsWith("ot") OrElse m_Data.Type = 12
         End Get
     End Property
 
     Public ReadOnly Property IsDimension As Boolean
         Get
             Dim n As String = TypeName
-            If n = "" Then Return m_Type >= 1000 AndAlso m_Type < 1100
+            If n = "" Then Return m_Data.Type >= 1000 AndAlso m_Data.Type < 1100
             Return n.Contains("DIM") OrElse n.Contains("_DIS")
         End Get
     End Property
@@ -226,41 +358,40 @@ Partial Public Class Command
     Public ReadOnly Property IsFeature As Boolean
         Get
             Dim n As String = TypeName
-            If n = "" Then Return (m_Type >= 500 AndAlso m_Type < 700) OrElse (m_Type >= 1100 AndAlso m_Type < 1200) OrElse m_Type = 9235
-            Return (n.StartsWith("OB_TYPE_") OrElse n.StartsWith("OBTYPE_")) AndAlso Not IsDimension AndAlso m_Type <> OBTYPE.OB_TYPE_NO_TYPE AndAlso
+            Dim t As Integer = m_Data.Type
+            If n = "" Then Return (t >= 500 AndAlso t < 700) OrElse (t >= 1100 AndAlso t < 1200) OrElse t = 9235
+            Return (n.StartsWith("OB_TYPE_") OrElse n.StartsWith("OBTYPE_")) AndAlso Not IsDimension AndAlso t <> OBTYPE.OB_TYPE_NO_TYPE AndAlso
                    Not n.Contains("GRP") AndAlso Not n.Contains("EV_RESULTS")
         End Get
     End Property
 
+    Public ReadOnly Property IsTraceField As Boolean Implements ICommand.IsTraceField
+        Get
+            Return m_Data.Type = OBTYPE.TRACEFIELD
+        End Get
+    End Property
+
+    Public ReadOnly Property IsComment As Boolean
+        Get
+            Return m_Data.Type = OBTYPE.COMMENT
+        End Get
+    End Property
+
+    Private ReadOnly Property IsOther As Boolean
+        Get
+            Return Not (IsFeature OrElse IsDimension OrElse IsAlignment OrElse IsComment)
+        End Get
+    End Property
+
+    Private Function Fixed() As Command
+        Return New Command(m_Parent, m_Data)
+    End Function
+
     Public ReadOnly Property FeatureCommand As FeatCmd
         Get
             If Not IsFeature Then Return Nothing
-            If m_Feature Is Nothing Then m_Feature = New FeatCmd(Me)
-            Return m_Feature
-        End Get
-    End Property
-
-    Public ReadOnly Property AlignmentCommand As AlignCmnd
-        Get
-            If Not IsAlignment Then Return Nothing
-            If m_Alignment Is Nothing Then m_Alignment = New AlignCmnd(Me)
-            Return m_Alignment
-        End Get
-    End Property
-
-    Public ReadOnly Property DimensionCommand As DimensionCmd
-        Get
-            If Not IsDimension Then Return Nothing
-            If m_Dimension Is Nothing Then m_Dimension = New DimensionCmd(Me)
-            Return m_Dimension
-        End Get
-    End Property
-
-    Public ReadOnly Property FlowControlCommand As FlowControlCmd
-        Get
-            If IsFeature OrElse IsDimension OrElse IsAlignment Then Return Nothing
-            If m_FlowControl Is Nothing Then m_FlowControl = New FlowControlCmd(Me)
-            Return m_FlowControl
+            If m_Data.Feature Is Nothing Then m_Data.Feature = New FeatCmd(Fixed())
+            Return m_Data.Feature
         End Get
     End Property
 
@@ -268,24 +399,80 @@ Partial Public Class Command
     Public ReadOnly Property BasicScanCommand As BasicScan
         Get
             If Not IsFeature Then Return Nothing
-            If m_BasicScan Is Nothing Then m_BasicScan = New BasicScanCmd()
-            Return m_BasicScan
+            If m_Data.BasicScan Is Nothing Then m_Data.BasicScan = New BasicScanCmd()
+            Return m_Data.BasicScan
+        End Get
+    End Property
+
+    Public ReadOnly Property AlignmentCommand As AlignCmnd
+        Get
+            If Not IsAlignment Then Return Nothing
+            If m_Data.Alignment Is Nothing Then m_Data.Alignment = New AlignCmnd(Fixed())
+            Return m_Data.Alignment
+        End Get
+    End Property
+
+    Public ReadOnly Property DimensionCommand As DimensionCmd
+        Get
+            If Not IsDimension Then Return Nothing
+            If m_Data.Dimension Is Nothing Then m_Data.Dimension = New DimensionCmd(Fixed())
+            Return m_Data.Dimension
+        End Get
+    End Property
+
+    Public ReadOnly Property FlowControlCommand As FlowControlCmd
+        Get
+            If Not IsOther Then Return Nothing
+            If m_Data.FlowControl Is Nothing Then m_Data.FlowControl = New FlowControlCmd(Fixed())
+            Return m_Data.FlowControl
         End Get
     End Property
 
     Public ReadOnly Property MoveCommand As MoveCmd
         Get
-            If IsFeature OrElse IsDimension OrElse IsAlignment Then Return Nothing
-            If m_Move Is Nothing Then m_Move = New MoveCmd(Me)
-            Return m_Move
+            If Not IsOther Then Return Nothing
+            If m_Data.Move Is Nothing Then m_Data.Move = New MoveCmd(Fixed())
+            Return m_Data.Move
         End Get
     End Property
 
     Public ReadOnly Property CommentCommand As Comment
         Get
-            If IsFeature OrElse IsDimension OrElse IsAlignment Then Return Nothing
-            If m_Comment Is Nothing Then m_Comment = New Comment(Me)
-            Return m_Comment
+            If Not IsComment Then Return Nothing
+            If m_Data.Comment Is Nothing Then m_Data.Comment = New Comment(Fixed())
+            Return m_Data.Comment
+        End Get
+    End Property
+
+End Class
+
+''' <summary>The value of a variable or expression.</summary>
+Partial Public Class Variable
+
+    Friend Sub New(type As VARIABLE_TYPE_TYPES, value As Object)
+        VariableType = type
+        m_Value = value
+    End Sub
+
+    Private ReadOnly m_Value As Object
+
+    Public ReadOnly Property VariableType As VARIABLE_TYPE_TYPES
+
+    Public ReadOnly Property StringValue As String
+        Get
+            Return Convert.ToString(m_Value, Globalization.CultureInfo.InvariantCulture)
+        End Get
+    End Property
+
+    Public ReadOnly Property DoubleValue As Double
+        Get
+            Return Convert.ToDouble(m_Value, Globalization.CultureInfo.InvariantCulture)
+        End Get
+    End Property
+
+    Public ReadOnly Property LongValue As Integer
+        Get
+            Return CInt(Convert.ToDouble(m_Value, Globalization.CultureInfo.InvariantCulture))
         End Get
     End Property
 

@@ -2,6 +2,7 @@
 ' Values are this stand-in's own, except where the code or its comments fix a number.
 
 Public Enum OBTYPE
+    COMMENT = 170
     DIMENSION_END_LOCATION = 2000
     DIMENSION_START_LOCATION = 2001
     END_ALIGN = 2002
@@ -73,6 +74,7 @@ Public Enum OBTYPE
     PCD_CM_HUTMUTTERSTART = 2065
     ROTATE_OFFSET_ALIGN = 2066
     START_ALIGN = 2067
+    TRACEFIELD = 1999
     TRANS_OFFSET_ALIGN = 2068
     otAlignFrom = 2069
     otENDALIGN = 2070

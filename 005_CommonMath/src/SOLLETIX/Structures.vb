@@ -76,6 +76,15 @@ Namespace SOLLETIX.Structures
             Return New Vektor3(V1.J * V2.K - V1.K * V2.J, V1.K * V2.I - V1.I * V2.K, V1.I * V2.J - V1.J * V2.I)
         End Function
 
+        Public Function DotProduct(ByVal V As Vektor3) As Double
+            Return Dot(Me, V)
+        End Function
+
+        ''' <summary>The part of this vector that lies along V.</summary>
+        Public Function ProjectedToVector(ByVal V As Vektor3) As Vektor3
+            Return V * (Dot(Me, V) / Dot(V, V))
+        End Function
+
         ''' <summary>Angle between the two vectors in degrees, 0 to 180.</summary>
         Public Shared Function WinkelZwischen(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Double
             Dim c As Double = Dot(V1, V2) / (V1.Lenght * V2.Lenght)
