@@ -274,7 +274,7 @@ Public NotInheritable Class PropertyEntryCollection
         Next
 
         ' Groups whose category no longer has entries are removed.
-        For Each left In existing.Values
+        For Each left As PropertyCategoryGroup In existing.Values
             _groups.Remove(left)
         Next
 
