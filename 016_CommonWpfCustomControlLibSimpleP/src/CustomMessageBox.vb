@@ -15,9 +15,9 @@ Namespace Global.Common.WpfCustomControlLib
         Inherits Window
 
         Public Shared ReadOnly Property IconQuestion As ImageSource = GlyphIcon("?", Colors.RoyalBlue)
-        Public Shared ReadOnly Property IconInformation As ImageSource = GlyphIcon("i", Colors.RoyalBlue)
-        Public Shared ReadOnly Property IconWarning As ImageSource = GlyphIcon("!", Colors.Orange)
-        Public Shared ReadOnly Property IconError As ImageSource = GlyphIcon("X", Colors.Firebrick)
+        Private Shared ReadOnly IconInformation As ImageSource = GlyphIcon("i", Colors.RoyalBlue)
+        Private Shared ReadOnly IconWarning As ImageSource = GlyphIcon("!", Colors.Orange)
+        Private Shared ReadOnly IconError As ImageSource = GlyphIcon("X", Colors.Firebrick)
 
         ''' <summary>Backgrounds for the box.</summary>
         Public NotInheritable Class LinearGradientBrushes
