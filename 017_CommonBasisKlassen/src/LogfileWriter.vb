@@ -1,0 +1,5 @@
+''' <summary>
+''' Log file writer handed to the settings presenters.
+''' </summary>
+Public Class LogfileWriter
+End Class
