@@ -7,16 +7,16 @@ Public Class ClsAusgabesteuerung
 	''' </summary>
 	Property Value As String
 
-	Property IsX As Boolean
-	Property IsY As Boolean
-	Property IsZ As Boolean
+	Property Is_X As Boolean
+	Property Is_Y As Boolean
+	Property Is_Z As Boolean
 
-	Property IsDetail1 As Boolean
-	Property IsDetail2 As Boolean
-	Property IsDetail3 As Boolean
-	Property IsDetail4 As Boolean
-	Property IsDetail5 As Boolean
-	Property IsDetail6 As Boolean
+	Property Is_1 As Boolean
+	Property Is_2 As Boolean
+	Property Is_3 As Boolean
+	Property Is_4 As Boolean
+	Property Is_5 As Boolean
+	Property Is_6 As Boolean
 
 
 	''' <summary>
@@ -28,16 +28,16 @@ Public Class ClsAusgabesteuerung
 			Dim elements = Me.Value.Split("/"c)
 			For Each element In elements
 				' Tokens match exactly and case-sensitively; unknown or repeated tokens are
-				' ignored, so "X/Z/3" sets IsX, IsZ and IsDetail3.
-				If String.Equals(element, "X") Then Me.IsX = True
-				If String.Equals(element, "Y") Then Me.IsY = True
-				If String.Equals(element, "Z") Then Me.IsZ = True
-				If String.Equals(element, "1") Then Me.IsDetail1 = True
-				If String.Equals(element, "2") Then Me.IsDetail2 = True
-				If String.Equals(element, "3") Then Me.IsDetail3 = True
-				If String.Equals(element, "4") Then Me.IsDetail4 = True
-				If String.Equals(element, "5") Then Me.IsDetail5 = True
-				If String.Equals(element, "6") Then Me.IsDetail6 = True
+				' ignored, so "X/Z/3" sets Is_X, Is_Z and Is_3.
+				If String.Equals(element, "X") Then Me.Is_X = True
+				If String.Equals(element, "Y") Then Me.Is_Y = True
+				If String.Equals(element, "Z") Then Me.Is_Z = True
+				If String.Equals(element, "1") Then Me.Is_1 = True
+				If String.Equals(element, "2") Then Me.Is_2 = True
+				If String.Equals(element, "3") Then Me.Is_3 = True
+				If String.Equals(element, "4") Then Me.Is_4 = True
+				If String.Equals(element, "5") Then Me.Is_5 = True
+				If String.Equals(element, "6") Then Me.Is_6 = True
 			Next
 		Catch ex As Exception
 			MessageBox.Show(ex.Message, "ClsAusgabesteuerung - Sub New()")

@@ -18,7 +18,7 @@ Public Class ClsFeatureAttributesFromPCDComment
 
 
     Protected _FeatureAttributeDictionary As Dictionary(Of String, String) = New Dictionary(Of String, String)          ' Bsp.: "IPE.Tetra2.Ausbreitung.Ist.Rad" , "17,09[°]"
-    Protected _MeasPointData As PCDLRN.PointData = CreateObject("PCDLRN.PointData")         ' 1ter Punkt aus PCD - z.B. Verkettung
+    Protected _MeasPointData As PCDLRN.PointData = New PCDLRN.PointData         ' 1ter Punkt aus PCD - z.B. Verkettung
 
 #End Region    'Fields
 

@@ -403,7 +403,7 @@ Partial Public Class IXVIVANIppExport
             Trace.WriteLine($"[{SconstFunctionname}] Verarbeite {totalFeatures} Features sequenziell")
 
             ' Pointdata außerhalb der Schleife – erst freigeben wenn alle Features verarbeitet sind
-            pointData = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
+            pointData = New PCDLRN.PointData
 
             ' --- (AlignID) aus dem gefundenen CommandWrapper auflösen ---
             Dim lastAlignmentID As String = String.Empty

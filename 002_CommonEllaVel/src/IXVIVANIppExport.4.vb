@@ -40,7 +40,7 @@ Partial Public Class IXVIVANIppExport
             wMRs = _wMRs
 
             ' ── Mess-PointData-Objekt innerhalb von ExportToIXVIVANIppAsync anlegen ──────
-            Dim PointData As PointData = CType(CreateObject("PCDLRN.PointData"), PointData)
+            Dim PointData As New PointData
             ' This PointData is used by ProcessFeatureList. ReadMeasuredFeaturesAsync creates and
             ' releases its own.
             PCD_Wrapper_PointData = New ClsPCDPointDataWrapper(PointData)

@@ -651,8 +651,8 @@ Public Class ClsFeature
             If awFeature Is Nothing Then
 
                 ' KOMMANDO NICHT GEFUNDEN
-                If ImportCSVFileFromComment.ErrorList.IndexOf(ClsImportIXVIVANIppCSVFileFromComment.ENUM_ERROR.COMMAND_NOT_FOUND) = -1 Then
-                    ImportCSVFileFromComment.ErrorList.Add(ClsImportIXVIVANIppCSVFileFromComment.ENUM_ERROR.COMMAND_NOT_FOUND)
+                If ImportCSVFileFromComment.ErrorList.IndexOf(IXVIVANIppExport.ENUM_ERROR.COMMAND_NOT_FOUND) = -1 Then
+                    ImportCSVFileFromComment.ErrorList.Add(IXVIVANIppExport.ENUM_ERROR.COMMAND_NOT_FOUND)
                 End If
 
                 _IXVIVANIppExport.CommandNotPresentInPPList.Add(ID)
@@ -664,8 +664,8 @@ Public Class ClsFeature
             ' ReadMeasuredFeature would throw for it.
             If awFeature.WFeature Is Nothing Then
                 ' KOMMANDO GEFUNDEN --> FALSCHER COMMANDTYP
-                If ImportCSVFileFromComment.ErrorList.IndexOf(ClsImportIXVIVANIppCSVFileFromComment.ENUM_ERROR.COMMAND_OF_WRONG_COMMANDTYPE) = -1 Then
-                    ImportCSVFileFromComment.ErrorList.Add(ClsImportIXVIVANIppCSVFileFromComment.ENUM_ERROR.COMMAND_OF_WRONG_COMMANDTYPE)
+                If ImportCSVFileFromComment.ErrorList.IndexOf(IXVIVANIppExport.ENUM_ERROR.COMMAND_OF_WRONG_COMMANDTYPE) = -1 Then
+                    ImportCSVFileFromComment.ErrorList.Add(IXVIVANIppExport.ENUM_ERROR.COMMAND_OF_WRONG_COMMANDTYPE)
                 End If
 
                 _IXVIVANIppExport.CommandPresentInPPButOfWrongCommandTypeList.Add(ID)
@@ -975,8 +975,7 @@ Public Class ClsFeature
         Dim myPointData As PCDLRN.PointData = Nothing
 
         Try
-            ' The PointData is released in Finally on success and failure alike, after New
-            ' Point has read from it. On an exception the method returns Nothing.
+            ' On an exception the method returns Nothing.
             myPointData = _Point.ToPCDPointData()
             TransformThroughAlignments(myPointData, _wAlignForComputation, _wInitIDAlign,
                                        PCDLRN.ENUM_TRANSFORMATION_TYPES.POSITIONDATA_TRANSFORMATION)
@@ -984,10 +983,6 @@ Public Class ClsFeature
         Catch ex As Exception
             Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
             TransformPointToAlignment = Nothing
-        Finally
-            If myPointData IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(myPointData)
-            End If
         End Try
 
     End Function
@@ -1007,8 +1002,7 @@ Public Class ClsFeature
         Dim myPointData As PCDLRN.PointData = Nothing
 
         Try
-            ' The PointData is released here in the same way as for points, and Nothing is
-            ' returned on an exception.
+            ' Nothing is returned on an exception.
             myPointData = _Vector.ToPCDPointData()
             TransformThroughAlignments(myPointData, _wAlignForComputation, _wInitIDAlign,
                                        PCDLRN.ENUM_TRANSFORMATION_TYPES.VECTORDATA_TRANSFORMATION)
@@ -1016,10 +1010,6 @@ Public Class ClsFeature
         Catch ex As Exception
             Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
             TransformVectorToAlignment = Nothing
-        Finally
-            If myPointData IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(myPointData)
-            End If
         End Try
 
     End Function
