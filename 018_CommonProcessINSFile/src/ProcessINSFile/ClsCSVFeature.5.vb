@@ -195,7 +195,6 @@ Partial Public Class ClsCSVFeature
     Public Property Cmds As PCDLRN.Commands
 
 
-    Public Property WrappedPOPunkt As ClsCommandWrapper = Nothing
 
 
     ' Die Cross-Referenz auf das Bezugsmerkmal (immer Punkt-Merkmal)
@@ -203,7 +202,6 @@ Partial Public Class ClsCSVFeature
     Public Property Iterat321Alignment As Cls321Alignment
 
 
-    Public Property WrappedCmd As ClsCommandWrapper
 
     ''' <summary>
     ''' Cross-Referenz auf ippDmsFeatureEsf, optic, 3D

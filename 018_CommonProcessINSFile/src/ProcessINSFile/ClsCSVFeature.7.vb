@@ -18,7 +18,7 @@ Namespace ProcessINSFile
 
 Partial Public Class ClsCSVFeature : Implements ICloneable
     Implements INotifyPropertyChanged
-    Implements Common.ProcessINSFile.ICSVFeature
+    Implements ICSVFeature
 
 #Disable Warning BC42302
 

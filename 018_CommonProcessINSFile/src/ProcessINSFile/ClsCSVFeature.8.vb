@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Imports Common.CommonEnumerations
 Imports Common.ProcessThePPCommands
 Imports Common.ProcessIPDFile.Interfaces
-Imports PCDLib = Interop.PCDLRN
+Imports PCDLib = Common.ProcessINSFile.ProcessINSFile
 
 Namespace ProcessINSFile
     Partial Public Class ClsCSVFeature
@@ -294,7 +294,7 @@ Namespace ProcessINSFile
         ''' This is stored per feature. IsMeasuredInDurchzugsRichtung reads it to decide the
         ''' draw-through direction of plunged holes.
         ''' </summary>
-        Public Property IsMarkedForFlipVector As Boolean Implements Common.ProcessIPDFile.Interfaces.ICSVFeature.IsMarkedForFlipVector
+        Public Property IsMarkedForFlipVector As Boolean Implements ICSVFeature.IsMarkedForFlipVector
             Get
                 Return _IsMarkedForFlipVector
             End Get

@@ -88,21 +88,10 @@ Namespace ProcessINSFile
         ''' </summary>
         Public allALGCommands As List(Of CSV_ALG)
         ''' <summary>
-        ''' Eine Liste aller Merkmal und RSY Kommandos
-        ''' </summary>
-        Public allCSVFeatureCommands As ICSVFeatures
-        ''' <summary>
-        ''' Eine Liste aller OPR Kommandos
-        ''' </summary>
-        Public allOPRCommands As List(Of CSV_OPR)
-        ''' <summary>
         ''' Eine Liste aller SET Kommandos
         ''' </summary>
         Public allSETCommands As List(Of CSV_SET)
 
-        ''' <summary> Liste aller nicht unterstützten Merkmale und Operationen </summary>
-        <NonSerialized>
-        Public allNotYetSupportedFeaturesAndOperations As List(Of ICSVFeature)
         ''' <summary> Liste der MST bei denen noch nicht unterstütze Merkmale aufgetreten sind </summary>
         Public allNotYetSupportedMST As List(Of oCSV_MST)
         ''' <summary> Liste der ParameterName, ParameterValue Paare die Nicht unterstützten Merkmalen zugeordnet sind.</summary>
@@ -139,7 +128,6 @@ Namespace ProcessINSFile
         ''' </summary>
         Public SelectedCompany As String
         Public IsUserAskingToAddTipCommands As Boolean
-        Public CSVFileHeader As oCSVFileHeader
         Public i_BenoetigteNormteile As List(Of NormteilBenoetigt)
         Public BenoetigteNormteile As Normteile
         Public VorhandeneNormteile As Normteile
@@ -152,15 +140,7 @@ Namespace ProcessINSFile
         ''' Liste aller gespiegelten OPRs
         ''' </summary>
         Private ReadOnly i_ListOfMirroredOPRs As List(Of CSV_OPR)
-        ''' <summary>
-        ''' Liste aller gespiegelten Merkmalen
-        ''' </summary>
-        Private i_ListOfMirroredCSVFeatures As List(Of ClsCSVFeature)
 
-        ''' <summary>
-        ''' Liste aller gespiegelten Verweisbenen
-        ''' </summary>
-        Private i_ListOfMirroredRefPlanes As List(Of ClsCSVFeature)
 
         Public MissingFeaturesInCSVFilesList As List(Of String)
 

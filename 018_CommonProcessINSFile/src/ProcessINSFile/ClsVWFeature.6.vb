@@ -334,7 +334,7 @@ Namespace ProcessINSFile
                                        Optional T1 As String = "",
                                        Optional T2 As String = "",
                                        Optional T3 As String = ""
-                                       ) As Boolean Implements IVWFeature.ConvertCSVToVWContourPoint
+                                       ) As Boolean
 
             Dim _Erg As Boolean = False
 

@@ -267,7 +267,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Gibt an , ob es sich um ein Feature in PP-In oder um ein abgeleitetes Feature handelt
         ''' </summary>
-        Property VWFeatureFromPPInRMeasList As VWFeatures Implements IVWFeature.VWFeatureFromPPInRMeasList
+        Property VWFeatureFromPPInRMeasList As VWFeatures
             Get
                 Return Me._VWFeatureFromPPInRMeasList
             End Get
@@ -276,7 +276,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property VWFeaturesForCSVExportToMTA As VWFeatures Implements IVWFeature.VWFeaturesForCSVExportToMTA
+        Property VWFeaturesForCSVExportToMTA As VWFeatures
             Get
                 Return Me._VWFeaturesForCSVExportToMTA
             End Get
@@ -300,7 +300,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Die W-Commands des Features
         ''' </summary>
-        Public Property WCommandsFeature As List(Of ClsCommandWrapper) Implements IVWFeature.WCommandsFeature
+        Public Property WCommandsFeature As List(Of ClsCommandWrapper)
             Get
                 Return Me._WCommandsFeature
             End Get
@@ -314,7 +314,7 @@ Namespace ProcessINSFile
         ''' Kommt beim FMEASTYPE_BKFM vor. Enthält auch Referencen, die etwas umständlich
         '''herausgesucht  werden müssen.
         ''' </summary>
-        Public Property WMissingReferencePlaneList As List(Of ClsCommandWrapper) Implements IVWFeature.WMissingReferencePlaneList
+        Public Property WMissingReferencePlaneList As List(Of ClsCommandWrapper)
             Get
                 Return Me._WMissingReferencePlaneList
             End Get
@@ -335,7 +335,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property Parent As Object Implements IVWFeature.Parent
+        Property Parent As Object
             Get
                 Return Me._parent
             End Get
@@ -347,7 +347,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Weitere Eigenschaften aus der csv-Datei,
         ''' </summary>
-        Property CSVFeature As ClsCSVFeature Implements IVWFeature.CSVFeature
+        Property CSVFeature As ClsCSVFeature
             Get
                 Return Me._CSVFeature
             End Get
@@ -355,7 +355,7 @@ Namespace ProcessINSFile
                 Me._CSVFeature = value
             End Set
         End Property
-        Property IsVWMP As Boolean Implements IVWFeature.IsVWMP
+        Property IsVWMP As Boolean
             Get
                 Return Me._IsVWMP
             End Get
@@ -363,7 +363,7 @@ Namespace ProcessINSFile
                 Me._IsVWMP = value
             End Set
         End Property
-        Property IsFidesFeature As Boolean Implements IVWFeature.IsFidesFeature
+        Property IsFidesFeature As Boolean
             Get
                 Return Me._IsFidesFeature
             End Get
@@ -375,7 +375,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Achtung, wird immer über die Property IsFidesFeature berechnet, damit die Property IsFidesFeature gesetzt ist.
         ''' </summary>
-        Property CSVFidesFeature As ClsCSVFeature Implements IVWFeature.CSVFidesFeature
+        Property CSVFidesFeature As ClsCSVFeature
             Get
                 Return Me._CSVFidesFeature
             End Get
@@ -414,7 +414,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Kennzeichnet, ob es sich um ein Feature handelt, welches durch MELLETOR-INSPECT als DCC-Feature angelegt wurde.
         ''' </summary>
-        Property IsCmdIsDCCFeature As Boolean Implements IVWFeature.IsCmdIsDCCFeature
+        Property IsCmdIsDCCFeature As Boolean
             Get
                 Return Me._IsCmdIsDCCFeature
             End Get
@@ -423,7 +423,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDistanceDimension As Boolean Implements IVWFeature.IsDistanceDimension
+        Property IsDistanceDimension As Boolean
             Get
                 Return Me._IsDistanceDimension
             End Get
@@ -432,7 +432,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDMISElement As Boolean Implements IVWFeature.IsDMISElement
+        Property IsDMISElement As Boolean
             Get
                 Return Me._IsDMISElement
             End Get
@@ -472,7 +472,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Ein wenig der Bezug zu den DMIS-Klassen
         ''' </summary>
-        Property DMISFeature As DMISFeature Implements IVWFeature.DMISFeature
+        Property DMISFeature As DMISFeature
             Get
                 Return Me._DMISFeature
             End Get
@@ -484,7 +484,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Bezieht sich auf den Auto-Element
         ''' </summary>
-        Property IsPCDAutoElementByUser As Boolean Implements IVWFeature.IsPCDAutoElementByUser
+        Property IsPCDAutoElementByUser As Boolean
             Get
                 Return Me._IsPCDAutoElementByUser
             End Get
@@ -493,7 +493,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property FeatureListForCSVExport As List(Of String) Implements IVWFeature.FeatureListForCSVExport
+        Property FeatureListForCSVExport As List(Of String)
             Get
                 Return Me._FeatureListForCSVExport
             End Get
@@ -506,7 +506,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Enthält die Bemaßungsbefehle, zu denen das Feature referenziert
         ''' </summary>
-        Property PCDCommandsWithReferences As List(Of oRefID) Implements IVWFeature.PCDCommandsWithReferences
+        Property PCDCommandsWithReferences As List(Of oRefID)
             Get
                 Return Me._PCDCommandsWithReferences
             End Get
@@ -518,7 +518,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Das originäre PCD-Feature-Command
         ''' </summary>
-        Public Property PCDCmd As PCDLRN.Command Implements IVWFeature.PCDCmd
+        Public Property PCDCmd As PCDLRN.Command
             Get
                 ' Falls back to the wrapper when no command was set directly. Setting PCDCmd to
                 ' Nothing therefore still returns the wrapper while WPCDCmd is assigned.
@@ -535,7 +535,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Das W-Command des Features
         ''' </summary>
-        Public Property WPCDCmd As ClsCommandWrapper Implements IVWFeature.WPCDCmd
+        Public Property WPCDCmd As ClsCommandWrapper
             Get
                 Return Me._WPCDCmd
             End Get
@@ -546,7 +546,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Das W-Feature-Command des Features
         ''' </summary>
-        Public Property WPCDFeatCmd As ClsFeatureCommandWrapper Implements IVWFeature.WPCDFeatCmd
+        Public Property WPCDFeatCmd As ClsFeatureCommandWrapper
             Get
                 ' Read lazily from the wrapper and cached. A later change of WPCDCmd does not
                 ' refresh it, so reset this property to Nothing to pick up the new wrapper. If
@@ -561,7 +561,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property PCDConstOffsetPoint As PCDLRN.FeatCmd Implements IVWFeature.PCDConstOffsetPoint
+        Public Property PCDConstOffsetPoint As PCDLRN.FeatCmd
             Get
                 Return Me._PCDConstOffsetPoint
             End Get
@@ -573,7 +573,7 @@ Namespace ProcessINSFile
         ''' Das Feature-Command für den Construction-Pierce-Point, wenn es sich um ein KONTP-Feature handelt.
         ''' Nicht wichtig für die Übertragung zur MTA-Software
         ''' </summary>
-        Public Property PCDConstPiercePoint As PCDLRN.FeatCmd Implements IVWFeature.PCDConstPiercePoint
+        Public Property PCDConstPiercePoint As PCDLRN.FeatCmd
             Get
                 Return Me._PCDConstPiercePoint
             End Get
@@ -582,7 +582,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property PCDFeatCmd As PCDLRN.FeatCmd Implements IVWFeature.PCDFeatCmd
+        Public Property PCDFeatCmd As PCDLRN.FeatCmd
             Get
                 Return Me._PCDFeatCmd
             End Get
@@ -594,7 +594,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' AutoAlign Befehl
         ''' </summary>
-        Public Property PCDAutoFeatCmd As PCDLRN.FeatCmd Implements IVWFeature.PCDAutoFeatCmd
+        Public Property PCDAutoFeatCmd As PCDLRN.FeatCmd
             Get
                 Return Me._PCDAutoFeatCmd
             End Get
@@ -606,7 +606,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Alignbefehle, um eine Konstruktionsebene zu erzeugen. Dierienigen Kommandos ALIGN mit dem Befehl alignfeature mit Parallel vor einem Abstandsbefehl.
         ''' </summary>
-        Public Property PCDConstAlignPlane As PCDLRN.FeatCmd Implements IVWFeature.PCDConstAlignPlane
+        Public Property PCDConstAlignPlane As PCDLRN.FeatCmd
             Get
                 Return Me._PCDConstAlignPlane
             End Get
@@ -615,7 +615,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property ChangeManagerDistanceDimensions As ChangeManager_DistanceDimensions Implements IVWFeature.ChangeManagerDistanceDimensions
+        Property ChangeManagerDistanceDimensions As ChangeManager_DistanceDimensions
             Get
                 Return Me._ChangeManagerDistanceDimensions
             End Get
@@ -624,7 +624,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property ChangeManagerProfileDimensions As ChangeManager_ProfileDimensionCommands Implements IVWFeature.ChangeManagerProfileDimensions
+        Property ChangeManagerProfileDimensions As ChangeManager_ProfileDimensionCommands
             Get
                 Return Me._ChangeManagerProfileDimensions
             End Get
@@ -637,7 +637,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' DiemsionCommand für die DimensionX-, Y- und Z-Kommandos
         ''' </summary>
-        Property ChangeManagerLocationDimensionCommands As ChangeManager_LocationDimensionCommands Implements IVWFeature.ChangeManagerLocationDimensionCommands
+        Property ChangeManagerLocationDimensionCommands As ChangeManager_LocationDimensionCommands
             Get
                 Return Me._ChangeManagerLocationDimensionCommands
             End Get
@@ -646,7 +646,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property ChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand Implements IVWFeature.ChangeManagerLocationDimensionCommand
+        Property ChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand
             Get
                 ' The backing field is _ChangeManagerDimensionCommand, which is separate from the
                 ' plural ChangeManagerLocationDimensionCommands.
@@ -661,7 +661,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Enthält beispielsweise die W-Commands ALIGN und KORND , die das Objekt in die richtige Lage für die max. Materialebene drehen
         ''' </summary>
-        Property ChangeManagerAlignmentCommand As ChangeManager_AlignmentCommand Implements IVWFeature.ChangeManagerAlignmentCommand
+        Property ChangeManagerAlignmentCommand As ChangeManager_AlignmentCommand
             Get
                 Return Me._ChangeManagerAlignmentCommand
             End Get
@@ -675,7 +675,7 @@ Namespace ProcessINSFile
         ''' die Änderungen in der PCD durchzuführen. Beispielsweise dann , wenn wichtige Infos im Sonderparameter S8 stehen
         ''' oder andere wichtige Kommandos , die bei der Umstrukturierung des Features in der Calloutliste wichtig sind.
         ''' </summary>
-        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD Implements IVWFeature.CM_VWFeatureInPCD
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
             Get
                 Return Me._CM_VWFeatureInPCD
             End Get
@@ -688,7 +688,7 @@ Namespace ProcessINSFile
         ''' Das Kommando , welches das Feature so trnasformiert bzw.dreht,dass es zur Extrusionsrichtung passt.
         ''' Tritt nur bei Kantprofilen bzw. Z-Profilen auf.
         ''' </summary>
-        Public Property ChangeManager_AlignmentsCommands_RotateToFeature As ChangeManager_TransOffset_AlignCmds Implements IVWFeature.ChangeManager_AlignmentsCommands_RotateToFeature
+        Public Property ChangeManager_AlignmentsCommands_RotateToFeature As ChangeManager_TransOffset_AlignCmds
             Get
                 Return Me._ChangeManager_AlignmentsCommands_RotateToFeature
             End Get
@@ -704,7 +704,7 @@ Namespace ProcessINSFile
         ''' ACHTUNG: Der Thickness-Liste können auch die Referenzierungskommandos MRBASI als Sonderparameter S3 folgen , da die
         ''' Dickenreferenzen oft explizitauf Oberkanten angegeben werden müssen.
         ''' </summary>
-        Property ChangeManager_ThicknessAlignmentCommand As List(Of ChangeManager_ThicknessAlignmentCommand) Implements IVWFeature.ChangeManager_ThicknessAlignmentCommand
+        Property ChangeManager_ThicknessAlignmentCommand As List(Of ChangeManager_ThicknessAlignmentCommand)
             Get
                 Return Me._ChangeManager_ThicknessAlignmentCommand
             End Get
@@ -716,7 +716,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Enthält die Liste der Konturpunktverschiebungen am Ende der PCD-Datei
         ''' </summary>
-        Property ChangeManager_KonturPunktMoves As List(Of PCDLRN.Command) Implements IVWFeature.ChangeManager_KonturPunktMoves
+        Property ChangeManager_KonturPunktMoves As List(Of PCDLRN.Command)
             Get
                 Return Me._ChangeManager_KonturPunktMoves
             End Get
@@ -730,7 +730,7 @@ Namespace ProcessINSFile
         ''' Wird nur getestet , wenn ein ChangeManager_KonturPunktMove umzuschlüsseln ist.
         ''' Ist noch nicht wie gewünscht realisiert  
         ''' </summary>
-        Public Property ChangeManager_KonturPunktMovesBehindFeatureAndBeforeELabel As List(Of PCDLRN.Command) Implements IVWFeature.ChangeManager_KonturPunktMovesBehindFeatureAndBeforeELabel
+        Public Property ChangeManager_KonturPunktMovesBehindFeatureAndBeforeELabel As List(Of PCDLRN.Command)
             Get
                 Return Me._ChangeManager_KonturPunktMovesBehindFeatureAndBeforeELabel
             End Get
@@ -757,7 +757,7 @@ Namespace ProcessINSFile
         ''' Sheet "CHECKRESULTS" Spalte 1
         ''' Empty
         ''' </summary>
-        Property Skip As Boolean Implements IVWFeature.Skip
+        Property Skip As Boolean
             Get
                 Return Me._Skip
             End Get
@@ -769,7 +769,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Extrahierter Wert
         ''' </summary>
-        Property DistanceFromCorner As Double Implements IVWFeature.DistanceFromCorner
+        Property DistanceFromCorner As Double
             Get
                 Return Me._DistanceFromCorner
             End Get
@@ -781,7 +781,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Distanz in mm
         ''' </summary>
-        Property Distance As Double Implements IVWFeature.Distance
+        Property Distance As Double
             Get
                 Return Me._Distance
             End Get
@@ -794,7 +794,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Parameter aus MELLETOR-Inspect heißt im dmt-CHECKRESULT Sheet-Spalte D VW_MIS_PARAM1
         ''' </summary>
-        Property Var1 As Double Implements IVWFeature.Var1
+        Property Var1 As Double
             Get
                 Return Me._Var1
             End Get
@@ -807,7 +807,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Parameter aus MELLETOR-Inspect Sheet-Spalte E
         ''' </summary>
-        Property Var2 As Double Implements IVWFeature.Var2
+        Property Var2 As Double
             Get
                 Return Me._Var2
             End Get
@@ -825,7 +825,7 @@ Namespace ProcessINSFile
         ''' Level 2: 3 characters
         ''' Level 1: 5 characters
         ''' </summary>
-        Property TELRILIN_STANDARDPART As String Implements IVWFeature.TELRILIN_STANDARDPART
+        Property TELRILIN_STANDARDPART As String
             Get
                 Return Me._TELRILIN_STANDARDPART
             End Get
@@ -838,7 +838,7 @@ Namespace ProcessINSFile
         ''' Sheet "CHECKRESULTS" Spalte 36
         ''' Abstand des Suchpunktes vom Bestimmungspunkt
         ''' </summary>
-        Property TELRILIN_OFFSET_PROBING_PT As Double Implements IVWFeature.TELRILIN_OFFSET_PROBING_PT
+        Property TELRILIN_OFFSET_PROBING_PT As Double
             Get
                 Return Me._TELRILIN_OFFSET_PROBING_PT
             End Get
@@ -851,7 +851,7 @@ Namespace ProcessINSFile
         ''' Sheet "CHECKRESULTS" Spalte 37
         ''' Distanz zur Fläche
         ''' </summary>
-        Property TELRILIN_DIST_PLANE_PT As Double Implements IVWFeature.TELRILIN_DIST_PLANE_PT
+        Property TELRILIN_DIST_PLANE_PT As Double
             Get
                 Return Me._TELRILIN_DIST_PLANE_PT
             End Get
@@ -865,7 +865,7 @@ Namespace ProcessINSFile
         ''' Abstand des Suchtaststiftes von der Hälfte des Suchlochdurchmessers
         ''' Bei Punkt/Loch wird dieser Wert zum Radius des Suchlochs addiert.
         ''' </summary>
-        Property TELRILIN_DIST_PRE_PROBING_PT1 As Double Implements IVWFeature.TELRILIN_DIST_PRE_PROBING_PT1
+        Property TELRILIN_DIST_PRE_PROBING_PT1 As Double
             Get
                 Return Me._TELRILIN_DIST_PRE_PROBING_PT1
             End Get
@@ -879,7 +879,7 @@ Namespace ProcessINSFile
         ''' Tiefe des Sensors + halber Suchlochdurchmesser.
         ''' Falls kein Suchloch vorhanden ist und die Kontur/Breite Funktion generiert wird, wird dieser Wert auf 1.57 gesetzt.
         ''' </summary>
-        Property TELRILIN_DIST_PRE_PROBING_PT2 As Double Implements IVWFeature.TELRILIN_DIST_PRE_PROBING_PT2
+        Property TELRILIN_DIST_PRE_PROBING_PT2 As Double
             Get
                 Return Me._TELRILIN_DIST_PRE_PROBING_PT2
             End Get
@@ -893,7 +893,7 @@ Namespace ProcessINSFile
         ''' Hälfte der Werkzeuggröße bei FORM-Messungen.
         ''' Ansonsten Null.
         ''' </summary>
-        Property TELRILIN_DIST_FORM_PT1 As Double Implements IVWFeature.TELRILIN_DIST_FORM_PT1
+        Property TELRILIN_DIST_FORM_PT1 As Double
             Get
                 Return Me._TELRILIN_DIST_FORM_PT1
             End Get
@@ -907,7 +907,7 @@ Namespace ProcessINSFile
         ''' Ansonsten Null.
         ''' Distanz parallel zur Suchpunktebene.
         ''' </summary>
-        Property TELRILIN_DIST_FORM_PT2 As Double Implements IVWFeature.TELRILIN_DIST_FORM_PT2
+        Property TELRILIN_DIST_FORM_PT2 As Double
             Get
                 Return Me._TELRILIN_DIST_FORM_PT2
             End Get
@@ -920,7 +920,7 @@ Namespace ProcessINSFile
         ''' Sheet "CHECKRESULTS" Spalte 43
         ''' Wird für spätere Verwendung reserviert.
         ''' </summary>
-        Property TELRILIN_DIST_FORM_PT_BK As Double Implements IVWFeature.TELRILIN_DIST_FORM_PT_BK
+        Property TELRILIN_DIST_FORM_PT_BK As Double
             Get
                 Return Me._TELRILIN_DIST_FORM_PT_BK
             End Get
@@ -932,7 +932,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Wird für spätere Verwendung reserviert.
         ''' </summary>
-        Property TELRILIN_DIST_PRE_PROBING_PT_BK As Double Implements IVWFeature.TELRILIN_DIST_PRE_PROBING_PT_BK
+        Property TELRILIN_DIST_PRE_PROBING_PT_BK As Double
             Get
                 Return Me._TELRILIN_DIST_PRE_PROBING_PT_BK
             End Get
@@ -946,7 +946,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Erstelle eine ID aus den Komponenten Ebene,Typ X,Y,Z ,Var1-2  und Sliceplane
         ''' </summary>
-        Public Property ERule As String Implements IVWFeature.ERule
+        Public Property ERule As String
             Get
                 ' Plain storage. The getter does not build the rule string itself; it returns what
                 ' was assigned.
@@ -961,7 +961,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Gesamte Messpunkt-ID , die sich aus &lt;nominal-id&gt;.Slice&lt;schnittID für KantProfile&gt; zusammensetzt
         ''' </summary>
-        Property DimensionID As String Implements IVWFeature.DimensionID
+        Property DimensionID As String
             Get
                 Return Me._DimensionID
             End Get
@@ -970,7 +970,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property ACTL As oPoint Implements IVWFeature.ACTL
+        Property ACTL As oPoint
             Get
                 Return Me._ACTL
             End Get
@@ -979,7 +979,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property THEO As oPoint Implements IVWFeature.THEO
+        Property THEO As oPoint
             Get
                 Return Me._THEO
             End Get
@@ -992,7 +992,7 @@ Namespace ProcessINSFile
         ''' Das ist der Punkt , der gefahren werden soll.
         ''' Kann von der Position von ThEO abweichen, wenn ein Suchprogramm mindestens startpunkt_int zugeordnet ist mit x/y/z to x/y/z Befehl.
         ''' </summary>
-        Public Property TARG As oPoint Implements IVWFeature.TARG
+        Public Property TARG As oPoint
             Get
                 Return Me._TARG
             End Get
@@ -1001,7 +1001,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property ReportVector As oIJK Implements IVWFeature.ReportVector
+        Property ReportVector As oIJK
             Get
                 Return Me._ReportVector
             End Get
@@ -1010,7 +1010,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property SurfaceVector As oIJK Implements IVWFeature.SurfaceVector
+        Property SurfaceVector As oIJK
             Get
                 Return Me._SurfaceVector
             End Get
@@ -1019,7 +1019,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property SurfaceVectorTheo As oIJK Implements IVWFeature.SurfaceVectorTheo
+        Property SurfaceVectorTheo As oIJK
             Get
                 Return Me._SurfaceVectorTheo
             End Get
@@ -1028,7 +1028,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property SurfaceVectorTarg As oIJK Implements IVWFeature.SurfaceVectorTarg
+        Property SurfaceVectorTarg As oIJK
             Get
                 Return Me._SurfaceVectorTarg
             End Get
@@ -1037,7 +1037,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property SurfaceReportVector As oIJK Implements IVWFeature.SurfaceReportVector
+        Property SurfaceReportVector As oIJK
             Get
                 Return Me._SurfaceReportVector
             End Get
@@ -1046,7 +1046,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property SlotVectorTheo As oIJK Implements IVWFeature.SlotVectorTheo
+        Property SlotVectorTheo As oIJK
             Get
                 Return Me._SlotVectorTheo
             End Get
@@ -1055,7 +1055,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property SlotVectorTarg As oIJK Implements IVWFeature.SlotVectorTarg
+        Property SlotVectorTarg As oIJK
             Get
                 Return Me._SlotVectorTarg
             End Get
@@ -1065,7 +1065,7 @@ Namespace ProcessINSFile
         End Property
 
 
-        Property PlaneVector As oIJK Implements IVWFeature.PlaneVector
+        Property PlaneVector As oIJK
             Get
                 Return Me._PlaneVector
             End Get
@@ -1074,7 +1074,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property DimAxis_X As oTol Implements IVWFeature.DimAxis_X
+        Property DimAxis_X As oTol
             Get
                 Return Me._DimAxis_X
             End Get
@@ -1084,7 +1084,7 @@ Namespace ProcessINSFile
         End Property
 
 
-        Property DimAxis_Y As oTol Implements IVWFeature.DimAxis_Y
+        Property DimAxis_Y As oTol
             Get
                 Return Me._DimAxis_Y
             End Get
@@ -1093,7 +1093,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property DimAxis_Z As oTol Implements IVWFeature.DimAxis_Z
+        Property DimAxis_Z As oTol
             Get
                 Return Me._DimAxis_Z
             End Get
@@ -1102,7 +1102,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property DimAxis_RT As oTol Implements IVWFeature.DimAxis_RT
+        Property DimAxis_RT As oTol
             Get
                 Return Me._DimAxis_RT
             End Get
@@ -1111,7 +1111,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property DimAxis_D As oTol Implements IVWFeature.DimAxis_D
+        Property DimAxis_D As oTol
             Get
                 Return Me._DimAxis_D
             End Get
@@ -1120,7 +1120,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property DimAxis_L As oTol Implements IVWFeature.DimAxis_L
+        Property DimAxis_L As oTol
             Get
                 Return Me._DimAxis_L
             End Get
@@ -1129,7 +1129,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsToolkitCommand As Boolean Implements IVWFeature.IsToolkitCommand
+        Property IsToolkitCommand As Boolean
             Get
                 Return Me._IsToolkitCommand
             End Get
@@ -1141,7 +1141,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Wenn der Toolkitkommando eingebettet ist , wird der Index des außenumspannenden Kommandos gespeichert
         ''' </summary>
-        Public Property ToolkitCommandParentFeatureID As String Implements IVWFeature.ToolkitCommandParentFeatureID
+        Public Property ToolkitCommandParentFeatureID As String
             Get
                 ' Backed by _ToolkitCommandOuterID. The value is stored as a string and is not
                 ' converted.
@@ -1152,7 +1152,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDimensionX As Boolean Implements IVWFeature.IsDimensionX
+        Property IsDimensionX As Boolean
             Get
                 Return Me._IsDimensionX
             End Get
@@ -1162,7 +1162,7 @@ Namespace ProcessINSFile
         End Property
 
 
-        Property IsDimensionY As Boolean Implements IVWFeature.IsDimensionY
+        Property IsDimensionY As Boolean
             Get
                 Return Me._IsDimensionY
             End Get
@@ -1172,7 +1172,7 @@ Namespace ProcessINSFile
         End Property
 
 
-        Property IsDimensionZ As Boolean Implements IVWFeature.IsDimensionZ
+        Property IsDimensionZ As Boolean
             Get
                 Return Me._IsDimensionZ
             End Get
@@ -1181,7 +1181,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDimensionRT As Boolean Implements IVWFeature.IsDimensionRT
+        Property IsDimensionRT As Boolean
             Get
                 Return Me._IsDimensionRT
             End Get
@@ -1190,7 +1190,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDimensionD As Boolean Implements IVWFeature.IsDimensionD
+        Property IsDimensionD As Boolean
             Get
                 Return Me._IsDimensionD
             End Get
@@ -1199,7 +1199,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDimensionDA As Boolean Implements IVWFeature.IsDimensionDA
+        Property IsDimensionDA As Boolean
             Get
                 Return Me._IsDimensionDA
             End Get
@@ -1208,7 +1208,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDimensionDB As Boolean Implements IVWFeature.IsDimensionDB
+        Property IsDimensionDB As Boolean
             Get
                 Return Me._IsDimensionDB
             End Get
@@ -1217,7 +1217,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property IsDimensionL As Boolean Implements IVWFeature.IsDimensionL
+        Property IsDimensionL As Boolean
             Get
                 Return Me._IsDimensionL
             End Get
@@ -1227,7 +1227,7 @@ Namespace ProcessINSFile
         End Property
 
 
-        Property T1 As String Implements IVWFeature.T1
+        Property T1 As String
             Get
                 Return Me._T1
             End Get
@@ -1236,7 +1236,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property T2 As String Implements IVWFeature.T2
+        Property T2 As String
             Get
                 Return Me._T2
             End Get
@@ -1245,7 +1245,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Property T3 As String Implements IVWFeature.T3
+        Property T3 As String
             Get
                 Return Me._T3
             End Get
@@ -1255,7 +1255,7 @@ Namespace ProcessINSFile
         End Property
 
 
-        Property UID As ClsUID Implements IVWFeature.UID
+        Property UID As ClsUID
             Get
                 Return Me._UID
             End Get
@@ -1277,7 +1277,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Possible values could be : SURFACE/EDGE/MID/HOLE
         ''' </summary>
-        Public Property DesiredPoint As String Implements IVWFeature.DesiredPoint
+        Public Property DesiredPoint As String
             Get
                 Return Me._DesiredPoint
             End Get
@@ -1289,7 +1289,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Spezifiziert die Rolle des Features
         ''' </summary>
-        Property RoleName As ENUM_ROLE Implements IVWFeature.RoleName
+        Property RoleName As ENUM_ROLE
             Get
                 Return Me._RoleName
             End Get
@@ -1301,7 +1301,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Legt die Updatecategory fest.
         ''' </summary>
-        Property UpdateCase As ENUM_UPDATE_CASE Implements IVWFeature.UpdateCase
+        Property UpdateCase As ENUM_UPDATE_CASE
             Get
                 ' Starts as IsNotSupported, so a feature counts as not updatable until a case is
                 ' assigned.
@@ -1327,7 +1327,7 @@ Namespace ProcessINSFile
         ''' Wenn durch PP-In ein Kontur- oder Breitenfeature erzeugt wird, dann wird mit entsprechender Updateinformation in die Calloutliste
         ''' geschrieben  Der Kontur- bzw. Breitenpunkt wird dann als rot markierter Punkt dargestellt.
         ''' </summary>
-        Property CSVExportCase As ENUM_CSVEXPORTCASE Implements IVWFeature.CSVExportCase
+        Property CSVExportCase As ENUM_CSVEXPORTCASE
             Get
                 ' Starts as UNKNOWN until a case is assigned.
                 Return Me._CSVExportCase
@@ -1340,7 +1340,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Die Meta-Klasse VWContourPoint
         ''' </summary>
-        Property ESFContourPoint As VWContourPoint Implements IVWFeature.ESFContourPoint
+        Property ESFContourPoint As VWContourPoint
             Get
                 Return Me._ESFContourPoint
             End Get

@@ -236,7 +236,7 @@ Namespace ProcessINSFile
             End Set
         End Property
         <Xml.Serialization.XmlAttribute()>
-        Public Property ID As String
+        Public Property ID As String Implements IVWFeature.ID
             Get
                 Return _ID
             End Get
@@ -245,7 +245,7 @@ Namespace ProcessINSFile
                 _PropertiesStringList.Add("ID = " & value)
             End Set
         End Property
-        Public Property IndexInPP As Integer
+        Public Property IndexInPP As Integer Implements IVWFeature.IndexInPP
             Get
                 Return _IndexInPP
             End Get
@@ -289,7 +289,7 @@ Namespace ProcessINSFile
                 _OPR = value
             End Set
         End Property
-        Public Property RMeas As oRMEAS
+        Public Property RMeas As oRMEAS Implements IVWFeature.RMeas
             Get
                 Return _RMeas
             End Get
@@ -308,7 +308,7 @@ Namespace ProcessINSFile
                 _PropertiesStringList.Add("Distance = " & value)
             End Set
         End Property
-        Public Property Layer As String
+        Public Property Layer As String Implements IVWFeature.Layer
             Get
                 Return _Layer
             End Get
@@ -428,7 +428,7 @@ Namespace ProcessINSFile
                 'Can nicht just now be created as the TG-File is still lacking
             End Set
         End Property
-        Public Property SliceCADPlaneID As String
+        Public Property SliceCADPlaneID As String Implements IVWFeature.SliceCADPlaneID
             Get
                 Return _SliceCADPlaneID
             End Get
@@ -445,7 +445,7 @@ Namespace ProcessINSFile
                 If _DP5 IsNot Nothing Then DP5.SliceCADPlaneID = _SliceCADPlaneID
             End Set
         End Property
-        Public Property SliceCADPlaneCSVFeature As ClsCSVFeature
+        Public Property SliceCADPlaneCSVFeature As ClsCSVFeature Implements IVWFeature.SliceCADPlaneCSVFeature
             Get
                 Return _SliceCADPlaneCSVFeature
             End Get
@@ -453,7 +453,7 @@ Namespace ProcessINSFile
                 _SliceCADPlaneCSVFeature = value
             End Set
         End Property
-        Public Property IsSymmetrical As Boolean
+        Public Property IsSymmetrical As Boolean Implements IVWFeature.IsSymmetrical
             Get
                 Return _IsSymmetrical
             End Get
@@ -492,7 +492,7 @@ Namespace ProcessINSFile
                 _PropertiesStringList.Add("RP1SnapEdgeVector = " & CStr(value))
             End Set
         End Property
-        Public Property WriteCase As ClsVWFeature.ENUM_WRITECASE
+        Public Property WriteCase As ClsVWFeature.ENUM_WRITECASE Implements IVWFeature.WriteCase
             Get
                 Return _WriteCase
             End Get
@@ -1289,7 +1289,7 @@ Namespace ProcessINSFile
             ' Returns DP1's CSV feature; _PlaneCnt is not used.
             Return DP1.Convert_ToCSVFeature(Parent, -1)
         End Function
-        Public Function Create_FromCSVFeature(CSVFeature As ClsCSVFeature) As IVWFeature
+        Public Function Create_FromCSVFeature(CSVFeature As ClsCSVFeature) As IVWFeature Implements IVWFeature.Create_FromCSVFeature
             ' Always returns Nothing.
             Dim VWFeature As IVWFeature = Nothing
             Return VWFeature

@@ -63,7 +63,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property IsSymmetrical As Boolean
+        Public Property IsSymmetrical As Boolean Implements IVWFeature.IsSymmetrical
             Get
                 Return _IsSymmetrical
             End Get
@@ -72,7 +72,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property Layer As String
+        Public Property Layer As String Implements IVWFeature.Layer
             Get
                 Return _Layer
             End Get
@@ -91,7 +91,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property WriteCase As ClsVWFeature.ENUM_WRITECASE
+        Public Property WriteCase As ClsVWFeature.ENUM_WRITECASE Implements IVWFeature.WriteCase
             Get
                 Return _Feature.WriteCase
             End Get
@@ -109,7 +109,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property RMeas As oRMEAS
+        Public Property RMeas As oRMEAS Implements IVWFeature.RMeas
             Get
                 Return _RMeas
             End Get
@@ -118,7 +118,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property IndexInPP As Integer
+        Public Property IndexInPP As Integer Implements IVWFeature.IndexInPP
             Get
                 Return _IndexInPP
             End Get
@@ -136,7 +136,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property SliceCADPlaneID As String
+        Public Property SliceCADPlaneID As String Implements IVWFeature.SliceCADPlaneID
             Get
                 Return _SliceCADPlaneID
             End Get
@@ -148,7 +148,7 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        Public Property SliceCADPlaneCSVFeature As ClsCSVFeature
+        Public Property SliceCADPlaneCSVFeature As ClsCSVFeature Implements IVWFeature.SliceCADPlaneCSVFeature
             Get
                 Return _SliceCADPlaneCSVFeature
             End Get
