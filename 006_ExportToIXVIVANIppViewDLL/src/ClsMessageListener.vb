@@ -156,7 +156,7 @@ Public Class ClsMessageListener
                 CultureInfo.DefaultThreadCurrentCulture = msg.CultureInfo
                 CultureInfo.DefaultThreadCurrentUICulture = msg.CultureInfo
                 ' Application restarten
-                Dim exepath As String = Reflection.Assembly.GetEntryAssembly.Location
+                Dim exepath As String = Environment.ProcessPath
                 Dim info As New ProcessStartInfo
                 ' choice waits one second and then picks Y, giving this process time to exit
                 ' first. START needs the empty quoted title, or it would take the path as the

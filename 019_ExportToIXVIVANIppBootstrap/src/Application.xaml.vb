@@ -44,7 +44,7 @@ Public Class Application
 
       'Anzeigen MainWindow
       Dim sCaption As String = IXVIVANIppExportViewModel.VM_MainWindow.Title
-      Dim msgBoxImage As Windows.MessageBoxImage
+      Dim msgBoxImage As System.Windows.MessageBoxImage
       Dim messageToShow As String = String.Empty
       With IXVIVANIppExportViewModel.Localize
         ' messageToShow and msgBoxImage are set only in this case, and both are used only when
@@ -52,7 +52,7 @@ Public Class Application
         If IXVIVANIppExportViewModel.ExportToIXVIVANIpp.StatusInspectionFileComment = IXVIVANIppExport.ENUM_ERROR.NoImbeddedInspectionFileInOutputfile _
         Then
           messageToShow = $"{IXVIVANIppExportViewModel.Title}{Environment.NewLine}{Environment.NewLine}{IXVIVANIppExport.ENUM_ERROR.NoImbeddedInspectionFileInOutputfile.ToString}{Environment.NewLine}{Environment.NewLine}{.Message.ExportToIXVIVANIppNotPossible}."
-          msgBoxImage = Windows.MessageBoxImage.Error
+          msgBoxImage = System.Windows.MessageBoxImage.Error
           IXVIVANIppExportViewModel.ImbeddedInspectionFileNotPresent = True
         End If
       End With
@@ -75,7 +75,7 @@ Public Class Application
       Else
         ' In interactive mode the window stays open even when the file is missing; the flag on the
         ' view model records that state.
-        Windows.Application.Current.MainWindow.Show()
+        System.Windows.Application.Current.MainWindow.Show()
         If IXVIVANIppExportViewModel.ImbeddedInspectionFileNotPresent Then
           Call CustomMessageBox.Show(messageToShow,
                                      sCaption,
@@ -98,7 +98,7 @@ Public Class Application
 
     ' Matches are collected first, because removing from MergedDictionaries while enumerating it
     ' would break the loop. Dictionaries without a Source are kept.
-    For Each rd As ResourceDictionary In Windows.Application.Current.Resources.MergedDictionaries
+    For Each rd As ResourceDictionary In System.Windows.Application.Current.Resources.MergedDictionaries
       Dim src As String = If(rd.Source?.ToString(), String.Empty)
 
       If src.Contains(StringResourceDictLanguageToRemove_WindowsApp, StringComparison.OrdinalIgnoreCase) Then
@@ -107,7 +107,7 @@ Public Class Application
     Next
 
     For Each rd In toRemove
-      Windows.Application.Current.Resources.MergedDictionaries.Remove(rd)
+      System.Windows.Application.Current.Resources.MergedDictionaries.Remove(rd)
     Next
 
     ' --- 2) Neuen Language-Dictionary laden ---
@@ -133,7 +133,7 @@ Public Class Application
     Next
 
     If newDict IsNot Nothing Then
-      Windows.Application.Current.Resources.MergedDictionaries.Add(newDict)
+      System.Windows.Application.Current.Resources.MergedDictionaries.Add(newDict)
     End If
 
   End Sub
@@ -179,7 +179,7 @@ Public Class Application
       ExportToIXVIVANIppMainWindow = New MainWindow(IXVIVANIppExportViewModel)
       ' Must be set here, because the interactive branch of OnStartup shows the window through
       ' Application.Current.MainWindow.
-      Windows.Application.Current.MainWindow = ExportToIXVIVANIppMainWindow
+      System.Windows.Application.Current.MainWindow = ExportToIXVIVANIppMainWindow
 
       Dim LocalizeCSVConverter As New Common.Localization.CSVConverterView.ViewModel.LocalizeCSV()
 
