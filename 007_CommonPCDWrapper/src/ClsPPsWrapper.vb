@@ -160,7 +160,7 @@ Public Class ClsPPsWrapper
                     ActiveWrappedPP.WrappedCommands.AttachCommandsList = directives
 
                     ' Verbesserte foreach-Schleife
-                    For Each item In ActiveWrappedPP.WrappedCommands.AttachCommandsList
+                    For Each item As ClsCommandWrapper In ActiveWrappedPP.WrappedCommands.AttachCommandsList
                         Dim item1 = item.GetText(CType(152, ENUM_FIELD_TYPES), 0)
                         Dim Desc As String = item.GetText(CType(2, ENUM_FIELD_TYPES), 0)
                         Dim Ident As String = item.GetText(CType(152, ENUM_FIELD_TYPES), 0)

@@ -63,7 +63,7 @@ Public Class ClsWrapperCadPointsOnSurface
 
             ' Each stopwatch accumulates over all iterations, so the figures are totals for
             ' the whole loop rather than per point.
-            Diagnostics.Trace.WriteLine($"{Mess} - Count={End1}, Item(COM)={swComItem.ElapsedMilliseconds} ms, Wrap(6xCOM/Point)={swWrap.ElapsedMilliseconds} ms, LocalAdd={swLocalAdd.ElapsedMilliseconds} ms, Total={swTotal.ElapsedMilliseconds} ms")
+            Trace.WriteLine($"{Mess} - Count={End1}, Item(COM)={swComItem.ElapsedMilliseconds} ms, Wrap(6xCOM/Point)={swWrap.ElapsedMilliseconds} ms, LocalAdd={swLocalAdd.ElapsedMilliseconds} ms, Total={swTotal.ElapsedMilliseconds} ms")
         Catch ex As Exception
             ' Not rethrown: the collection keeps the points added before the failure. The
             ' message box opens on the thread that ran the constructor.

@@ -137,6 +137,12 @@ Partial Public Class AlignCmnd
     Public Property CadToPartMatrix As New DmisMatrix
     Public Property MachineToPartMatrix As New DmisMatrix
 
+    ''' <summary>The ID of the alignment this one starts from.</summary>
+    Public Property InitID As String = ""
+
+    ''' <summary>For an iterative alignment: the label its loop starts at.</summary>
+    Public Property StartLabel As String = ""
+
 End Class
 
 ''' <summary>A dimension: nominal, tolerances, measured value and the features it refers to.</summary>
