@@ -1,0 +1,80 @@
+Imports System.ComponentModel.DataAnnotations
+Imports System.IO
+Imports Common.PCDConnect
+Imports Common.PCDConnect.ViewModel
+Imports Common.Presentation.ViewModel
+
+Public Class Part015Tests
+
+    Private Class ValidatedModel
+        Inherits ValidatableViewModelBase
+
+        Private _Name As String
+        <Required(ErrorMessage:="Name required")>
+        Public Property Name As String
+            Get
+                Return _Name
+            End Get
+            Set(value As String)
+                SetProperty(_Name, value)
+            End Set
+        End Property
+
+        Private _FileName As String
+        Public Property FileName As String
+            Get
+                Return _FileName
+            End Get
+            Set(value As String)
+                SetFilenameProperty(_FileName, value)
+            End Set
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub PropertyErrorsFollowTheAnnotations()
+        Dim m As New ValidatedModel
+        m.Name = ""
+        Assert.True(m.HasErrors)
+        Assert.Equal({"Name required"}, m.GetErrors(NameOf(ValidatedModel.Name)).Cast(Of String)())
+        m.Name = "x"
+        Assert.False(m.HasErrors)
+        Assert.Null(m.GetErrors(NameOf(ValidatedModel.Name)))
+    End Sub
+
+    <Fact>
+    Public Sub FilenameMustExist()
+        Dim m As New ValidatedModel
+        m.FileName = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".txt")
+        Assert.Equal({"File does not exist"}, m.GetErrors(NameOf(ValidatedModel.FileName)).Cast(Of String)())
+        Dim existing = Path.GetTempFileName()
+        Try
+            m.FileName = existing
+            Assert.False(m.HasErrors)
+        Finally
+            File.Delete(existing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConnectTakesOverTheActiveRoutineAndLedsGoOff()
+        Dim vm As New ViewModel_PCDConnect
+        Dim pcd = PCDConnect.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(Nothing, Nothing, vm, "")
+        Assert.NotNull(pcd)
+        Assert.Equal(STATUS.CONNECTED, PCDConnect.CONNECT_STATUS)
+        Assert.Equal(ENUM_LED.GREEN, vm.LED_PCD)
+        Assert.Equal(ENUM_LED.RED, vm.LED_PP)
+        Assert.Null(vm.PP)
+
+        vm.PCD = pcd
+        Dim pp = pcd.PartPrograms.Add("C:\Routines\Part.prg", PCDLRN.UNITTYPE.MM, "", "")
+        Assert.Same(pcd, PCDConnect.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(Nothing, Nothing, vm, ""))
+        Assert.Same(pp, vm.PP)
+        Assert.Equal(ENUM_LED.GREEN, vm.LED_PP)
+
+        PCDConnect.TurnLedsOff(Nothing, Nothing, vm, "")
+        Assert.Equal(ENUM_LED.OFF, vm.LED_PCD)
+        Assert.Equal(ENUM_LED.OFF, vm.LED_PP)
+    End Sub
+
+End Class
