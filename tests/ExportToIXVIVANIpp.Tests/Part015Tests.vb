@@ -61,7 +61,7 @@ Public Class Part015Tests
         Dim vm As New ViewModel_PCDConnect
         Dim pcd = PCDConnect.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(Nothing, Nothing, vm, "")
         Assert.NotNull(pcd)
-        Assert.Equal(STATUS.CONNECTED, PCDConnect.CONNECT_STATUS)
+        Assert.Equal(STATUS.SOFTWARE_KEY_NOT_VALID, PCDConnect.CONNECT_STATUS)
         Assert.Equal(ENUM_LED.GREEN, vm.LED_PCD)
         Assert.Equal(ENUM_LED.RED, vm.LED_PP)
         Assert.Null(vm.PP)

@@ -29,7 +29,7 @@ Namespace Global.Common.PCDConnect
             Try
                 If VM IsNot Nothing Then PCD = VM.PCD
                 If PCD Is Nothing Then PCD = New PCDLRN.Application
-                CONNECT_STATUS = STATUS.CONNECTED
+                CONNECT_STATUS = If(IsSoftwareKeyValid(), STATUS.CONNECTED, STATUS.SOFTWARE_KEY_NOT_VALID)
                 If VM IsNot Nothing Then
                     VM.IsPCDAccessible = True
                     VM.LED_PCD = ENUM_LED.GREEN
@@ -66,6 +66,14 @@ Namespace Global.Common.PCDConnect
                 VM.TooltipPPConnect = VM.PP.FullName
             End If
         End Sub
+
+        ''' <summary>
+        ''' The software key cannot be verified here (there is no key and no key service), so it
+        ''' is never valid.
+        ''' </summary>
+        Private Shared Function IsSoftwareKeyValid() As Boolean
+            Return False
+        End Function
 
         Public Shared Sub TurnLedsOff(sender As Object, e As EventArgs, VM As ViewModel_PCDConnect, Caller As String)
             If VM Is Nothing Then Return
