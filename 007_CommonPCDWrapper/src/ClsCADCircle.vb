@@ -97,8 +97,8 @@ Public Class ClsCADCircle
 
 
             ' Um welche Kreis Grenzpunkte handelt es sich?
-            Dim vecInnerBuenany As SOLLETIX.Structures.Vektor3 = (Me.Circle.CenterPoint - Me.CadPoints.Last.Point).ToNormalizedVector
-            Dim vecOuterBuenany As SOLLETIX.Structures.Vektor3 = (Me.Circle.CenterPoint - Me.CadPoints.First.Point).ToNormalizedVector
+            Dim vecInnerBuenany As SOLLETIX.Vektor3 = (Me.Circle.CenterPoint - Me.CadPoints.Last.Point).ToNormalizedVector
+            Dim vecOuterBuenany As SOLLETIX.Vektor3 = (Me.Circle.CenterPoint - Me.CadPoints.First.Point).ToNormalizedVector
 
             ' Bei einem Kreis ist jeder Punkt, der nicht am Kreis liegt ein BoundPoint
             _InnerBoundPoint = GetCircleBoundaryPoint(Me.CadPoints.First, vecInnerBuenany, "InnerBoundPoint")
@@ -154,7 +154,7 @@ Public Class ClsCADCircle
             ' The root of the vector's dot product with itself is the distance from the
             ' center.
             If System.Math.Abs(System.Math.Sqrt(VecPointToCircleCenter.DotProduct(VecPointToCircleCenter)) - Circle.R) > constDistanceVallicePoint Then Return False
-            Dim VecCircleCenterToPoint = New Math.SOLLETIX.Structures.Vektor3(Circle.Normal.X, Circle.Normal.Y, Circle.Normal.Z)
+            Dim VecCircleCenterToPoint = New Math.SOLLETIX.Vektor3(Circle.Normal.X, Circle.Normal.Y, Circle.Normal.Z)
             ' The normal is normalized so the next dot product equals the point's distance
             ' from the plane.
             VecCircleCenterToPoint = VecCircleCenterToPoint.Normalize
@@ -174,14 +174,14 @@ Public Class ClsCADCircle
     ''' <param name="_CadPoint"></param>
     ''' <param name="_Richtung">Erwartete Richtung</param>
     ''' <returns>VectorPoint Pont with Vector from _Richtung</returns>
-    Private Function GetBoundaryPoint(_CadPoint As ClsWrapperCadPointOnSurface, _Richtung As SOLLETIX.Structures.Vektor3) As SOLLETIX.VectorPoint
+    Private Function GetBoundaryPoint(_CadPoint As ClsWrapperCadPointOnSurface, _Richtung As SOLLETIX.Vektor3) As SOLLETIX.VectorPoint
         Dim result As New SOLLETIX.VectorPoint
         Dim strFileName As String = $"{ConstClassName} - {NameOf(GetBoundaryPoint)}"
         Try
-            Dim _KreisVector, _VectorPointFirstPoint As SOLLETIX.Structures.Vektor3
+            Dim _KreisVector, _VectorPointFirstPoint As SOLLETIX.Vektor3
             Dim result_VectorPoint As New SOLLETIX.VectorPoint
             Dim _Point As New SOLLETIX.Point
-            Dim _Vector As New SOLLETIX.Structures.Vektor3
+            Dim _Vector As New SOLLETIX.Vektor3
             Dim VectorPointFirstPoint As SOLLETIX.VectorPoint = Nothing
             Dim VectorPointLastPoint As SOLLETIX.VectorPoint = Nothing
             Dim crFirst As PCDLRN.ENUM_CAD_RESULT = CAD.CADProjectPoint(_CadPoint.X,
@@ -230,18 +230,18 @@ Public Class ClsCADCircle
     ''' point's surface vector and the circle vector. That product is perpendicular to both. Any
     ''' exception gives Nothing.
     ''' </summary>
-    Private Function GetCircleBoundaryPoint(_CadPoint As ClsWrapperCadPointOnSurface, _ErwarteteRichtung As SOLLETIX.Structures.Vektor3, _ID As String) As ClsEdgePoint
+    Private Function GetCircleBoundaryPoint(_CadPoint As ClsWrapperCadPointOnSurface, _ErwarteteRichtung As SOLLETIX.Vektor3, _ID As String) As ClsEdgePoint
         Dim result As ClsEdgePoint = New ClsEdgePoint
         Dim strFileName As String = $"{ConstClassName} - {NameOf(GetBoundaryPoint)}"
 
         Try
             Dim result_VectorPoint As New SOLLETIX.VectorPoint
             Dim _Point As New SOLLETIX.Point
-            Dim _Vector As New SOLLETIX.Structures.Vektor3
-            Dim VecToCircleCenter As SOLLETIX.Structures.Vektor3 = (Me.Circle.CenterPoint - _CadPoint.Point).ToNormalizedVector
-            Dim vecTorsionCAD As SOLLETIX.Structures.Vektor3 = SOLLETIX.Structures.Vektor3.Cross(_CadPoint.Vector, Me.Circle.Vector)
+            Dim _Vector As New SOLLETIX.Vektor3
+            Dim VecToCircleCenter As SOLLETIX.Vektor3 = (Me.Circle.CenterPoint - _CadPoint.Point).ToNormalizedVector
+            Dim vecTorsionCAD As SOLLETIX.Vektor3 = SOLLETIX.Structures.Vektor3.Cross(_CadPoint.Vector, Me.Circle.Vector)
             vecTorsionCAD = vecTorsionCAD.Normalize
-            Dim _EndVector As SOLLETIX.Structures.Vektor3 = _ErwarteteRichtung.ProjectedToVector(vecTorsionCAD)
+            Dim _EndVector As SOLLETIX.Vektor3 = _ErwarteteRichtung.ProjectedToVector(vecTorsionCAD)
             result = New ClsEdgePoint(_CadPoint.Point, _EndVector, _CadPoint.Vector, _ID)
         Catch ex As Exception
             Trace.WriteLine($"{strFileName} - {ex.Message}")

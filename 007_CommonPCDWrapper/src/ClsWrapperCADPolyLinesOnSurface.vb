@@ -324,7 +324,7 @@ Public Class ClsWrapperCADPolyLinesOnSurface
     End Function
 
     ' Neu in ClsWrapperCADPolyLinesOnSurface
-    Public Function ExamineSectionForPlungedHoles(ByVal _Point As SOLLETIX.Point, ByVal _Direction As SOLLETIX.Structures.Vektor3, _FeatureNominal As SOLLETIX.Structures.Vektor3, ByVal _Lenght As Double, _FeatureID As String, ByRef _IsFeatureDefinedInDurchzugsrichtung As Boolean?) As Boolean
+    Public Function ExamineSectionForPlungedHoles(ByVal _Point As SOLLETIX.Point, ByVal _Direction As SOLLETIX.Vektor3, _FeatureNominal As SOLLETIX.Vektor3, ByVal _Lenght As Double, _FeatureID As String, ByRef _IsFeatureDefinedInDurchzugsrichtung As Boolean?) As Boolean
         Dim Method As String = $"{ConstClassName} - {"ExamineSectionForPlungedHoles"}"
 
         ' Ergebnis der Funktions-Operation
@@ -412,7 +412,7 @@ Public Class ClsWrapperCADPolyLinesOnSurface
                     ' Points from the outer circle's bound point toward the inner one. If this
                     ' runs against the feature nominal, the feature is marked as not defined
                     ' in the plunge direction.
-                    Dim ss As SOLLETIX.Structures.Vektor3 = (InnerCircle.OuterBoundPoint.Point - OuterCircle.OuterBoundPoint.Point).ToNormalizedVector
+                    Dim ss As SOLLETIX.Vektor3 = (InnerCircle.OuterBoundPoint.Point - OuterCircle.OuterBoundPoint.Point).ToNormalizedVector
 
                     If ss.IstGegenläufig(_FeatureNominal) Then
                         _IsFeatureDefinedInDurchzugsrichtung = False
@@ -521,7 +521,7 @@ Public Class ClsWrapperCADPolyLinesOnSurface
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function ComputeD1DistanceAlongLine(ByVal Point As SOLLETIX.Point, vector As SOLLETIX.Structures.Vektor3) As Boolean
+    Public Function ComputeD1DistanceAlongLine(ByVal Point As SOLLETIX.Point, vector As SOLLETIX.Vektor3) As Boolean
         Dim Method As String = $"{ConstClassName} - {"ComputeD1DistanceAlongLine"}"
 
         ' Ergebnis der Funktions-Operation
@@ -620,7 +620,7 @@ Public Class ClsWrapperCADPolyLinesOnSurface
         Return ReturnValue
     End Function
 
-    Public Function ExamineIfGroupedPointsFormCircle(_FeatureNominal As SOLLETIX.Structures.Vektor3) As Boolean
+    Public Function ExamineIfGroupedPointsFormCircle(_FeatureNominal As SOLLETIX.Vektor3) As Boolean
         Dim Method As String = $"{ConstClassName} - {"ExamineIfGroupedPointsFormCircle"}"
 
         Dim ReturnValue As Boolean = False
@@ -668,7 +668,7 @@ Public Class ClsWrapperCADPolyLinesOnSurface
         Return ReturnValue
     End Function
 
-    Private Function CheckIfPointsFormCircle(group As IGrouping(Of Integer, ClsWrapperCadPointOnSurface), _FeatureNominal As SOLLETIX.Structures.Vektor3) As ClsCADCircle
+    Private Function CheckIfPointsFormCircle(group As IGrouping(Of Integer, ClsWrapperCadPointOnSurface), _FeatureNominal As SOLLETIX.Vektor3) As ClsCADCircle
 
         Dim ReturnValue As ClsCADCircle = Nothing
 

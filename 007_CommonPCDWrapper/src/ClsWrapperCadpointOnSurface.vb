@@ -40,7 +40,7 @@ Public Class ClsWrapperCadPointOnSurface
             ' Reads X, Y and Z through the properties, which return the fields just set above.
             ' The fields must therefore be filled before this line.
             _Point = New SOLLETIX.Point(X, Y, Z)
-            _Vector = New SOLLETIX.Structures.Vektor3(I, J, K)
+            _Vector = New SOLLETIX.Vektor3(I, J, K)
             _VP = New SOLLETIX.VectorPoint(_Point, _Vector)
 
         Catch ex As Exception
@@ -73,7 +73,7 @@ Public Class ClsWrapperCadPointOnSurface
             ' This constructor never sets the COM reference, so Application and Parent cannot
             ' be used on edge-point instances.
             _Point = New SOLLETIX.Point(X, Y, Z)
-            _Vector = New SOLLETIX.Structures.Vektor3(I, J, K)
+            _Vector = New SOLLETIX.Vektor3(I, J, K)
             _VP = New SOLLETIX.VectorPoint(_Point, _Vector)
 
         Catch ex As Exception
@@ -279,16 +279,16 @@ Public Class ClsWrapperCadPointOnSurface
             Return _Point
         End Get
     End Property
-    Private _Vector As SOLLETIX.Structures.Vektor3
+    Private _Vector As SOLLETIX.Vektor3
 
     ''' <summary>
     ''' The setter replaces only _Vector. VP, I, J and K keep the values from construction.
     ''' </summary>
-    Public Property Vector As SOLLETIX.Structures.Vektor3
+    Public Property Vector As SOLLETIX.Vektor3
         Get
             Return _Vector
         End Get
-        Set(value As SOLLETIX.Structures.Vektor3)
+        Set(value As SOLLETIX.Vektor3)
             _Vector = value
         End Set
     End Property

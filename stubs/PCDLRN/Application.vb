@@ -31,6 +31,15 @@ Partial Public Class Application
 
     Public Property Visible As Boolean
 
+    Friend m_LockObjectCount As Integer
+
+    ''' <summary>How many command objects this application has handed out.</summary>
+    Public ReadOnly Property LockObjectCount As Integer
+        Get
+            Return m_LockObjectCount
+        End Get
+    End Property
+
 End Class
 
 Public Interface IPartPrograms

@@ -48,7 +48,9 @@ Partial Public Class Commands
     End Property
 
     Private Function Cursor(d As CommandData) As Command
-        Return If(d Is Nothing, Nothing, New Command(Me, d))
+        If d Is Nothing Then Return Nothing
+        Threading.Interlocked.Increment(m_Parent.Application.m_LockObjectCount)
+        Return New Command(Me, d)
     End Function
 
     ''' <summary>Adds a command of Type at the insertion point; AutoPosition moves the point behind it.</summary>
