@@ -243,9 +243,9 @@ Public Class ClsMoveCommandWrapper
 
     Public ReadOnly Property MoveCmd As PCDLRN.MoveCmd
 
-    Public ReadOnly Property WXYZ As Point
+    Public ReadOnly Property WXYZ As Ppmodel.Point
         Get
-            Return New Point(MoveCmd.XYZ)
+            Return New Ppmodel.Point(MoveCmd.XYZ)
         End Get
     End Property
 

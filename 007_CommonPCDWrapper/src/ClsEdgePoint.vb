@@ -1,6 +1,7 @@
 Imports System.Globalization
 Imports System.Windows
 Imports Common.Math.SOLLETIX
+Imports Point = Common.Math.SOLLETIX.Point
 
 ''' <summary>
 ''' An edge point keeps its surface vector in the inherited Vector and the edge direction
@@ -25,7 +26,7 @@ Public Class ClsEdgePoint
     ''' The surface vector goes to the base class. The edge vector is stored as given, with no
     ''' normalizing or check.
     ''' </summary>
-    Public Sub New(_point As Math.SOLLETIX.Point, _edgevector As Vektor3, _surfacevector As Vektor3, _id As String)
+    Public Sub New(_point As Point, _edgevector As Vektor3, _surfacevector As Vektor3, _id As String)
         MyBase.New(_point, _surfacevector, _id)
 
         ' Initalisierung
@@ -87,10 +88,10 @@ Public Class ClsEdgePoint
             ' The angle vector always points along +X, whatever the edge orientation. AP lies
             ' 10 units along the surface vector: Point (5,0,0) with vector (0,0,1) gives
             ' (5,0,10). That is 10 mm only for a unit-length vector.
-            Dim XVektor As New Math.SOLLETIX.Point(10.0, 0.0, 0.0)
+            Dim XVektor As New Point(10.0, 0.0, 0.0)
 
             ' Creating an auxiliary point 10mm away from the Point parallel to the surface vector of the cloudpoint. 
-            Dim AP As Math.SOLLETIX.Point = Point + 10 * Me.SurfaceVektor
+            Dim AP As Point = Point + 10 * Me.SurfaceVektor
 
             ' new command ID
             Dim cmds As PCDLRN.Commands

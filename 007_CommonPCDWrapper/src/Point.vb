@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 
+Namespace Ppmodel
 ''' <summary>
 ''' Holds XYZ coordinates and raises PropertyChanged on every set, even when the value is
 ''' unchanged.
@@ -104,3 +105,4 @@ Public Class Point
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 End Class
+End Namespace

@@ -1,3 +1,4 @@
+Namespace Ppmodel
 Public Class Vector
 
     ''' <summary>
@@ -13,3 +14,4 @@ Public Class Vector
         Return String.Format("IJK ({0,10:0.0000000},{1,10:0.0000000},{2,10:0.0000000}))", IJK.I, IJK.J, IJK.K)
     End Function
 End Class
+End Namespace
