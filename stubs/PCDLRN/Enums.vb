@@ -6,7 +6,7 @@ Public Enum OBTYPE
     DIMENSION_END_LOCATION = 2000
     DIMENSION_START_LOCATION = 2001
     END_ALIGN = 2002
-    MOVE_POINT = 2003
+    MOVE_POINT = 150
     OBTYPE_AUTO_PLANE = 2004
     OBTYPE_CIR = 2005
     OBTYPE_CON = 2006
@@ -67,7 +67,7 @@ Public Enum OBTYPE
     OB_TYPE_RLO_6L = 2058
     OB_TYPE_SYP = 2059
     OB_TYPE_USERDEF = 2060
-    OB_TYPE_VECTOR = 2061
+    OB_TYPE_VECTOR = 602
     PCD_CM_CSV_COP = 2062
     PCD_CM_ESFEATURE = 2063
     PCD_CM_HUTMUTTERENDE = 2064
@@ -230,7 +230,7 @@ Public Enum EVALUATION_TYPES
 End Enum
 
 Public Enum ENUM_CMD_TYPE
-    ctMove = 0
+    ctMove = 150
 End Enum
 
 Public Enum VARIABLE_TYPE_TYPES
@@ -334,5 +334,11 @@ End Enum
 Public Enum OpenRoutineStatus
     OPEN_FAILED = 0
     OPEN_SUCCESS = 1
+End Enum
+
+Public Enum PAXISTYPE
+    X_AXIS_TYPE = 0
+    Y_AXIS_TYPE = 1
+    Z_AXIS_TYPE = 2
 End Enum
 
