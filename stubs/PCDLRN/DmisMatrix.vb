@@ -122,4 +122,68 @@ Partial Public Class DmisMatrix
         Return m
     End Function
 
+    Private Shared Function Unit(x As Double, y As Double, z As Double) As Double()
+        Dim l As Double = System.Math.Sqrt(x * x + y * y + z * z)
+        Return {x / l, y / l, z / l}
+    End Function
+
+    Private Shared Function CrossOf(a() As Double, b() As Double) As Double()
+        Return {a(1) * b(2) - a(2) * b(1), a(2) * b(0) - a(0) * b(2), a(0) * b(1) - a(1) * b(0)}
+    End Function
+
+    Private Sub SetAxes(p() As Double, s() As Double, t() As Double)
+        For n = 0 To 2
+            m_Axes(0, n) = p(n)
+            m_Axes(1, n) = s(n)
+            m_Axes(2, n) = t(n)
+        Next
+    End Sub
+
+    Private Function Row(r As Integer) As Double()
+        Return {m_Axes(r, 0), m_Axes(r, 1), m_Axes(r, 2)}
+    End Function
+
+    ''' <summary>A system whose third axis is Vector and whose origin is Origin.</summary>
+    Public Function SetMatrix(Vector As PointData, Origin As PointData, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
+        Dim t() As Double = Unit(Vector.I, Vector.J, Vector.K)
+        ' The first axis starts from the world axis least along the third one.
+        Dim w() As Double = If(System.Math.Abs(t(0)) <= System.Math.Abs(t(1)) AndAlso System.Math.Abs(t(0)) <= System.Math.Abs(t(2)), {1.0, 0, 0},
+                               If(System.Math.Abs(t(1)) <= System.Math.Abs(t(2)), {0, 1.0, 0}, {0, 0, 1.0}))
+        Dim s() As Double = CrossOf(t, w)
+        s = Unit(s(0), s(1), s(2))
+        SetAxes(CrossOf(s, t), s, t)
+        Offset = Origin
+        Return True
+    End Function
+
+    ''' <summary>Turns the first axis about the third so that it points along Vector.</summary>
+    Public Function RotateToVector(Vector As PointData, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
+        Dim t() As Double = Row(2)
+        Dim d As Double = Vector.I * t(0) + Vector.J * t(1) + Vector.K * t(2)
+        Dim p() As Double = Unit(Vector.I - d * t(0), Vector.J - d * t(1), Vector.K - d * t(2))
+        SetAxes(p, CrossOf(t, p), t)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Turns the system by Angle degrees about its own axis that PlaneType names (X, Y or Z; a
+    ''' minus direction turns the other way); about the third axis when none is named.
+    ''' </summary>
+    Public Function RotateByAngle(Angle As Double, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As Boolean
+        Dim about As Integer = 2
+        Select Case PlaneType
+            Case ENUM_PLANE_TYPE.XPLUS, ENUM_PLANE_TYPE.XMINUS : about = 0
+            Case ENUM_PLANE_TYPE.YPLUS, ENUM_PLANE_TYPE.YMINUS : about = 1
+        End Select
+        If PlaneType = ENUM_PLANE_TYPE.XMINUS OrElse PlaneType = ENUM_PLANE_TYPE.YMINUS OrElse PlaneType = ENUM_PLANE_TYPE.ZMINUS Then Angle = -Angle
+        Dim a As Double = Angle * System.Math.PI / 180
+        Dim u As Integer = (about + 1) Mod 3, v As Integer = (about + 2) Mod 3
+        Dim ru() As Double = Row(u), rv() As Double = Row(v)
+        For n = 0 To 2
+            m_Axes(u, n) = System.Math.Cos(a) * ru(n) + System.Math.Sin(a) * rv(n)
+            m_Axes(v, n) = -System.Math.Sin(a) * ru(n) + System.Math.Cos(a) * rv(n)
+        Next
+        Return True
+    End Function
+
 End Class

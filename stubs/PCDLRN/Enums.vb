@@ -143,22 +143,23 @@ Public Enum ENUM_PLANE_TYPE
     ZPLUS = 9
 End Enum
 
+' The parts name the same six directions in three ways; the names of one direction share its value.
 Public Enum ENUM_AXIS_TYPE
-    ENUM_NEG_X_TYPE = 0
-    ENUM_NEG_Y_TYPE = 1
-    ENUM_NEG_Z_TYPE = 2
-    ENUM_X_TYPE = 3
-    ENUM_Y_TYPE = 4
-    ENUM_Z_TYPE = 5
-    XMINUS = 6
-    XPLUS = 7
-    X_AXIS_TYPE = 8
-    YMINUS = 9
-    YPLUS = 10
-    Y_AXIS_TYPE = 11
-    ZMINUS = 12
-    ZPLUS = 13
-    Z_AXIS_TYPE = 14
+    XPLUS = 0
+    XMINUS = 1
+    YPLUS = 2
+    YMINUS = 3
+    ZPLUS = 4
+    ZMINUS = 5
+    ENUM_X_TYPE = XPLUS
+    ENUM_NEG_X_TYPE = XMINUS
+    ENUM_Y_TYPE = YPLUS
+    ENUM_NEG_Y_TYPE = YMINUS
+    ENUM_Z_TYPE = ZPLUS
+    ENUM_NEG_Z_TYPE = ZMINUS
+    X_AXIS_TYPE = XPLUS
+    Y_AXIS_TYPE = YPLUS
+    Z_AXIS_TYPE = ZPLUS
 End Enum
 
 Public Enum FDATA_DATASET

@@ -102,6 +102,52 @@ Namespace SOLLETIX
             End Function
 
             ''' <summary>True when the two vectors point into opposite half-spaces.</summary>
+            ''' <summary>V2 without its part along V1.</summary>
+            Public Shared Function GetOrthoganalProjectedVector(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Vektor3
+                Return GetOrthoganalProjectedVectorToPlane(V2, V1)
+            End Function
+
+            ''' <summary>V turned about Axis by Angle degrees (right-hand rule).</summary>
+            Public Shared Function RotateVectorAboutVector(ByVal V As Vektor3, ByVal Axis As Vektor3, ByVal Angle As Double) As Vektor3
+                Dim k As Vektor3 = CType(Axis.Clone(), Vektor3).Normalize()
+                Dim a As Double = Angle * System.Math.PI / 180.0
+                Return V * System.Math.Cos(a) + Cross(k, V) * System.Math.Sin(a) + k * (Dot(k, V) * (1 - System.Math.Cos(a)))
+            End Function
+
+            ''' <summary>The axis direction V points along most, with its sign.</summary>
+            Public Shared Function GetPCDLevelAxis(ByVal V As Vektor3) As ENUM_AXIS_TYPE
+                Return AxisOf(V, {0, 1, 2}, True)
+            End Function
+
+            ''' <summary>The axis V points along most; with bSigned False always its plus direction.</summary>
+            Public Shared Function GetPCDLevelAxisForVW(ByVal V As Vektor3, ByVal bSigned As Boolean) As ENUM_AXIS_TYPE
+                Return AxisOf(V, {0, 1, 2}, bSigned)
+            End Function
+
+            ''' <summary>The axis other than LevelAxis that V points along most, with its sign.</summary>
+            Public Shared Function GetPCDRotateAxisForVW(ByVal V As Vektor3, ByVal LevelAxis As ENUM_AXIS_TYPE) As ENUM_AXIS_TYPE
+                Dim level As Integer = CInt(LevelAxis) \ 2
+                Return AxisOf(V, {0, 1, 2}.Where(Function(n) n <> level).ToArray(), True)
+            End Function
+
+            Public Shared Function GetPCDFeatureVectorAxisForVW(ByVal V As Vektor3) As ENUM_AXIS_TYPE
+                Return AxisOf(V, {0, 1, 2}, True)
+            End Function
+
+            Private Shared Function AxisOf(V As Vektor3, axes() As Integer, signed As Boolean) As ENUM_AXIS_TYPE
+                Dim c() As Double = {V.I, V.J, V.K}
+                Dim best As Integer = axes.OrderByDescending(Function(n) System.Math.Abs(c(n))).First()
+                Dim minus As Boolean = signed AndAlso c(best) < 0
+                Return CType(best * 2 + If(minus, 1, 0), ENUM_AXIS_TYPE)
+            End Function
+
+            ''' <summary>The nominal vector of the feature Cmd in CAD coordinates.</summary>
+            Public Shared Function GetVektorInCADCoordinates(ByVal Cmd As PCDLRN.Command) As Vektor3
+                Dim pd As New PCDLRN.PointData
+                Cmd.FeatureCommand.GetData(pd, FDATA_TYPES.FDATA_VECTOR, FDATA_DATASET.FDATA_THEO, FDATA_COORDSYS.FDATA_CAD, "", ENUM_PLANE_TYPE.PLANE_NONE)
+                Return New Vektor3(pd)
+            End Function
+
             Public Function IstGegenläufig(ByVal V As Vektor3) As Boolean
                 Return Dot(Me, V) < 0
             End Function
@@ -196,6 +242,10 @@ Namespace SOLLETIX
                 Dim P1 As Point = L1.Point + L1.Vector * s
                 Dim P2 As Point = L2.Point + L2.Vector * t
                 Return (P1 + P2) / 2
+            End Function
+
+            Public Shared Function GetOrthoganalProjectedVector(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Vektor3
+                Return Vektor3.GetOrthoganalProjectedVector(V1, V2)
             End Function
 
             Public Shared Function IntersectLineLine_New(ByVal L1 As Line, ByVal L2 As Line) As Point
