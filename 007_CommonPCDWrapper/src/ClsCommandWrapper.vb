@@ -10,10 +10,11 @@ Public Class ClsCommandWrapper
     Public Sub New()
     End Sub
 
+    ''' <summary>Wrapping Nothing gives a wrapper without command or Uid.</summary>
     Public Sub New(_Cmd As PCDLRN.Command, Optional _WPP As ClsPPWrapper = Nothing)
         Cmd = _Cmd
         WPP = _WPP
-        Uid = New ClsUID(_Cmd) With {.WrappedCmd = Me}
+        If _Cmd IsNot Nothing Then Uid = New ClsUID(_Cmd) With {.WrappedCmd = Me}
     End Sub
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
