@@ -129,7 +129,7 @@ Partial Public Class PartPrograms
         Return Add(Name, Units, Machine, ProbeFile)
     End Function
 
-    Friend Sub Remove(pp As PartProgram)
+    Friend Sub RemoveProgram(pp As PartProgram)
         m_List.Remove(pp)
         If m_Application.m_ActivePartProgram Is pp Then m_Application.m_ActivePartProgram = m_List.LastOrDefault()
     End Sub
@@ -291,7 +291,7 @@ Partial Public Class PartProgram
     End Function
 
     Public Function Close() As Boolean
-        m_Parent.Remove(Me)
+        m_Parent.RemoveProgram(Me)
         Return True
     End Function
 

@@ -120,11 +120,11 @@ Partial Public Class Commands
         End Get
     End Property
 
-    Friend Function IndexOf(d As CommandData) As Integer
+    Friend Function IndexOfData(d As CommandData) As Integer
         Return m_List.IndexOf(d)
     End Function
 
-    Friend Sub Remove(d As CommandData)
+    Friend Sub RemoveData(d As CommandData)
         Dim n As Integer = m_List.IndexOf(d)
         If n < 0 Then Return
         If m_InsertAfter Is d Then m_InsertAfter = If(n > 0, m_List(n - 1), Nothing)
@@ -239,7 +239,7 @@ Partial Public Class Command
 
     ''' <summary>Moves this object on to the next command; False at the end.</summary>
     Public Function [Next]() As Boolean
-        Dim n As Integer = m_Parent.IndexOf(m_Data)
+        Dim n As Integer = m_Parent.IndexOfData(m_Data)
         If n < 0 OrElse n + 1 >= m_Parent.m_List.Count Then Return False
         m_Data = m_Parent.m_List(n + 1)
         Return True
@@ -247,7 +247,7 @@ Partial Public Class Command
 
     ''' <summary>Moves this object back to the previous command; False at the start.</summary>
     Public Function Prev() As Boolean
-        Dim n As Integer = m_Parent.IndexOf(m_Data)
+        Dim n As Integer = m_Parent.IndexOfData(m_Data)
         If n <= 0 Then Return False
         m_Data = m_Parent.m_List(n - 1)
         Return True
@@ -308,14 +308,14 @@ Partial Public Class Command
 
     ''' <summary>Works the expression out at this command (see Commands.Evaluate).</summary>
     Public Function SolveExpression(Expression As String) As Variable Implements ICommand.SolveExpression
-        Dim v As Variable = m_Parent.Evaluate(Expression, m_Parent.IndexOf(m_Data))
+        Dim v As Variable = m_Parent.Evaluate(Expression, m_Parent.IndexOfData(m_Data))
         If v Is Nothing Then Throw New NotSupportedException($"The PC-DMIS stand-in cannot work out '{Expression}'.")
         Return v
     End Function
 
     Private ReadOnly Property InRoutine As Boolean
         Get
-            Return m_Parent.IndexOf(m_Data) >= 0
+            Return m_Parent.IndexOfData(m_Data) >= 0
         End Get
     End Property
 
@@ -330,7 +330,7 @@ Partial Public Class Command
     End Function
 
     Public Function Remove() As Boolean
-        m_Parent.Remove(m_Data)
+        m_Parent.RemoveData(m_Data)
         Return True
     End Function
 
