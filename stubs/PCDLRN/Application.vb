@@ -119,7 +119,7 @@ Partial Public Class PartPrograms
 
     ''' <summary>Starts a new, empty routine (with its startup alignment) and makes it active.</summary>
     Public Function Add(Name As String, Units As UNITTYPE, Machine As String, ProbeFile As String) As PartProgram Implements IPartPrograms.Add
-        Dim pp As New PartProgram(Me, Name, Units, Machine, ProbeFile)
+        Dim pp As New PartProgram(Me, Name)
         m_List.Add(pp)
         m_Application.m_ActivePartProgram = pp
         Return pp
@@ -220,12 +220,9 @@ Partial Public Class PartProgram
     Private ReadOnly m_Parent As PartPrograms
     Private ReadOnly m_Commands As Commands
 
-    Friend Sub New(parent As PartPrograms, name As String, units As UNITTYPE, machine As String, probeFile As String)
+    Friend Sub New(parent As PartPrograms, name As String)
         m_Parent = parent
         FullName = name
-        Me.Units = units
-        MachineName = machine
-        Me.ProbeFile = probeFile
         m_Commands = New Commands(Me)
         ' Every routine starts with its startup alignment.
         m_Commands.Add(OBTYPE.START_ALIGN, True).ID = "A0"
@@ -234,24 +231,12 @@ Partial Public Class PartProgram
 
     ''' <summary>Path and file name as given when the routine was made.</summary>
     Public ReadOnly Property FullName As String Implements IPartProgram.FullName
-    Public ReadOnly Property Units As UNITTYPE
-    Public ReadOnly Property MachineName As String
-    Public ReadOnly Property ProbeFile As String
 
     Public ReadOnly Property Name As String
         Get
             Return IO.Path.GetFileName(FullName)
         End Get
     End Property
-
-    Public ReadOnly Property Path As String
-        Get
-            Dim dir As String = IO.Path.GetDirectoryName(FullName)
-            Return If(String.IsNullOrEmpty(dir), "", dir & IO.Path.DirectorySeparatorChar)
-        End Get
-    End Property
-
-    Public Property PartName As String
 
     Public ReadOnly Property Commands As Commands Implements IPartProgram.Commands
         Get

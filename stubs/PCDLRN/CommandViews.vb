@@ -20,12 +20,6 @@ Partial Public Class FeatCmd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public Property ID As String Implements IFeatCmd.ID
         Get
             Return m_Command.ID
@@ -122,12 +116,6 @@ Partial Public Class AlignCmnd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public ReadOnly Property ID As String
         Get
             Return m_Command.ID
@@ -154,12 +142,6 @@ Partial Public Class DimensionCmd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public ReadOnly Property ID As String
         Get
             Return m_Command.ID
@@ -169,7 +151,6 @@ Partial Public Class DimensionCmd
     Public Property Nominal As Double
     Public Property Plus As Double
     Public Property Minus As Double
-    Public Property Measured As Double
     Public Property Feat1 As String = ""
     Public Property Feat2 As String = ""
 
@@ -185,12 +166,6 @@ Partial Public Class FlowControlCmd
     Friend Sub New(cmd As Command)
         m_Command = cmd
     End Sub
-
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
 
     Public Function SetLeftSideOfAssignment(Expression As String) As Boolean
         m_Left = Expression
@@ -221,12 +196,6 @@ Partial Public Class Comment
     Friend Sub New(cmd As Command)
         m_Command = cmd
     End Sub
-
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
 
     Public Function SetLine(Index As Integer, Text As String) As Boolean
         While m_Lines.Count < Index

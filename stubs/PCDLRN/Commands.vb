@@ -213,12 +213,6 @@ Partial Public Class Command
         End Get
     End Property
 
-    Public ReadOnly Property TypeDescription As String
-        Get
-            Return m_Data.Type.ToString()
-        End Get
-    End Property
-
     Public Property ID As String Implements ICommand.ID
         Get
             Return m_Data.ID
