@@ -30,12 +30,6 @@ Public Class ClsAlignmentCommandWrapper
         End Get
     End Property
 
-    Public ReadOnly Property WCadToPart As ClsDmisMatrixWrapper
-        Get
-            Return New ClsDmisMatrixWrapper(Cmd.AlignmentCommand.CadToPartMatrix, ID)
-        End Get
-    End Property
-
     ''' <summary>The iterative alignment in this alignment; Nothing for a plain one.</summary>
     Public Property WIteratAlignCommand As ClsAlignmentCommandWrapper
 
