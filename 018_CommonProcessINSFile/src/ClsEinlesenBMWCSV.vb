@@ -33,7 +33,7 @@ Public Class ClsEinlesenBMWCSV
                              ByVal FI As FileInfo,
                              ByVal al As List(Of String),
                              ByRef AllCSVFeatures As ClsCSVFeatures,
-                             token As Threading.CancellationToken, ByVal progress As IProgress(Of ClsStatusBarInfo)) As Boolean
+                             token As System.Threading.CancellationToken, ByVal progress As IProgress(Of ClsStatusBarInfo)) As Boolean
         Dim CSVRet As Boolean = False
         Dim proc As String = $"{ConstClassName} - Einlesen"
         Try

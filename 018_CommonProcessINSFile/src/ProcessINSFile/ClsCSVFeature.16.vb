@@ -267,7 +267,7 @@ Partial Public Class ClsCSVFeature
     End Function
 
 
-    Public Function GetCSVFeature() As ClsCSVFeature
+    Public Function GetCSVFeature() As ClsCSVFeature Implements ICSVFeature.GetCSVFeature
         GetCSVFeature = Nothing
         Try
             GetCSVFeature = Me

@@ -97,7 +97,7 @@ Partial Public Class ClsCSVFeature
     Public Property IsNebenRPSInWKSAlignmentLoop() As Boolean
 
 
-    Public Property IsEinstellpunkt() As Boolean
+    Public Property IsEinstellpunkt() As Boolean Implements ICSVFeature.IsEinstellpunkt
 
     Public ReadOnly Property Point() As Point
         Get
@@ -337,7 +337,7 @@ Partial Public Class ClsCSVFeature
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property CSVFileName() As String
+    Public Property CSVFileName() As String Implements ICSVFeature.CSVFileName
 
     Public Property PartProgramList() As List(Of String)
 
@@ -440,7 +440,7 @@ Partial Public Class ClsCSVFeature
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property TXT() As CSV_TXT
+    Public Property TXT() As CSV_TXT Implements ICSVFeature.TXT
     ''' <summary>
     ''' Toleranz Generierung
     ''' </summary>
@@ -577,7 +577,7 @@ Partial Public Class ClsCSVFeature
 
     Public Property MissingReferenceFeatures() As MissingReferenceFeatures
 
-    Public ReadOnly Property VWMP() As String
+    Public ReadOnly Property VWMP() As String Implements ICSVFeature.VWMP
         Get
 
             Dim l_CSVFeatureName As String = String.Empty
@@ -704,7 +704,7 @@ Partial Public Class ClsCSVFeature
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Overridable Property ID() As String
+    Public Overridable Property ID() As String Implements ICSVFeature.ID
         Get
             ' Shares the backing field with CSVFeatureName but skips that setter. Assigning ID
             ' therefore never stores an MP and never runs an override of CSVFeatureName.

@@ -48,7 +48,7 @@ Namespace ProcessINSFile
         End Property
         'Property to store Axis Alignment for Measured Ausendurchmesser
         Private _AlnAxis As Math.MELBERENAlnAxis
-        Public Property AlnAxis As Math.MELBERENAlnAxis
+        Public Property AlnAxis As Math.MELBERENAlnAxis Implements ICSVFeature.AlnAxis
             Get
                 Return _AlnAxis
             End Get

@@ -67,7 +67,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Wrapped POPunkt-Klasse
         ''' </summary>
-        Public Property WrappedPOPunkt As ClsCommandWrapper
+        Public Property WrappedPOPunkt As ClsCommandWrapper Implements ICSVFeature.WrappedPOPunkt
             Get
                 Return _WrappedPOPunkt
             End Get
@@ -102,6 +102,60 @@ Namespace ProcessINSFile
 #End Region
 
 #Region "String Properties"
+Protected _CSVFeatureName As String
+        Protected _DirectionOfCheck As String
+        Protected _FlangeHeight As String
+        Protected _FlangeRadius As String
+        Protected _I1 As String
+        Protected _I1Unflipped As String
+        Protected _I2 As String
+        Protected _I2Unflipped As String
+        Protected _IUnflipped As String
+        Protected _IXVIVANAttributes As ClsIXVIVANAttributes
+        Protected _IsAlreadyPresentPartially As Boolean
+        Protected _IsDeletionCandidate As Boolean
+        Protected _IsFlipped As Boolean
+        Protected _IsFoundInPPButNotPresentInCSVList As Boolean
+        Protected _IsHole As Boolean
+        Protected _IsIncompletelyDefined As Boolean
+        Protected _IsMarkedForMirrorButExistsAlreadyInCSVList As Boolean
+        Protected _IsMarkedToReplaceWithATKFeature As Boolean
+        Protected _IsMeasuredAsLaserFeature As Boolean
+        Protected _IsNebenRPS As Boolean
+        Protected _IsNormteilMissing As Boolean
+        Protected _IsPOVectorPointInsideAlignmentLoop As Boolean
+        Protected _IsPresentInCSVMoreThanOnce As Boolean
+        Protected _IsRPS As Boolean
+        Protected _IsReferencedByZZ As Boolean
+        Protected _IsSymmetrical As Boolean
+        Protected _IsSymmetriepunktFeature As Boolean
+        Protected _IsVectorPointAlreadyPresentInPP As Boolean
+        Protected _IsWrittenAlready As Boolean
+        Protected _J1 As String
+        Protected _J1Unflipped As String
+        Protected _J2 As String
+        Protected _J2Unflipped As String
+        Protected _JUnflipped As String
+        Protected _K1 As String
+        Protected _K1Unflipped As String
+        Protected _K2 As String
+        Protected _K2Unflipped As String
+        Protected _KUnflipped As String
+        Protected _MP As String
+        Protected _MeasureDepth As Double
+        Protected _MeasuringTask As String
+        Protected _Orient As String
+        Protected _Rad As String
+        Protected _SymmetriepunktIndex As Integer
+        Protected _TOLName As String
+        Protected _Thick As String
+        Protected _Var1 As String
+        Protected _Var2 As String
+        Protected _X As String
+        Protected _XMLPostfix As String
+        Protected _Y As String
+        Protected _Z As String
+        Protected _ZGS As String
 
 #End Region
 

@@ -52,7 +52,7 @@ Namespace ProcessINSFile
         ''' Sammelt alle nicht unterstützten Features und Operationen in allNotYetSupportedFeaturesAndOperations.
         ''' </summary>
         ''' <returns>True, wenn abgebrochen wurde.</returns>
-        Private Function CollectUnsupportedElements(token As Threading.CancellationToken, progress As System.IProgress(Of ClsStatusBarInfo), ByVal statusBarInfo As ClsStatusBarInfo) As Boolean
+        Private Function CollectUnsupportedElements(token As System.Threading.CancellationToken, progress As System.IProgress(Of ClsStatusBarInfo), ByVal statusBarInfo As ClsStatusBarInfo) As Boolean
 
             statusBarInfo.PGBMaximum = Me.AllCSVFeaturesAndOperationsInExecutionOrder.Count()
             statusBarInfo.Message = Me.Localize.Activity.Activity_UnterstützteElementeSuchen
@@ -266,7 +266,7 @@ Namespace ProcessINSFile
         ''' Mirror all csv features filed with new ID
         ''' </summary>
         ''' <returns>True, if the operation was cancelled</returns>
-        Private Function MirrorAllCSVFeatures(progress As IProgress(Of ClsStatusBarInfo), ByVal statusBarInfo As ClsStatusBarInfo, token As Threading.CancellationToken) As Boolean
+        Private Function MirrorAllCSVFeatures(progress As IProgress(Of ClsStatusBarInfo), ByVal statusBarInfo As ClsStatusBarInfo, token As System.Threading.CancellationToken) As Boolean
             'ALL CSV COMMANDS AND FEATURES and OPERATION from Csv File to the client day to day construction - Original and Mirrored Features in ALL CSV Features
             Dim allMirroredAndOrigCSVFeat As New ICSVFeatures
 
@@ -501,7 +501,7 @@ Namespace ProcessINSFile
                                                  statusBarInfo As ClsStatusBarInfo,
                                                         mirrFeaturesAndOps As ICSVFeatures,
                                                         listWithMirrored As ICSVFeatures,
-                                                        mirroredOPRs As List(Of CSV_OPR), token As Threading.CancellationToken) As Boolean
+                                                        mirroredOPRs As List(Of CSV_OPR), token As System.Threading.CancellationToken) As Boolean
 
             Dim stopWatch = New Stopwatch
             stopWatch.Start()

@@ -15,7 +15,7 @@ Namespace ProcessINSFile
 
 #Region "Methods"
 
-#Region "public Sub Create_TheExecutionOrderedLists(token As Threading.CancellationToken, progress As IProgress(Of ClsStatusBarInfo))"
+#Region "public Sub Create_TheExecutionOrderedLists(token As System.Threading.CancellationToken, progress As IProgress(Of ClsStatusBarInfo))"
 
         ''' <summary>
         ''' Returns True when cancellation was requested and False when all OPRs were processed. The
@@ -23,7 +23,7 @@ Namespace ProcessINSFile
         ''' </summary>
         Private Function SortFeaturesInsideOPRCommands(progress As IProgress(Of ClsStatusBarInfo),
                                                        statusBarInfo As ClsStatusBarInfo,
-                                                       token As Threading.CancellationToken) As Boolean
+                                                       token As System.Threading.CancellationToken) As Boolean
 
             Dim sw = Stopwatch.StartNew
 
@@ -355,7 +355,7 @@ Namespace ProcessINSFile
         ''' returns True on cancel and ends the build there, leaving the execution list partly
         ''' filled.
         ''' </summary>
-        Public Sub Create_TheExecutionOrderedLists(token As Threading.CancellationToken, progress As IProgress(Of ClsStatusBarInfo))
+        Public Sub Create_TheExecutionOrderedLists(token As System.Threading.CancellationToken, progress As IProgress(Of ClsStatusBarInfo))
 
             Dim sw = Stopwatch.StartNew
 

@@ -34,7 +34,7 @@ Namespace ProcessINSFile
 
         Public Function Verify_ThatFeaturesThatWereMarkedToMirrorDidntExists(
                   Optional ByVal progress As IProgress(Of ClsStatusBarInfo) = Nothing,
-                  Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+                  Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
 
             ' Assigned first so that after an exception shown in the message box the function
             ' returns False.
@@ -98,7 +98,7 @@ Namespace ProcessINSFile
         ''' if AllCSVFeaturesAndOperationsInExecutionOrder includes 2 times TELRILIN_POSSQUARE then also IsPresentInCSVMoreThanOnce gets only set to True for the last one of these TELRILIN_POSSQUARE. Because the first TELRILIN_POSSQUARE gets ignored as duplicate during READ_CSV_FUER_CMM.</remarks>
         Public Function Verify_ThatFeaturesInCSVFileExistsOnlyOnce(
                         Optional ByVal progress As IProgress(Of ClsStatusBarInfo) = Nothing,
-                        Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+                        Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
 
             ' Assigned first so that after an exception shown in the message box the function
             ' returns False.
@@ -217,7 +217,7 @@ Namespace ProcessINSFile
         ''' </summary>
         ''' <param name="_ICSVFeatureToExamine"></param>
         ''' <returns>3rd Version: By choice 2 meas feature different measproc also is a command (KOM or FORM GROUP)</returns>
-        Public Function Verify_ThatAllNormteileArePresentNew(ByVal _ICSVFeatureToExamine As ICSVFeatures, Optional ByVal IsShowMessageBox As Boolean = True, Optional ByVal progress As IProgress(Of ClsStatusBarInfo) = Nothing, Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+        Public Function Verify_ThatAllNormteileArePresentNew(ByVal _ICSVFeatureToExamine As ICSVFeatures, Optional ByVal IsShowMessageBox As Boolean = True, Optional ByVal progress As IProgress(Of ClsStatusBarInfo) = Nothing, Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
 
             Dim METHODE_NAME As String = $"{ConstClassName} - {NameOf(Verify_ThatAllNormteileArePresentNew)}"
             Verify_ThatAllNormteileArePresentNew = False
@@ -427,7 +427,7 @@ Namespace ProcessINSFile
 
         Public Function Verify_ThatAllDimensionOperationsHaveSupportedERule(
                   Optional ByVal progress As IProgress(Of ClsStatusBarInfo) = Nothing,
-                  Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+                  Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
 
             Verify_ThatAllDimensionOperationsHaveSupportedERule = True
 

@@ -316,7 +316,7 @@ Namespace ProcessINSFile
                                           CurrentCSVSettings As oCSVSettings,
                                           Operation As ENUM_OPERATION,
                                           Optional progress As IProgress(Of ClsStatusBarInfo) = Nothing,
-                                          Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+                                          Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
             Dim functionReturnValue As Boolean = False
             Dim curRowIndex As Integer
             Dim methodname As String = String.Format("{0} - {1}", ConstClassName, NameOf(Einlesen_CSVDatei))
@@ -418,7 +418,7 @@ Namespace ProcessINSFile
 
         End Function
 
-        Public Function Einlesen_FromIppDmsPlan(ByVal sInsDatei As String, ByRef locAllCSVFeatures As ClsCSVFeatures, CurrentCSVSettings As oCSVSettings, Operation As ENUM_OPERATION, Optional progress As IProgress(Of ClsStatusBarInfo) = Nothing, Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+        Public Function Einlesen_FromIppDmsPlan(ByVal sInsDatei As String, ByRef locAllCSVFeatures As ClsCSVFeatures, CurrentCSVSettings As oCSVSettings, Operation As ENUM_OPERATION, Optional progress As IProgress(Of ClsStatusBarInfo) = Nothing, Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
             Dim methodname As String = $"{ConstClassName} {NameOf(Einlesen_FromIppDmsPlan)}"
             Dim functionReturnValue As Boolean = False
             Dim curRowIndex As Integer

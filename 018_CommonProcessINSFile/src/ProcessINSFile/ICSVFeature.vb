@@ -83,5 +83,13 @@ Namespace ProcessINSFile
         Property IsMarkedForFlipVector As Boolean
         Property AutoMoveDistance As Double
         Property IsChangeOn_DimensionID As Boolean
+        Property ID As String
+        Property CSVFileName As String
+        Property TXT As CSV_TXT
+        Property IsEinstellpunkt As Boolean
+        ReadOnly Property VWMP As String
+        Property AlnAxis As Common.Math.MELBERENAlnAxis
+        Property WrappedPOPunkt As Common.PCDWrapper.ClsCommandWrapper
+        Function GetCSVFeature() As ClsCSVFeature
     End Interface
 End Namespace
