@@ -55,7 +55,7 @@ Namespace ProcessINSFile
 
                 Sub_AssignArm = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, "Sub_AssignArm", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, "Sub_AssignArm", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -95,7 +95,7 @@ Namespace ProcessINSFile
                 Schreibe_KommentarzeilenFürCSVFeature = True
 
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, "ClsCSVFeature - Schreibe_KommentarzeilenFürCSVFeature()", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, "ClsCSVFeature - Schreibe_KommentarzeilenFürCSVFeature()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -299,7 +299,7 @@ Namespace ProcessINSFile
                             Case Else
                                 ' An unknown type adds no command, and the loop continues with the
                                 ' next tolerance.
-                                Windows.MessageBox.Show("Schreibe_QualitätsKriteriumFürCSVFeature curTOL.Type: " & curTOL.Type)
+                                System.Windows.MessageBox.Show("Schreibe_QualitätsKriteriumFürCSVFeature curTOL.Type: " & curTOL.Type)
                         End Select
 
                     Next
@@ -314,7 +314,7 @@ Namespace ProcessINSFile
 
                 Schreibe_QualitätsKriteriumFürCSVFeature = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, "Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, "Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 

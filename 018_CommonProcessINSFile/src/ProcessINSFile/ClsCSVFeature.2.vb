@@ -80,7 +80,7 @@ Namespace ProcessINSFile
                                                                                ' warning titled, for example, "ClsCSVFeature -
                                                                                ' Command_WriteVectorPointsToPCD", and the grid
                                                                                ' stays usable.
-                                                                               Windows.MessageBox.Show(ex.Message, Caption, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                                                                               System.Windows.MessageBox.Show(ex.Message, Caption, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
                                                                            End Try
                                                                        End Sub,
                                                        Function(obj As Object) As Boolean
@@ -292,7 +292,7 @@ Namespace ProcessINSFile
                                                                             SwitchCursor(Input.Cursors.Arrow)
                                                                             ' Errors from the nested command are caught here and
                                                                             ' shown as warnings instead of reaching the grid.
-                                                                            Windows.MessageBox.Show(ex.Message, Caption, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                                                                            System.Windows.MessageBox.Show(ex.Message, Caption, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
                                                                         End Try
                                                                     End Sub,
                                                        Function(obj As Object) As Boolean
@@ -345,7 +345,7 @@ Namespace ProcessINSFile
             Catch ex As System.Exception
                 ' A failure while switching the cursor is only shown as a warning and not
                 ' rethrown. The calling command therefore goes on with its own work.
-                WpfCustomControlLib.CustomMessageBox.Show(ex.Message, Caption, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                WpfCustomControlLib.CustomMessageBox.Show(ex.Message, Caption, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
 
         End Sub

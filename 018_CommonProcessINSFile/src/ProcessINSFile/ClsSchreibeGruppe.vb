@@ -94,7 +94,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeStruktur", "SchreibeGruppe")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
             Return _ResultofOp

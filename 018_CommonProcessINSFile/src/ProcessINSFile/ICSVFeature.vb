@@ -24,7 +24,7 @@ Namespace ProcessINSFile
         Property I2Unflipped As String
         Property J2Unflipped As String
         Property K2Unflipped As String
-        ReadOnly Property VectorUnflipped As Common.Math.SOLLETIX.Vektor3
+        ReadOnly Property VectorUnflipped As Common.Math.SOLLETIX.Structures.Vektor3
         Property MeasuringTask As String
         Property DirectionOfCheck As String
         Property IsSymmetriepunktFeature As Boolean
@@ -58,8 +58,8 @@ Namespace ProcessINSFile
         ReadOnly Property IsHole() As Boolean
         ReadOnly Property PCDLevelAxis As PCDLRN.ENUM_AXIS_TYPE
         Property TargetPoint As Common.Math.SOLLETIX.Point
-        Property ReportVectorSoll As Common.Math.SOLLETIX.Vektor3
-        Property UnflippedSurfaceVector As Common.Math.SOLLETIX.Vektor3
+        Property ReportVectorSoll As Common.Math.SOLLETIX.Structures.Vektor3
+        Property UnflippedSurfaceVector As Common.Math.SOLLETIX.Structures.Vektor3
         Property TransOffset_List As List(Of PCDLRN.Command)
         ReadOnly Property ThicknessOffset As String
         Property ThicknessOffsetWritten As Double

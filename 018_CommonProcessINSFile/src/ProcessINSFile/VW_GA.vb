@@ -209,7 +209,7 @@ Public Class VW_GA
             bReturn = True
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message,
+            System.Windows.MessageBox.Show(ex.Message,
                                     "Update_VWHoleFeature",
                                     MessageBoxButton.OK,
                                     MessageBoxImage.Exclamation)
@@ -403,7 +403,7 @@ Public Class VW_GA
             Me.MeasOuterDiameter = CSVFeature.Var2
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message & vbCrLf & vbCrLf & ID,
+            System.Windows.MessageBox.Show(ex.Message & vbCrLf & vbCrLf & ID,
                           "Convert_ToCSVFeature",
                           MessageBoxButton.OK,
                           MessageBoxImage.Exclamation)

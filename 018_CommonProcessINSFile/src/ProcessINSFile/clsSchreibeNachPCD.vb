@@ -92,7 +92,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "Sub New(1)")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
         End Sub
 
@@ -117,7 +117,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "Sub New(2)")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
 
@@ -250,7 +250,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
 
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
         End Sub
@@ -288,7 +288,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
 
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
         End Sub
@@ -391,7 +391,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "ResetPrehitToMaxValue")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
             Return _Result
@@ -431,7 +431,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "ResetRetractToMaxValue")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
             Return _result
         End Function
@@ -455,7 +455,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "ResetPrehitAndRetractToMaxValues")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
             Return _Result
@@ -482,7 +482,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "SetPrehitAndRetractToPreviousValues")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
             Return _Result
@@ -504,7 +504,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "clsSchreibePrehitRetract", "GetNominalFeatureRadiusFromCSVFeature")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
             Return _Result
 
@@ -526,7 +526,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "clsSchreibePrehitRetract", "PrehitDistance")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
         End Sub
@@ -547,7 +547,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "RetractDistance")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
         End Sub
 
@@ -565,7 +565,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "GetCurrentRetract")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
 
@@ -585,7 +585,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeNachPCD", "GetCurrentPrehit")
-                Windows.MessageBox.Show(ex.Message, _Err, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                System.Windows.MessageBox.Show(ex.Message, _Err, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
             End Try
 
 

@@ -81,7 +81,7 @@ Namespace VWLochmessung
             Catch ex As Exception
                 ' Errors are shown to the user and are not passed on, so callers can only see the
                 ' failure through the False return value.
-                System.Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
             Return IsDone
         End Function
@@ -96,7 +96,7 @@ Namespace VWLochmessung
                 Moves = New ClsFeatureMoves(CSVFeature)
                 BerechneMoves = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -116,7 +116,7 @@ Namespace VWLochmessung
                 VWLochmessung.AlignHits.SchreibeLineAlignmentOrientation("AusrichtGerade")
                 SchreibeFeature = True
             Catch ex As Exception
-                System.Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -136,7 +136,7 @@ Namespace VWLochmessung
                 VWLochmessung.AlignHitsFlipped.SchreibeHitsAlsVektorpunkt(Cmd)
                 SchreibeFeatureFlipped = True
             Catch ex As Exception
-                System.Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 #End Region
@@ -211,7 +211,7 @@ Namespace VWLochmessung
 #End Region
                 Dim TmpCMD As PCDLRN.Command = CSVFeature.Cmds.CurrentCommand
             Catch ex As Exception
-                System.Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
             Return IsDone
         End Function
@@ -223,7 +223,7 @@ Namespace VWLochmessung
                 Moves = New ClsFeatureMoves(CSVFeature)
                 BerechneMoves = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -238,7 +238,7 @@ Namespace VWLochmessung
                 VWLochmessung.AlignHits.SchreibeLineAlignmentOrientation("AusrichtGerade")
                 SchreibeFeature = True
             Catch ex As Exception
-                System.Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -253,7 +253,7 @@ Namespace VWLochmessung
                 VWLochmessung.AlignHitsFlipped.SchreibeHitsAlsVektorpunkt(Cmd)
                 SchreibeFeatureFlipped = True
             Catch ex As Exception
-                System.Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 #End Region
@@ -284,7 +284,7 @@ Namespace VWLochmessung
                 Me.IsDoneBerechneMesspunkte = Me.BerechneMesspunkte()
                 If Not Me.IsDoneBerechneMesspunkte Then Return
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Sub
 
@@ -343,7 +343,7 @@ Namespace VWLochmessung
                 GetLageBestHits()
                 LayoutMesspunkte = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -357,7 +357,7 @@ Namespace VWLochmessung
 
                 BerechneMesspunkte = Me.BerechneMesspunkteFürEdgePoints()
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -368,7 +368,7 @@ Namespace VWLochmessung
                 Me.Moves = New ClsFeatureMoves(Me.CSVFeature)
                 BerechneMoves = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -387,7 +387,7 @@ Namespace VWLochmessung
                 Me.VWLochmessung.AlignHits.SchreibeLineAlignmentOrientation("AusrichtGerade")
                 SchreibeFeature = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 
@@ -405,7 +405,7 @@ Namespace VWLochmessung
                 Me.VWLochmessung.AlignHitsFlipped.SchreibeHitsAlsVektorpunkt(Me.Cmd)
                 SchreibeFeatureFlipped = True
             Catch ex As Exception
-                Windows.MessageBox.Show(ex.Message, MethodeName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Function
 #End Region

@@ -125,8 +125,8 @@ Namespace VWLochmessung
 
 
         Public Property FeaturePCDLevelAxis As PCDLRN.ENUM_AXIS_TYPE
-        Public Property FeatureOrientVector As Math.SOLLETIX.Vektor3
-        Public Property FeatureNormalVector As Math.SOLLETIX.Vektor3
+        Public Property FeatureOrientVector As Math.SOLLETIX.Structures.Vektor3
+        Public Property FeatureNormalVector As Math.SOLLETIX.Structures.Vektor3
         Public Property FeatureCenter As Math.SOLLETIX.Point
 
         Public Property CSVFeature As ProcessINSFile.ClsCSVFeature
@@ -160,9 +160,9 @@ Namespace VWLochmessung
             Return String.Format("ID = {0} - {1}", ID, CSVFeature.MathAttibutesMTA.FeatureCenterCAD)
         End Function
 
-        Public Function Get_RotatedVectorInCADRefernce(LocalKS As PCDLRN.DmisMatrix, VectorToRotate As Math.SOLLETIX.Vektor3, Angle As Double) As Math.SOLLETIX.Vektor3
+        Public Function Get_RotatedVectorInCADRefernce(LocalKS As PCDLRN.DmisMatrix, VectorToRotate As Math.SOLLETIX.Structures.Vektor3, Angle As Double) As Math.SOLLETIX.Structures.Vektor3
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Get_RotatedVectorInCADRefernce")
-            Dim curVector As New Math.SOLLETIX.Vektor3
+            Dim curVector As New Math.SOLLETIX.Structures.Vektor3
             Try
 
                 Dim PLTYP_PCDLevel As PCDLRN.ENUM_PLANE_TYPE = 0
@@ -196,7 +196,7 @@ Namespace VWLochmessung
                 ' transform runs. The result is VectorToRotate turned by Angle in the level plane,
                 ' and the caller's matrix (usually KS) ends in its starting orientation.
                 LocalKS.RotateByAngle(Angle, PLTYP_PCDLevel)
-                Dim tempVector As New Math.SOLLETIX.Vektor3
+                Dim tempVector As New Math.SOLLETIX.Structures.Vektor3
 
 
                 tempVector = Transform_VectorForward_CADToPart(LocalKS, VectorToRotate)
@@ -218,9 +218,9 @@ Namespace VWLochmessung
         ''' The vector transform type is used, so only IJK is set on the PointData. The ByRef
         ''' argument is not written. On an exception, the freshly constructed Vektor3 is returned.
         ''' </summary>
-        Public Function Transform_VectorForward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Vektor3) As Math.SOLLETIX.Vektor3
+        Public Function Transform_VectorForward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Structures.Vektor3) As Math.SOLLETIX.Structures.Vektor3
 
-            Dim resultVector As New Math.SOLLETIX.Vektor3
+            Dim resultVector As New Math.SOLLETIX.Structures.Vektor3
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Transform_VectorForward_CADToPart")
 
             Try
@@ -241,9 +241,9 @@ Namespace VWLochmessung
         ''' The inverse of Transform_VectorForward_CADToPart with the same matrix. It has the same
         ''' error behavior.
         ''' </summary>
-        Public Function Transform_VectorBackward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Vektor3) As Math.SOLLETIX.Vektor3
+        Public Function Transform_VectorBackward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Structures.Vektor3) As Math.SOLLETIX.Structures.Vektor3
 
-            Dim resultVector As New Math.SOLLETIX.Vektor3
+            Dim resultVector As New Math.SOLLETIX.Structures.Vektor3
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Transform_VectorBackward_CADToPart")
 
             Try
@@ -316,7 +316,7 @@ Namespace VWLochmessung
                     SmallerCircle = ADiffFlipped
                 End If
 
-                Dim DE As Math.SOLLETIX.Vektor3 = SmallerCircle.ToVector.ProjectedToVector(SchnittPlaneSmallerCircle.Vector)
+                Dim DE As Math.SOLLETIX.Structures.Vektor3 = SmallerCircle.ToVector.ProjectedToVector(SchnittPlaneSmallerCircle.Vector)
 
                 ' Für den Messorientvektor des Lochs
                 VWLochmessung._PlungedHoleHeight = SmallerCircle.Lenght
@@ -443,7 +443,7 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFeatureBoundaryPointsForCircle")
             Try
 
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
                 For Each Winkel As Double In WinkelArray
@@ -468,7 +468,7 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFeatureBoundaryPointsForHexagon")
             Try
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
                 For Each Winkel As Double In WinkelArray
@@ -500,7 +500,7 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetSurfaceBoundaryPointsForCircle")
             Try
 
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim Name As String = "SurfBP"
                 If _Name IsNot Nothing Then
@@ -527,15 +527,15 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetSixSurfaceBoundaryPointsForRoundSlot")
             Try
 
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Vektor3
-                Dim Vector5 As New Math.SOLLETIX.Vektor3
-                Dim Vector6 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector5 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector6 As New Math.SOLLETIX.Structures.Vektor3
 
                 ' The two arc centers lie (L - W) / 2 on either side of the center. For L = 20 and
                 ' W = 8 that is 6, with points placed at radius 4 around each arc center.
@@ -663,12 +663,12 @@ Namespace VWLochmessung
 
 
                 Dim L6 As Double = (L - W) / 2
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Vektor3
-                Dim Vector5 As New Math.SOLLETIX.Vektor3
-                Dim Vector6 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector5 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector6 As New Math.SOLLETIX.Structures.Vektor3
 
                 ' At least six angles are required. With fewer, the exception occurs before any
                 ' point is added, and an empty list is returned.
@@ -715,10 +715,10 @@ Namespace VWLochmessung
             Try
 
 
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
 
 
                 ' Only the first angle is used. An empty array throws, and the list returns empty.
@@ -741,13 +741,13 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFourSurfaceBoundaryPointsForRoundSlot")
             Try
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
                 If WinkelArray.Length >= 1 Then
                     Vector1 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(0))
                     Dim NewItem As New ClsVectorPoint(FeatureCenter + (L / 2) * Vector1, Vector1, "SurfBP_1")
@@ -779,13 +779,13 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFourSurfaceBoundaryPointsForRoundSlot")
             Try
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
 
 
                 If WinkelArray.Length >= 1 Then
@@ -820,13 +820,13 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format("{0} - {1}", ConstClassName, "LayoutFourLageBestBoundaryPointsForRoundSlot")
             Try
-                Dim curVector As New Math.SOLLETIX.Vektor3
+                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
 
                 Vector1 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(0))
                 Vector2 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(1))
@@ -856,12 +856,12 @@ Namespace VWLochmessung
             Try
                 If CSVFeature.IsLangesRechteckloch Then
 
-                    Dim Vector1 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                    Dim Vector2 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
-                    Dim Vector3 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
-                    Dim Vector4 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                    Dim Vector5 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -180)
-                    Dim Vector6 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
+                    Dim Vector1 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                    Dim Vector2 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
+                    Dim Vector3 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
+                    Dim Vector4 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                    Dim Vector5 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -180)
+                    Dim Vector6 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
 
                     ' Long slots get two point pairs 2 along the orient vector on either side of
                     ' the center, plus one point at each end.
@@ -876,10 +876,10 @@ Namespace VWLochmessung
                 End If
                 If Not CSVFeature.IsLangesRechteckloch Then
 
-                    Dim Vector1 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 90)
-                    Dim Vector2 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
-                    Dim Vector3 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 270)
-                    Dim Vector4 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
+                    Dim Vector1 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 90)
+                    Dim Vector2 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
+                    Dim Vector3 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 270)
+                    Dim Vector4 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
                     Dim NewItem1 As New ClsVectorPoint(FeatureCenter + (W / 2) * Vector1, -Vector1, "LageBestBP_1")
                     Dim NewItem2 As New ClsVectorPoint(FeatureCenter + (L / 2) * Vector2, -Vector2, "LageBestBP_2")
                     Dim NewItem3 As New ClsVectorPoint(FeatureCenter + (W / 2) * Vector3, -Vector3, "LageBestBP_3")
@@ -900,10 +900,10 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format("{0} - {1}", ConstClassName, "LayoutFourOrientationAlignmentPointsForRoundSlot")
             Try
-                Dim Vector1 As New Math.SOLLETIX.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
 
                 Vector1 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(0))
                 Vector2 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(1))
@@ -928,10 +928,10 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetOrientationAlignmentPointsForSquareSlot")
             Try
 
-                Dim Vector1 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                Dim Vector2 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                Dim Vector3 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
-                Dim Vector4 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
+                Dim Vector1 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                Dim Vector2 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                Dim Vector3 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
+                Dim Vector4 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
 
                 ' The distance is the same as DistanceCenterToPuntC in the square-slot boundary
                 ' points. For L = 30 and radius 3 it gives 11.
@@ -2059,7 +2059,7 @@ Namespace VWLochmessung
                 Dim ret As PCDLRN.ENUM_CAD_RESULT
                 Dim FilterFlag As PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS = Me.GetCADGeometryFilter(PCD, CType(4, PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS))
                 Dim FC As Math.SOLLETIX.Point = VWHitItem.Point
-                Dim FV As Math.SOLLETIX.Vektor3 = VWHitItem.Vector
+                Dim FV As Math.SOLLETIX.Structures.Vektor3 = VWHitItem.Vector
                 Dim _HitItemID As String = If(_HitID, String.Empty)
 
                 ' So wird nicht der Mantel als solcher durchdrungen. Vielmehr wird die Normalenrichtung vorgegeben, 
