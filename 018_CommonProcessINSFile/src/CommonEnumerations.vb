@@ -174,3 +174,13 @@ Namespace Global.Common.CommonEnumerations
         MST_PARAMETER
     End Enum
 End Namespace
+
+Namespace Global.Common.CommonEnumerations
+    ''' <summary>
+    ''' The language codes that the settings hold as SelectedLanguage.
+    ''' </summary>
+    Public Class ENUM_LANGUAGE
+        Public Const LANG_DE As String = "de"
+        Public Const LANG_EN As String = "en"
+    End Class
+End Namespace

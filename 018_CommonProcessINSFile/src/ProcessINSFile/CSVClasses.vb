@@ -245,7 +245,7 @@ Namespace ProcessINSFile
         Public Property Name As String
         Public Property NumberOfItems As Integer
         Public Property Items As New List(Of String)
-        Public Property TolItems As New List(Of CSV_TOL)
+        Public Property TolItems As New CSV_TOLs
         Public Property IsMirroredAlready As Boolean
 
         ''' <summary>

@@ -433,9 +433,9 @@ Partial Public Class ClsCSVFeature
                 End If
                 Dim AlignCmnd As AlignCmnd = RPSAlignmentFeature.WKSAlignment.Cmd321Align.AlignmentCommand
                 Select Case RPSAlignmentFeature.IsLevelFeature
-                    Case o321AlignmentFeature.IS_LEVEL_FEATURE.LEVEL_FEAT,
-                                o321AlignmentFeature.IS_LEVEL_FEATURE.LEVEL_AND_ROTATE_FEAT,
-                                o321AlignmentFeature.IS_LEVEL_FEATURE.LEVEL_AND_ORIGIN_FEAT
+                    Case o321AlignmentFeature.IS_LEVEL_FEATURE.LEVEL_FEAT1,
+                                o321AlignmentFeature.IS_LEVEL_FEATURE.LEVEL_FEAT2,
+                                o321AlignmentFeature.IS_LEVEL_FEATURE.LEVEL_FEAT3
                         Select Case AlignCmnd.IterativeLevelAxis
                             Case PAXISTYPE.X_AXIS_TYPE : RPSAlignmentFeature.AdjustAxisList.Add("X")
                             Case PAXISTYPE.Y_AXIS_TYPE : RPSAlignmentFeature.AdjustAxisList.Add("Y")
@@ -443,8 +443,8 @@ Partial Public Class ClsCSVFeature
                         End Select
                 End Select
                 Select Case RPSAlignmentFeature.IsRotateFeature
-                    Case o321AlignmentFeature.IS_ROTATE_FEATURE.ROTATE_FEAT,
-                                o321AlignmentFeature.IS_ROTATE_FEATURE.LEVEL_AND_ROTATE_FEAT
+                    Case o321AlignmentFeature.IS_ROTATE_FEATURE.ROTATE_FEAT1,
+                                o321AlignmentFeature.IS_ROTATE_FEATURE.ROTATE_FEAT2
                         Select Case AlignCmnd.IterativeRotateAxis
                             Case PAXISTYPE.X_AXIS_TYPE : RPSAlignmentFeature.AdjustAxisList.Add("X")
                             Case PAXISTYPE.Y_AXIS_TYPE : RPSAlignmentFeature.AdjustAxisList.Add("Y")

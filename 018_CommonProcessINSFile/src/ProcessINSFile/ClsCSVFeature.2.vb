@@ -255,6 +255,21 @@ Namespace ProcessINSFile
         End Property
 
         ''' <summary>
+        ''' Removes the group of the selected item, with all that was written into it, from the
+        ''' routine. CanExecute has given the item the wrapper of its group command.
+        ''' </summary>
+        Private Sub _Me_RemoveVectorPointsFromPCD(obj As Object)
+            Try
+                Dim PropertyGridEntry As WpfCustomControlLib.SimplePropertyGrid.PropertyEntry = TryCast(obj, WpfCustomControlLib.SimplePropertyGrid.PropertyEntry)
+                If PropertyGridEntry Is Nothing OrElse PropertyGridEntry.Value Is Nothing Then Exit Sub
+                Dim wStartGroup As Common.PCDWrapper.ClsCommandWrapper = TryCast(CallByName(PropertyGridEntry.Value, "WStartGroup", CallType.Get), Common.PCDWrapper.ClsCommandWrapper)
+                wStartGroup?.Uid.Group?.Delete()
+            Catch ex As System.Exception
+                MessageBox.Show(ex.Message, $"{ConstClassName} - {NameOf(_Me_RemoveVectorPointsFromPCD)}", MessageBoxButton.OK, MessageBoxImage.Warning)
+            End Try
+        End Sub
+
+        ''' <summary>
         ''' Runs a command stored as a property value in the grid, so the grid can offer nested
         ''' actions of the feature.
         ''' </summary>

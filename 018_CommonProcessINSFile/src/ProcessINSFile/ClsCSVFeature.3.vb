@@ -21,7 +21,7 @@ Namespace ProcessINSFile
         ''' </summary>
         Public Function Berechne_AlleVWLochPunkteInCADReference(theoProbeRad As Double, prehit As Double) As Common.ProcessINSFile.VWLochmessung.ClsVWLochMessung
             Dim CSVFeature As ClsCSVFeature = Me
-            Dim mathatt As Common.Math.ClsMathAttributes = CSVFeature.MathAttibutesMTA
+            Dim mathatt As ClsMathAttributes = CSVFeature.MathAttibutesMTA
             Dim loccenter As Common.Math.SOLLETIX.Point = mathatt.FeatureCenterCAD
             Dim locfeaturevektor As Common.Math.SOLLETIX.Structures.Vektor3 = mathatt.FeatureVektorCAD.Normalize
             Dim locorientvektor As Common.Math.SOLLETIX.Structures.Vektor3 = mathatt.FeatureOrientVektorCAD.Normalize

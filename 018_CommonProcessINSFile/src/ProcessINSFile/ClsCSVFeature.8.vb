@@ -180,14 +180,14 @@ Namespace ProcessINSFile
                     End If
                     Return False
                 ElseIf Me.IppDmsFeature IsNot Nothing Then
-                    Return IppDMSServiceLibrary.VerifyIf.IsSupportedIppDMS(Me.CSVFeatureType)
+                    Return VerifyIf.IsSupportedIppDMS(Me.CSVFeatureType)
                 Else
                     Select Case CSVSettings.Firma
                         Case ENUM_COMPANIES.IXVIVAN
-                            Return IppDMSServiceLibrary.VerifyIf.IsSupportedFeatureForIXVIVAN(Me.CSVFeatureType)
+                            Return VerifyIf.IsSupportedFeatureForIXVIVAN(Me.CSVFeatureType)
 
                         Case ENUM_COMPANIES.Daimler
-                            Return IppDMSServiceLibrary.VerifyIf.IsSupportedFeatureForDAIMLER(Me.CSVFeatureType)
+                            Return VerifyIf.IsSupportedFeatureForDAIMLER(Me.CSVFeatureType)
 
                         Case ENUM_COMPANIES.LANROMEX
                             Select Case Me.CSVFeatureType
@@ -201,7 +201,7 @@ Namespace ProcessINSFile
                         Case ENUM_COMPANIES.GM
                             ' GM is checked against PCDFeatureFeatureType, while the other
                             ' companies use CSVFeatureType.
-                            Return IppDMSServiceLibrary.VerifyIf.IsSupportedFeatureForGM(Me.PCDFeatureFeatureType)
+                            Return VerifyIf.IsSupportedFeatureForGM(Me.PCDFeatureFeatureType)
                         Case ENUM_COMPANIES.PSA, ENUM_COMPANIES.Stellantis, ENUM_COMPANIES.VOLVO
 
                             ' A feature measured inside a contour point is supported before its

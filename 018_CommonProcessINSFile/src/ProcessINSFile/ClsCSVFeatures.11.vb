@@ -617,7 +617,7 @@ Namespace ProcessINSFile
 
                                     Else
                                         ' es gibt ein feature mit dem namen gleich OPR Feature - dann markiere das Originale OPR als Löschen.
-                                        Dim CSVOPROriginal As ICSVOPR = TryCast(listWithMirrored(listWithMirrored.Count - 1), ICSVOPR)
+                                        Dim CSVOPROriginal As CSV_OPR = TryCast(listWithMirrored(listWithMirrored.Count - 1), CSV_OPR)
                                         If CSVOPROriginal IsNot Nothing Then CSVOPROriginal.IsMarkedForMirrorButExistsAlreadyInCSVList = True
 
                                     End If

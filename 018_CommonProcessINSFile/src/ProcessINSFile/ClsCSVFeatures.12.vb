@@ -443,7 +443,7 @@ Namespace ProcessINSFile
                 If TypeOf csvCommand Is ClsCSVFeature Then
                     Dim curCSVFeature As ClsCSVFeature = CType(csvCommand, ClsCSVFeature)
                     If curCSVFeature.IppDmsFeature?.IPESingle IsNot Nothing Then
-                        Dim locCalcEl As ClsCalculationElement = curCSVFeature.IppDmsFeature.IPESingle.CalculatedElement
+                        Dim locCalcEl As IppDMSServiceLibraryNS.IppDmsNS.ClsCalculationElement = curCSVFeature.IppDmsFeature.IPESingle.CalculatedElement
                     End If
                 End If
 

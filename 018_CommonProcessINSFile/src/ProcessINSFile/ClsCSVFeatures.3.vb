@@ -434,7 +434,7 @@ Partial Public Class ClsCSVFeatures
             If locCSVFeature.CSVFeatureName.StartsWith("R"c) Then
                 Dim curMirroredFeature As New ClsCSVFeature
                 'get the mirrored feature.
-                curMirroredFeature.CSVFeatureName = String.Concat(CType("L", ReadOnlySpan(Of Char)), locCSVFeature.CSVFeatureName.AsSpan(1))
+                curMirroredFeature.CSVFeatureName = "L" & locCSVFeature.CSVFeatureName.Substring(1)
                 ' Negated values are written with invariant formatting and padded to the original
                 ' column width, so the columns stay aligned. For example, "  123.45" in an
                 ' 8-character column becomes " -123.45". PadLeft never shortens a longer value.
@@ -471,7 +471,7 @@ Partial Public Class ClsCSVFeatures
             ' an empty string.
             Select Case sCSVFeatureNameToMirror.Substring(0, 1)
                 Case "R"
-                    locNewCSVFeatureID = String.Concat(CType("L", ReadOnlySpan(Of Char)), sCSVFeatureNameToMirror.AsSpan(1))
+                    locNewCSVFeatureID = "L" & sCSVFeatureNameToMirror.Substring(1)
                 Case "C"
                     locNewCSVFeatureID = sCSVFeatureNameToMirror
             End Select
@@ -529,7 +529,7 @@ Partial Public Class ClsCSVFeatures
     Private Function FindSetByID(ByVal ID As String, ArrayList_Sets As ICSVFeatures) As CSV_SET
         FindSetByID = Nothing
         Try
-            For Each item In ArrayList_Sets
+            For Each item As Object In ArrayList_Sets
                 Dim curSet As CSV_SET = TryCast(item, CSV_SET)
                 If (curSet IsNot Nothing) Then
                     If (curSet.ID = ID) Then

@@ -410,7 +410,7 @@ Partial Public Class ClsCSVFeatures
 		MissingParametersForStandartPart = New List(Of ClsCSVFeature)
 		FeaturesThatExistsAlreadyInPP = New CollectionOfCSVFeatureThatExistsAlreadyInPP
 		DimensionCommandsWithUnsupportedERules = New List(Of CSV_OPR)
-		XMLHealingList_Groups = New List(Of PCDMISGroup)
+		XMLHealingList_Groups = New List(Of PCDMIS.PCDMISGroup)
 		IDsOfCSVFeaturesInCurrentPP = New List(Of String)
 		allCSVFeaturesThatDidNotImport = New List(Of ClsCSVFeature)
 		CSVFileHeader = New oCSVFileHeader
@@ -467,7 +467,7 @@ Partial Public Class ClsCSVFeatures
 		MissingParametersForStandartPart = New List(Of ClsCSVFeature)
 		FeaturesThatExistsAlreadyInPP = New CollectionOfCSVFeatureThatExistsAlreadyInPP
 		DimensionCommandsWithUnsupportedERules = New List(Of CSV_OPR)
-		XMLHealingList_Groups = New List(Of PCDMISGroup)
+		XMLHealingList_Groups = New List(Of PCDMIS.PCDMISGroup)
 		IDsOfCSVFeaturesInCurrentPP = New List(Of String)
 		allCSVFeaturesThatDidNotImport = New List(Of ClsCSVFeature)
 		CSVFileHeader = New oCSVFileHeader
@@ -537,7 +537,7 @@ Partial Public Class ClsCSVFeatures
 		MissingParametersForStandartPart = New List(Of ClsCSVFeature)
 		FeaturesThatExistsAlreadyInPP = New CollectionOfCSVFeatureThatExistsAlreadyInPP
 		DimensionCommandsWithUnsupportedERules = New List(Of CSV_OPR)
-		XMLHealingList_Groups = New List(Of PCDMISGroup)
+		XMLHealingList_Groups = New List(Of PCDMIS.PCDMISGroup)
 		IDsOfCSVFeaturesInCurrentPP = New List(Of String)
 		allCSVFeaturesThatDidNotImport = New List(Of ClsCSVFeature)
 		CSVFileHeader = New oCSVFileHeader

@@ -213,7 +213,7 @@ Namespace ProcessINSFile
                 ' connection code in the name overrides the type taken from CSVFeatureType.
                 Select Case CSVSettings.Firma
                     Case ENUM_COMPANIES.IXVIVAN, ENUM_COMPANIES.VW, ENUM_COMPANIES.GALVATEC
-                        Dim mst As String = curCSVFeature.MST
+                        Dim mst As String = curCSVFeature.MSTName
                         Dim verbindungskenner As String = String.Empty
                         ' Only names of exactly 14 characters carry the code, in the last two
                         ' characters (index 12, length 2). For example, "ABCDEFGHIJKLLD" gives
@@ -331,7 +331,7 @@ Namespace ProcessINSFile
                 ' checks CSVSettings.Firma when it strips quotes.
                 CSVSettings = CurrentCSVSettings
                 locAllCSVFeatures.CSVSettings = CurrentCSVSettings
-                Dim curSelectedLanguage As ENUM_LANGUAGE = CurrentCSVSettings.SelectedLanguage
+                Dim curSelectedLanguage As String = CurrentCSVSettings.SelectedLanguage
 
                 Dim sbStatusBarInfo As New ClsStatusBarInfo
                 sbStatusBarInfo.Operation = Operation

@@ -28,7 +28,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Leaves OPR unset. AdditionalInformation defaults to an empty string, not Nothing.
         ''' </summary>
-        Public Sub New(CSVFeature As ClsCSVFeature, Status As ENUM_STATUS, Type As ENUM_STATUS_TYPE, Description As String, Optional AdditionalInformation As String = "")
+        Public Sub New(CSVFeature As ClsCSVFeature, Status As ENUM_STATUS, Type As ENUM_STATUS_TYPE, Optional Description As String = "", Optional AdditionalInformation As String = "")
 
             _CSVFeature = CSVFeature
 
@@ -45,7 +45,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' Same as the other constructor, and also sets OPR.
         ''' </summary>
-        Public Sub New(_OPR As CSV_OPR, CSVFeature As ClsCSVFeature, Status As ENUM_STATUS, Type As ENUM_STATUS_TYPE, Description As String, Optional AdditionalInformation As String = "")
+        Public Sub New(_OPR As CSV_OPR, CSVFeature As ClsCSVFeature, Status As ENUM_STATUS, Type As ENUM_STATUS_TYPE, Optional Description As String = "", Optional AdditionalInformation As String = "")
 
             OPR = _OPR
 

@@ -162,3 +162,83 @@ Namespace ProcessINSFile
         Public Property StrategyName As String
     End Class
 End Namespace
+
+Namespace ProcessINSFile
+    ''' <summary>
+    ''' The tolerances of a tolerance group.
+    ''' </summary>
+    <Serializable>
+    Public Class CSV_TOLs
+        Inherits List(Of CSV_TOL)
+
+        Public Function FindByType(sType As String) As CSV_TOL
+            Return Me.FirstOrDefault(Function(t) String.Equals(t.Type, sType))
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Finds a line record of the plan by its name (exact, case-sensitive).
+    ''' </summary>
+    Public Class MyCSV_MSTPredicate
+        Private ReadOnly _ID As String
+
+        Public Sub New(ID As String)
+            _ID = ID
+        End Sub
+
+        Public Function CompareNames(MST As oCSV_MST) As Boolean
+            Return String.Equals(MST.MSTName, _ID)
+        End Function
+    End Class
+
+    Public Class MyCSV_TXTPredicate
+        Private ReadOnly _ID As String
+
+        Public Sub New(ID As String)
+            _ID = ID
+        End Sub
+
+        Public Function CompareNames(TXT As CSV_TXT) As Boolean
+            Return String.Equals(TXT.Name, _ID)
+        End Function
+    End Class
+
+    Public Class MyCSV_TGPredicate
+        Private ReadOnly _ID As String
+
+        Public Sub New(ID As String)
+            _ID = ID
+        End Sub
+
+        Public Function CompareNames(TG As CSV_TG) As Boolean
+            Return String.Equals(TG.Name, _ID)
+        End Function
+    End Class
+
+    Public Class MyCSV_TOLPredicate
+        Private ReadOnly _ID As String
+
+        Public Sub New(ID As String)
+            _ID = ID
+        End Sub
+
+        Public Function CompareNames(TOL As CSV_TOL) As Boolean
+            Return String.Equals(TOL.Name, _ID)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Feature types of IXVIVAN plans, compared with a feature's routine type.
+    ''' </summary>
+    Public Enum enumFeatureType
+        MeaspointPP = 2001
+        ProfileLinePN
+        ProfileSurfacePN
+        OuterContourPN
+        InnerContourPN
+        CleaningPN
+        FillingGroovePN
+        CuttingThroughSlotPN
+        FDauschAreaPN
+    End Enum
+End Namespace

@@ -441,10 +441,10 @@ Namespace ProcessINSFile
         ''' ConvertToFormattedString
         ''' </summary>
         ''' <param name="sValue"></param>
-        ''' <param name="sDecimals"></param>
+        ''' <param name="Place"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function ConvertToFormattedString(sValue As String, sDecimals As String) As String Implements ICSVFeature.ConvertToFormattedString
+        Public Function ConvertToFormattedString(sValue As String, Place As String) As String Implements ICSVFeature.ConvertToFormattedString
             Dim MyReturn As String = String.Empty
             Dim MyOriginalProposedValue As String = sValue
 
@@ -463,7 +463,7 @@ Namespace ProcessINSFile
                 sValue = sValue.Replace(CChar(","), CChar("."))
                 Dim MyCultureInfo = Globalization.CultureInfo.CurrentCulture
                 '' // Den Dezimaltrennernzeichen entsprechend zurückgeben
-                MyReturn = Convert.ToDouble(sValue, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat).ToString("F" & sDecimals)
+                MyReturn = Convert.ToDouble(sValue, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat).ToString("F" & Place)
             Catch ex As Exception
                 Dim MyMethod As String = String.Format("{0} - {1}(sValue,sDecimals)", ConstClassName, "ConvertToFormattedString")
                 Call MessageBox.Show(String.Format("{0}{1}{1}{2}{1}{1}{3}", ex.Message, Environment.NewLine, MyOriginalProposedValue, Me.ID), MyMethod, MessageBoxButton.OK, MessageBoxImage.Warning)

@@ -562,6 +562,8 @@ Namespace ProcessINSFile
 			COMON = 1
 			LEFT_ONLY = 2
 			RIGHT_ONLY = 3
+			MEASURED = 4
+			NO_TEXT_FEATURE_STATUS = 5
 		End Enum
 
 		Protected _CSVFeature As ClsCSVFeature

@@ -228,7 +228,7 @@ Namespace ProcessINSFile
                         ProcessTOLItemLanromex()
 
                     Case ENUM_COMPANIES.DAIMLER
-                        ProcessTOLItemDaimler()
+                        ProcessTOLItemEvlelix()
 
                     Case ENUM_COMPANIES.GM
                         ProcessTOLItemGM()

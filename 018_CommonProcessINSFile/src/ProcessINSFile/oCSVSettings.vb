@@ -1294,6 +1294,7 @@ Namespace ProcessINSFile
 		Public Enum ENUM_BEREICH
 			PRESSWERK
 			PRODUKTION
+			FERTIGUNG
 		End Enum
 
 		''' <summary>
