@@ -242,3 +242,12 @@ Namespace ProcessINSFile
         FDauschAreaPN
     End Enum
 End Namespace
+
+Namespace ProcessINSFile
+    ''' <summary>
+    ''' The unique IDs of the routine commands that an operation wrote.
+    ''' </summary>
+    Public Class ClsUIDs
+        Inherits List(Of Common.PCDWrapper.ClsUID)
+    End Class
+End Namespace
