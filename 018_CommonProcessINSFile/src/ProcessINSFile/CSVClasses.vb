@@ -451,6 +451,14 @@ Namespace ProcessINSFile
 
     <Serializable>
     Public Class oParamPair
+        Public Sub New()
+        End Sub
+
+        Public Sub New(_ParamName As String, _ParamValue As String)
+            ParamName = _ParamName
+            ParamValue = _ParamValue
+        End Sub
+
         Public Property ParamName As String
         Public Property ParamValue As String
         Public Property ParamValueUnflipped As String

@@ -95,7 +95,7 @@ Namespace ProcessINSFile
 
     End Class
 
-    Public Class ClsVWStandardPart
+    Partial Public Class ClsVWStandardPart
         Inherits VW_HOLE 'VW_Hole
 
         Private _WrappedCmd As ClsCommandWrapper

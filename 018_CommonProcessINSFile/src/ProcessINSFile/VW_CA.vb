@@ -265,7 +265,7 @@ Namespace ProcessINSFile
             Try
                 ' In inside/outside case I, the alignment is looked up from this feature's own
                 ' command. This relies on an earlier Read_FromCommand_VWHoleFeature call.
-                If WriteCase = eWriteToCSVCase.INSIDEOUTSIDECase_I Then Feature.wCommandToFindAlignment = WrappedCmd
+                If WriteCase = ENUM_WRITECASE.UPDATE_FEATURE Then Feature.wCommandToFindAlignment = WrappedCmd
                 MyBase.Update_VWHoleFeature(cmd, CSVFeature)
 
                 ' The diameters are written only when VAR1 is flagged as changed. The flag is then

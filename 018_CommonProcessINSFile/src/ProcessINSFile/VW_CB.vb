@@ -137,7 +137,7 @@ Public Class VW_CB
 
         Dim bReturn As Boolean = False
         Try
-            If (WriteCase = eWriteCase.Case0_BoxPt0) Then
+            If (WriteCase = ENUM_WRITECASE.UPDATE_FEATURE) Then
                 Me.Feature.wCommandToFindAlignment = WrappedCmd
             End If
             MyBase.Update_VWHoleFeature(cmd, CSVFeature)

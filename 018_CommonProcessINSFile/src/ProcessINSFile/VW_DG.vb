@@ -161,7 +161,7 @@ Public Class VW_DG
         Try
 
             ' Only the alignment write case hands the wrapped command to the feature.
-            If Me.WriteCase = VWFeatureWriteCase.VWFeatureWriteCaseAlignment Then
+            If Me.WriteCase = ENUM_WRITECASE.UPDATE_FEATURE Then
                 Me.Feature.wCommandToFindAlignment = WrappedCmd
             End If
 

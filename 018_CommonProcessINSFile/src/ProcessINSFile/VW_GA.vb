@@ -96,9 +96,9 @@ Public Class VW_GA
                 Me.MP = .GetToolkitData("VWMP")
 
                 ' Read_VWFeature gets this object as theVWFeature and an empty qsAOF.
-                Me.Feature = ClsVWFeature.Read_VWFeature(qsAOF:="",
-                                                         actl:=cmd,
-                                                         theVWFeature:=Me,
+                Me.Feature = ClsVWFeature.Read_VWFeature("",
+                                                         cmd,
+                                                         Me,
                                                          VWFeatureToCompare:=VWFeatureToCompare)
 
                 Me.TheoDiameter = Read_DoubleValueFromTKCommand(.GetToolkitData("TheoDiameter"))
@@ -124,7 +124,7 @@ Public Class VW_GA
 
                 ' The search mode is stored as a number and cast to ENUM_SUCHLAUF; a fractional
                 ' value is rounded by CType.
-                Me.HOLE_Search = CType(Read_DoubleValueFromTKCommand(.GetToolkitData("HOLE_Search")), CommonEnumerations.oCSVSettings.ENUM_SUCHLAUF)
+                Me.HOLE_Search = CType(Read_DoubleValueFromTKCommand(.GetToolkitData("HOLE_Search")), oCSVSettings.ENUM_SUCHLAUF)
 
                 Me.HOLE_CheckStamped = Read_BooleanValueFromTKCommand(.GetToolkitData("HOLE_CheckStamped"))
                 Me.HOLE_CheckDistanceStamped = Read_DoubleValueFromTKCommand(.GetToolkitData("HOLE_CheckDistanceStamped"))
@@ -177,7 +177,7 @@ Public Class VW_GA
         Try
             ' This must run before the base update, so that Feature already holds the command
             ' captured by Read_VWGAFeature.
-            If WriteCase = ENUM_WRITE_FEATURE.INSERT_WHILE_TEACH Then
+            If WriteCase = ENUM_WRITECASE.NEW_CREATED_FEATURE Then
                 Feature.wCommandToFindAlignment = WrappedCmd
             End If
 
@@ -332,8 +332,8 @@ Public Class VW_GA
         Try
             With New ClsCSVFeature
 
-                Dim tmpCSVF As ClsCSVFeature = Feature.Convert_ToCSVFeature(vwfeature:=Me,
-                                                                            B1I3:=-1)
+                Dim tmpCSVF As ClsCSVFeature = Feature.Convert_ToCSVFeature(Me,
+                                                                            -1)
 
                 tmpCSVF.WrappedCmd = Me.WrappedCmd
 

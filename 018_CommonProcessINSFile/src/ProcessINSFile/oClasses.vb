@@ -150,13 +150,49 @@ Namespace ProcessINSFile
     ''' </summary>
     Public Class oAllDefaults_TELRILIN
         Public Property IsT1WrittenToTheCSVFile As Boolean
-        Public Property AA As New oAADefaults
+        Public Property AA As New AA
         Public Property DG As New oDGDefaults
         Public Property GA As New DG
     End Class
 
-    Public Class oAADefaults
+    Public Class AA
         Public Property TELRILIN_OFFSET_PROBING_PT_AA As String
+    End Class
+
+    ''' <summary>
+    ''' The TELRILIN strategy of a contour point (BA, BH), a hole (CB) or a standard part (LC)
+    ''' for the feature it is written for.
+    ''' </summary>
+    Public Class BA
+        Public Sub New(_Feature As VWContourPoint)
+            Feature = _Feature
+        End Sub
+
+        Public Property Feature As VWContourPoint
+    End Class
+
+    Public Class BH
+        Inherits BA
+
+        Public Sub New(_Feature As VWContourPoint)
+            MyBase.New(_Feature)
+        End Sub
+    End Class
+
+    Public Class CB
+        Public Sub New(_Feature As VW_CB)
+            Feature = _Feature
+        End Sub
+
+        Public Property Feature As VW_CB
+    End Class
+
+    Public Class LC
+        Public Sub New(_Feature As ClsVWStandardPart)
+            Feature = _Feature
+        End Sub
+
+        Public Property Feature As ClsVWStandardPart
     End Class
 
     ''' <summary>
