@@ -29,8 +29,8 @@ Public Class ViewModel_MainWindow
     Public Property DispatcherTimer_PP As System.Windows.Threading.DispatcherTimer
     Public Property VM_PCDConnect As ViewModel_PCDConnect
     Public Property VM_Settings As ViewModel_Settings
-    Public Property ForegroundBrush As System.Windows.Media.Brush = Windows.Media.Brushes.White
-    Public Property BackgroundBrush As System.Windows.Media.Brush = Windows.Media.Brushes.Magenta
+    Public Property ForegroundBrush As System.Windows.Media.Brush = System.Windows.Media.Brushes.White
+    Public Property BackgroundBrush As System.Windows.Media.Brush = System.Windows.Media.Brushes.Magenta
     Protected _MinWidth As Double = 0
     Public Property MinWidth() As Double
         Get
@@ -42,12 +42,12 @@ Public Class ViewModel_MainWindow
         End Set
     End Property
 
-    Protected _Window As Windows.Window
-    Public Property Window() As Windows.Window
+    Protected _Window As System.Windows.Window
+    Public Property Window() As System.Windows.Window
         Get
             Return _Window
         End Get
-        Set(ByVal value As Windows.Window)
+        Set(ByVal value As System.Windows.Window)
             _Window = value
             OnPropertyChanged("Window")
         End Set

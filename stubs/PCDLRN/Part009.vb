@@ -1,0 +1,19 @@
+' Stand-in for PC-DMIS's automation interface (PCDLRN): the members that part 009 calls.
+
+''' <summary>The application's event source that a client listens to (WithEvents).</summary>
+Partial Public Class ApplicationObjectEvents
+    Public Event OnOpenPartProgram(PartProg As PartProgram)
+End Class
+
+Partial Public Class Application
+
+    Private m_ApplicationEvents As ApplicationObjectEvents
+
+    Public ReadOnly Property ApplicationEvents As ApplicationObjectEvents
+        Get
+            If m_ApplicationEvents Is Nothing Then m_ApplicationEvents = New ApplicationObjectEvents()
+            Return m_ApplicationEvents
+        End Get
+    End Property
+
+End Class
