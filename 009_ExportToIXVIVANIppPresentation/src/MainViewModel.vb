@@ -11,7 +11,6 @@ Imports Common.EllaVel
 Imports System.Globalization
 Imports System.Threading
 Imports Common.WpfCustomControlLib
-Imports Common.WpfCustomControlLib.CustomMessageBox
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Data
@@ -1025,7 +1024,7 @@ Public Class MainViewModel
             If Not ExportToIXVIVANIpp.Process_IXVIVANIppHeader(_Cmds, _ENUM_ERROR_List) Then
                 If _ENUM_ERROR_List.Count > 0 Then
                     For Each i As IXVIVANIppExport.ENUM_ERROR In _ENUM_ERROR_List
-                        If (i = IXVIVANIppExport.ENUM_ERROR.ASSIGN_BMWIPP_INSPECTIONCATEGORY_DefinitionLabel_NOT_FOUND) Then
+                        If (i = IXVIVANIppExport.ENUM_ERROR.HEADER_INSPECTIONCATEGORY_MISSING) Then
                             IsHeaderLabelPresent = False
                             Dim _Message As SentMessagboxMessage = New SentMessagboxMessage(Localize.Tooltip.HeaderInformationNotFound, Localize.Caption.ErrorInMeasurementRoutine, MessageBoxButton.OK, MessageBoxImage.Error)
                             WeakReferenceMessenger.Default.Send(_Message)
@@ -1690,13 +1689,13 @@ Public Class MainViewModel
             ' notices and do not block.
             For Each E As IXVIVANIppExport.ENUM_ERROR In IXVIVANIppExport.ResultOfExportToIPP
                 Select Case E
-                    Case IXVIVANIppExport.ENUM_ERROR.HeaderDefinitionLabelNotFound
+                    Case IXVIVANIppExport.ENUM_ERROR.HEADER_COMMENT_NOT_FOUND
                         CustomMessageBox.Show($"The Header comment is missing.{vbCrLf}{vbCrLf}{Localize.Message.ExportToIXVIVANIppNotPossible}.", $"IXVIVANIpp Export - Header Comment not found", MessageBoxButton.OK, MessageBoxImage.Error)
                         _IsExportPossible = False
-                    Case IXVIVANIppExport.ENUM_ERROR.ExceptionThrown
+                    Case IXVIVANIppExport.ENUM_ERROR.EXCEPTION_FOUND
                         CustomMessageBox.Show($"An exception was thrown.{vbCrLf}{vbCrLf}The export to IXVIVANIpp is not possible.", $"IXVIVANIpp Export - Exception", MessageBoxButton.OK, MessageBoxImage.Error)
                         _IsExportPossible = False
-                    Case IXVIVANIppExport.ENUM_ERROR.UnSupportedFeatureType
+                    Case IXVIVANIppExport.ENUM_ERROR.UNSUPPORTED_FEATURETYPES_FOUND
                         If ExportToIXVIVANIpp.UnsupportedFeatureTypes.Count > 0 Then
                             Dim s_UnsupportedFeatureTypes = String.Join(","c, ExportToIXVIVANIpp.UnsupportedFeatureTypes).Replace(",", ", ")
                             ' The unsupported-types notice is suppressed only by IsSilentExport.
@@ -1706,14 +1705,14 @@ Public Class MainViewModel
                                 CustomMessageBox.Show($"{Localize.Message.TheseFeatureTypesAreNotSupported}:{vbCrLf}{vbCrLf}{s_UnsupportedFeatureTypes}", $"IXVIVANIpp Export - {Localize.Caption.UnsupportedFeatureTypes}", MessageBoxButton.OK, MessageBoxImage.Information)
                             End If
                         End If
-                    Case IXVIVANIppExport.ENUM_ERROR.HEADER_BMWIPP_FEATURE_LABEL_NOT_FOUND,
-                         IXVIVANIppExport.ENUM_ERROR.ASSIGN_BMWIPP_PARTNUMBER_DefinitionLabel_NOT_FOUND,
-                         IXVIVANIppExport.ENUM_ERROR.ASSIGN_BMWIPP_INSPECTIONCATEGORY_DefinitionLabel_NOT_FOUND
+                    Case IXVIVANIppExport.ENUM_ERROR.HEADER_BMWIPPHEADERLABEL_MISSING,
+                         IXVIVANIppExport.ENUM_ERROR.HEADER_PARTNUMBER_MISSING,
+                         IXVIVANIppExport.ENUM_ERROR.HEADER_INSPECTIONCATEGORY_MISSING
 
                         CustomMessageBox.Show($"Header information is missing in this measurement routine.{vbCrLf}{vbCrLf}These 3 PC-DMIS commands are mandatory for the export to IXVIVANIpp:{vbCrLf}{vbCrLf}BMWIPP_HEADER=LABEL/{vbCrLf}ASSIGN/BMWIPP_PARTNUMBER='Number'{vbCrLf}ASSIGN/BMWIPP_INSPECTIONCATEGORY='Category'", $"IXVIVANIpp Export - Header information is missing", MessageBoxButton.OK, MessageBoxImage.Error)
                         _IsExportPossible = False
 
-                    Case IXVIVANIppExport.ENUM_ERROR.CommandNotPresentInPartProgram
+                    Case IXVIVANIppExport.ENUM_ERROR.COMMAND_NOT_FOUND
                         If ExportToIXVIVANIpp.CommandNotPresentInPPList.Count > 0 Then
                             Dim s_UnsupportedFeatureTypes = String.Join(","c, ExportToIXVIVANIpp.CommandNotPresentInPPList).Replace(",", ", ")
                             If Not ExportToIXVIVANIpp.IsSilentFromCommandOrDialog Then

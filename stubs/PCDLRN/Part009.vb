@@ -17,3 +17,14 @@ Partial Public Class Application
     End Property
 
 End Class
+
+Partial Public Class PartProgram
+
+    ''' <summary>The routine's name, as Name.</summary>
+    Public ReadOnly Property _Name As String
+        Get
+            Return Name
+        End Get
+    End Property
+
+End Class
