@@ -56,8 +56,8 @@ Public Class ClsFeatures
                         ' The distance from NominalPoint to the foot of the measured point on the
                         ' nominal line is the deviation along the vector, independent of any
                         ' sideways offset.
-                        Dim _ProjectedPoint As Point = Point3.ProjectPointToLine(_NominalFeature.MeasuredPoint, New Line(_NominalFeature.NominalPoint, _NominalFeature.NominalVector))
-                        Dim _DeltaVektor As Point = _NominalFeature.NominalPoint - _ProjectedPoint
+                        Dim _ProjectedPoint As Common.Math.SOLLETIX.Point = Point3.ProjectPointToLine(_NominalFeature.MeasuredPoint, New Line(_NominalFeature.NominalPoint, _NominalFeature.NominalVector))
+                        Dim _DeltaVektor As Common.Math.SOLLETIX.Point = _NominalFeature.NominalPoint - _ProjectedPoint
 
 
                         ' The side is decided by IstGegenläufig on the projected point's position
@@ -103,8 +103,8 @@ Public Class ClsFeatures
 
         For Each _NominalFeature In Me
             If _NominalFeature.Delta IsNot Nothing Then
-                Dim _ProjectedPoint As Point = Point3.ProjectPointToLine(_NominalFeature.MeasuredPoint, New Line(_NominalFeature.NominalPoint, _VectorOfInterest))
-                Dim _DeltaVektor As Point = _NominalFeature.NominalPoint - _ProjectedPoint
+                Dim _ProjectedPoint As Common.Math.SOLLETIX.Point = Point3.ProjectPointToLine(_NominalFeature.MeasuredPoint, New Line(_NominalFeature.NominalPoint, _VectorOfInterest))
+                Dim _DeltaVektor As Common.Math.SOLLETIX.Point = _NominalFeature.NominalPoint - _ProjectedPoint
 
 
                 If _ProjectedPoint.ToVector.IstGegenläufig(_VectorOfInterest) Then

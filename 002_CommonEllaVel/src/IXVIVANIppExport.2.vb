@@ -187,7 +187,7 @@ Partial Public Class IXVIVANIppExport
             Trace.WriteLine($"  Lookup-Vorbereitung: {swSetup.Elapsed.TotalMilliseconds:F2} ms")
             Trace.WriteLine("+---------------------------------------------------------------------")
 
-            For Each _PP In wMRs
+            For Each _PP As ClsPPWrapper In wMRs
                 ct.ThrowIfCancellationRequested()
 
                 tmpStatusBarInfo.Message = $"{_PP.PP?.Name} …"

@@ -154,6 +154,7 @@ Partial Public Class IXVIVANIppExport
         READ_MEASPOINT_FROM_FEATURE_ERROR = 10
         IMBEDDED_INSPECTIONFILE_NOT_PRESENT = 11
         EXCEPTION_FOUND = 12
+        OLD_BMWIPP_LABEL_DefinitionLabel_NOT_FOUND = 13
     End Enum
 
     ''' <summary>

@@ -223,7 +223,7 @@ Public Class ClsFeature
             GetNominalFeature(FeatureDictionary)
             Ausgabesteuerung = New ClsAusgabesteuerung(FeatureDictionary)
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, ConstMethodName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, ConstMethodName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
         End Try
 
     End Sub
@@ -526,7 +526,7 @@ Public Class ClsFeature
             GetFormattedString = Number.ToString("F6", _CultureInfo).PadLeft(12)
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, "ClsImportIXVIVANIppCSVFileFromComment - Class Feature - GetFormattedString()", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, "ClsImportIXVIVANIppCSVFileFromComment - Class Feature - GetFormattedString()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
         End Try
     End Function
 
@@ -544,7 +544,7 @@ Public Class ClsFeature
             GetFormattedCoordinate = Number.ToString("F4", _CultureInfo).PadLeft(12)
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, "ClsImportIXVIVANIppCSVFileFromComment - Class Feature - GetFormattedCoordinate()", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, "ClsImportIXVIVANIppCSVFileFromComment - Class Feature - GetFormattedCoordinate()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
         End Try
     End Function
 
@@ -580,7 +580,7 @@ Public Class ClsFeature
             sReturn = sb.ToString()
 
         Catch ex As System.Exception
-            Windows.MessageBox.Show(ex.Message, "clsFeature - CreateFeatureLineForCSVExport()", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, "clsFeature - CreateFeatureLineForCSVExport()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             sReturn = String.Empty
         End Try
 
@@ -620,7 +620,7 @@ Public Class ClsFeature
             End If
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, "ClsImportIXVIVANIppCSVFileFromComment - Class Feature - ComputeRT()", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, "ClsImportIXVIVANIppCSVFileFromComment - Class Feature - ComputeRT()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
 
         End Try
     End Function
@@ -682,7 +682,7 @@ Public Class ClsFeature
         Catch ex As Exception
             ' This also catches the exceptions thrown by the item overload, for example when
             ' no alignment ID is found. The result then stays False.
-            Windows.MessageBox.Show(ex.Message, "clsFeature - GetMeasuredFeature()", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+            System.Windows.MessageBox.Show(ex.Message, "clsFeature - GetMeasuredFeature()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
         End Try
 
 
@@ -953,7 +953,7 @@ Public Class ClsFeature
             bresult = True
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, ConstMethodName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+            System.Windows.MessageBox.Show(ex.Message, ConstMethodName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
         End Try
 
         Return bresult
@@ -981,7 +981,7 @@ Public Class ClsFeature
                                        PCDLRN.ENUM_TRANSFORMATION_TYPES.POSITIONDATA_TRANSFORMATION)
             TransformPointToAlignment = New Point(myPointData)
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             TransformPointToAlignment = Nothing
         End Try
 
@@ -1008,7 +1008,7 @@ Public Class ClsFeature
                                        PCDLRN.ENUM_TRANSFORMATION_TYPES.VECTORDATA_TRANSFORMATION)
             TransformVectorToAlignment = New Vektor3(myPointData)
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             TransformVectorToAlignment = Nothing
         End Try
 
@@ -1113,7 +1113,7 @@ Public Class ClsFeature
 
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, ConstMethodName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+            System.Windows.MessageBox.Show(ex.Message, ConstMethodName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
 
         End Try
     End Function
@@ -1149,7 +1149,7 @@ Public Class ClsFeature
                 GetDoubleFromString = Convert.ToDouble(_nominalValue, CultureInfo.GetCultureInfo("en-US").NumberFormat)
             End If
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, ConstMethodName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, ConstMethodName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
 
         End Try
     End Function
@@ -1196,7 +1196,7 @@ Public Class ClsFeature
             End If
 
         Catch ex As Exception
-            Windows.MessageBox.Show(ex.Message, ConstMethodName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+            System.Windows.MessageBox.Show(ex.Message, ConstMethodName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
         End Try
     End Function
 
