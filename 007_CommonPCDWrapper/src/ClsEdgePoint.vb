@@ -1,6 +1,7 @@
 Imports System.Globalization
 Imports System.Windows
 Imports Common.Math.SOLLETIX
+Imports Point = Common.Math.SOLLETIX.Point
 
 ''' <summary>
 ''' An edge point keeps its surface vector in the inherited Vector and the edge direction
