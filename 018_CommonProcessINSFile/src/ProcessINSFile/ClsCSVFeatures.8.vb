@@ -213,7 +213,7 @@ Namespace ProcessINSFile
                 ' connection code in the name overrides the type taken from CSVFeatureType.
                 Select Case CSVSettings.Firma
                     Case ENUM_COMPANIES.IXVIVAN, ENUM_COMPANIES.VW, ENUM_COMPANIES.GALVATEC
-                        Dim mst As String = curCSVFeature.MST
+                        Dim mst As String = curCSVFeature.MSTName
                         Dim verbindungskenner As String = String.Empty
                         ' Only names of exactly 14 characters carry the code, in the last two
                         ' characters (index 12, length 2). For example, "ABCDEFGHIJKLLD" gives
@@ -316,7 +316,7 @@ Namespace ProcessINSFile
                                           CurrentCSVSettings As oCSVSettings,
                                           Operation As ENUM_OPERATION,
                                           Optional progress As IProgress(Of ClsStatusBarInfo) = Nothing,
-                                          Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+                                          Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
             Dim functionReturnValue As Boolean = False
             Dim curRowIndex As Integer
             Dim methodname As String = String.Format("{0} - {1}", ConstClassName, NameOf(Einlesen_CSVDatei))
@@ -331,7 +331,7 @@ Namespace ProcessINSFile
                 ' checks CSVSettings.Firma when it strips quotes.
                 CSVSettings = CurrentCSVSettings
                 locAllCSVFeatures.CSVSettings = CurrentCSVSettings
-                Dim curSelectedLanguage As ENUM_LANGUAGE = CurrentCSVSettings.SelectedLanguage
+                Dim curSelectedLanguage As String = CurrentCSVSettings.SelectedLanguage
 
                 Dim sbStatusBarInfo As New ClsStatusBarInfo
                 sbStatusBarInfo.Operation = Operation
@@ -418,7 +418,7 @@ Namespace ProcessINSFile
 
         End Function
 
-        Public Function Einlesen_FromIppDmsPlan(ByVal sInsDatei As String, ByRef locAllCSVFeatures As ClsCSVFeatures, CurrentCSVSettings As oCSVSettings, Operation As ENUM_OPERATION, Optional progress As IProgress(Of ClsStatusBarInfo) = Nothing, Optional cancellationToken As Threading.CancellationToken = Nothing) As Boolean
+        Public Function Einlesen_FromIppDmsPlan(ByVal sInsDatei As String, ByRef locAllCSVFeatures As ClsCSVFeatures, CurrentCSVSettings As oCSVSettings, Operation As ENUM_OPERATION, Optional progress As IProgress(Of ClsStatusBarInfo) = Nothing, Optional cancellationToken As System.Threading.CancellationToken = Nothing) As Boolean
             Dim methodname As String = $"{ConstClassName} {NameOf(Einlesen_FromIppDmsPlan)}"
             Dim functionReturnValue As Boolean = False
             Dim curRowIndex As Integer
