@@ -182,6 +182,8 @@ Public Class Application
       System.Windows.Application.Current.MainWindow = ExportToIXVIVANIppMainWindow
 
       Dim LocalizeCSVConverter As New Common.Localization.CSVConverterView.ViewModel.LocalizeCSV()
+      ' The wrappers of the PC-DMIS library read it from the application resources.
+      System.Windows.Application.Current.Resources("AppLocalize") = LocalizeCSVConverter
 
     Catch ex As Exception
       CustomMessageBox.Show(ex.Message, MessageTitle, MessageBoxButton.OK, MessageBoxImage.Warning)
