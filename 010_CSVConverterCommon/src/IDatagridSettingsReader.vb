@@ -3,4 +3,6 @@
 ''' </summary>
 Public Interface IDatagridSettingsReader
     Function GetSettings() As DatagridSettings
+    Property FileLoader As Global.CSVConverter.DataAccessFromXMLFile.XMLDataAccess.IXMLFileLoader
+    Property FilePath As String
 End Interface

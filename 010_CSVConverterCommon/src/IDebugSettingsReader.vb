@@ -3,4 +3,6 @@
 ''' </summary>
 Public Interface IDebugSettingsReader
     Function GetSettings() As DebugSettings
+    Property FileLoader As Global.CSVConverter.DataAccessFromXMLFile.XMLDataAccess.IXMLFileLoader
+    Property FilePath As String
 End Interface

@@ -3,4 +3,6 @@
 ''' </summary>
 Public Interface ISettingsReader
     Function GetSettings() As Object
+    Property FileLoader As Global.CSVConverter.DataAccessFromXMLFile.XMLDataAccess.IXMLFileLoader
+    Property FilePath As String
 End Interface

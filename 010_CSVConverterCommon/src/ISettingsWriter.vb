@@ -5,4 +5,6 @@ Imports Common.ProcessINSFile.ProcessINSFile
 ''' </summary>
 Public Interface ISettingsWriter
     Function SaveSettings(ByVal _Settings As oCSVSettings) As Boolean
+    Property FileLoader As Global.CSVConverter.DataAccessFromXMLFile.XMLDataAccess.IXMLFileLoader
+    Property FilePath As String
 End Interface

@@ -52,7 +52,7 @@ Public Class LogfileCSVImportWriter
     Private Shared LogfileFullNane As String = LocalApplicationDataDirectoryInfo.FullName & "\VerifyDistances_CSVImport_Logfile.txt"
 
 
-    Public Function CloseOpenFileStream() As Boolean
+    Public Function CloseOpenFileStream() As Boolean Implements CSVConverter.Common.ILogfileWriter.CloseOpenFileStream
         Dim ReturnValue As Boolean = False
         Dim Caption = $"{NameOf(LogfileCSVImportWriter)} - {NameOf(CloseOpenFileStream)}"
         Try

@@ -14,5 +14,12 @@ Partial Public Class XMLFileLoader
     Public Sub New(filePath As String)
         _filePath = filePath
     End Sub
+
+    ''' <summary>
+    ''' Reads the whole file at the stored path as text.
+    ''' </summary>
+    Public Function LoadFile() As String Implements IXMLFileLoader.LoadFile
+        Return IO.File.ReadAllText(_filePath)
+    End Function
 End Class
 End Namespace

@@ -1,4 +1,4 @@
-Namespace XMLDataAccess
+Namespace Global.CSVConverter.DataAccessFromXMLFile.XMLDataAccess
 
     ''' <summary>
     ''' Exposed through FileLoader by each settings reader, the settings writer and the log writer.
