@@ -12,13 +12,6 @@ Namespace Global.Common.MTObservableCollection
         Inherits ObservableCollection(Of T)
         Implements INotifyCollectionChanged
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(collection As IEnumerable(Of T))
-            MyBase.New(collection)
-        End Sub
-
         Public Shadows Event CollectionChanged As NotifyCollectionChangedEventHandler Implements INotifyCollectionChanged.CollectionChanged
 
         Protected Overrides Sub OnCollectionChanged(e As NotifyCollectionChangedEventArgs)

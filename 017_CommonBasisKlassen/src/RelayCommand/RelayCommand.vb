@@ -7,34 +7,10 @@ Namespace Global.Common.Helper.nRelayCommand
     ''' follows CommandManager.RequerySuggested.
     ''' </summary>
     Public Class RelayCommand
-        Implements ICommand
-
-        Private ReadOnly _Execute As Action(Of Object)
-        Private ReadOnly _CanExecute As Predicate(Of Object)
+        Inherits RelayCommand(Of Object)
 
         Public Sub New(execute As Action(Of Object), Optional canExecute As Predicate(Of Object) = Nothing)
-            If execute Is Nothing Then Throw New ArgumentNullException(NameOf(execute))
-            _Execute = execute
-            _CanExecute = canExecute
-        End Sub
-
-        Public Custom Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
-            AddHandler(value As EventHandler)
-                AddHandler CommandManager.RequerySuggested, value
-            End AddHandler
-            RemoveHandler(value As EventHandler)
-                RemoveHandler CommandManager.RequerySuggested, value
-            End RemoveHandler
-            RaiseEvent(sender As Object, e As EventArgs)
-            End RaiseEvent
-        End Event
-
-        Public Function CanExecute(parameter As Object) As Boolean Implements ICommand.CanExecute
-            Return _CanExecute Is Nothing OrElse _CanExecute(parameter)
-        End Function
-
-        Public Sub Execute(parameter As Object) Implements ICommand.Execute
-            _Execute(parameter)
+            MyBase.New(execute, canExecute)
         End Sub
     End Class
 
