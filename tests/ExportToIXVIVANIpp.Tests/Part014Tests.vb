@@ -31,6 +31,7 @@ Public Class Part014Tests
 
         Assert.Equal("<LayoutRoot />", File.ReadAllText(Path.Combine(parent.DirAppData, "AvalonDockLayout_Dev.config")))
         Assert.Equal("<Default />", File.ReadAllText(Path.Combine(parent.DirAppData, "AvalonDockLayout.config")))
+        Assert.Equal(2, Directory.GetFiles(parent.DirAppData).Length)
         Directory.Delete(parent.DirAppData, True)
     End Sub
 

@@ -32,7 +32,7 @@ Public Class Part015Tests
     End Class
 
     <Fact>
-    Public Sub PropertyErrorsFollowTheAnnotations()
+    Public Sub PropertyErrorsFollowTheAnnotationsAndFilenamesMustExist()
         Dim m As New ValidatedModel
         m.Name = ""
         Assert.True(m.HasErrors)
@@ -40,11 +40,7 @@ Public Class Part015Tests
         m.Name = "x"
         Assert.False(m.HasErrors)
         Assert.Null(m.GetErrors(NameOf(ValidatedModel.Name)))
-    End Sub
 
-    <Fact>
-    Public Sub FilenameMustExist()
-        Dim m As New ValidatedModel
         m.FileName = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".txt")
         Assert.Equal({"File does not exist"}, m.GetErrors(NameOf(ValidatedModel.FileName)).Cast(Of String)())
         Dim existing = Path.GetTempFileName()
