@@ -35,7 +35,15 @@ Public Class ClsStatusBarInfo
     Public Property Operation As Object
     Public Property ID_FeatOrPR As String
     Public Property Value As Integer
+    ''' <summary>Maximum of the first progress bar: the same value as ProgressbarOne.Maximum.</summary>
     Public Property PGBMaximum As Integer
+        Get
+            Return ProgressbarOne.Maximum
+        End Get
+        Set(value As Integer)
+            ProgressbarOne.Maximum = value
+        End Set
+    End Property
     Public Property IsIndeterminate As Boolean
     ''' <summary>True when the sender has set the values it means the receiver to use.</summary>
     Public Property HasAllDefined As Boolean
