@@ -975,7 +975,8 @@ Public Class ClsFeature
         Dim myPointData As PCDLRN.PointData = Nothing
 
         Try
-            ' On an exception the method returns Nothing.
+            ' The PointData is released in Finally on success and failure alike, after New
+            ' Point has read from it. On an exception the method returns Nothing.
             myPointData = _Point.ToPCDPointData()
             TransformThroughAlignments(myPointData, _wAlignForComputation, _wInitIDAlign,
                                        PCDLRN.ENUM_TRANSFORMATION_TYPES.POSITIONDATA_TRANSFORMATION)
@@ -983,6 +984,10 @@ Public Class ClsFeature
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             TransformPointToAlignment = Nothing
+        Finally
+            If myPointData IsNot Nothing Then
+                Common.Math.PCDPointDataExtensions.ReleasePointData(myPointData)
+            End If
         End Try
 
     End Function
@@ -1002,7 +1007,8 @@ Public Class ClsFeature
         Dim myPointData As PCDLRN.PointData = Nothing
 
         Try
-            ' Nothing is returned on an exception.
+            ' The PointData is released here in the same way as for points, and Nothing is
+            ' returned on an exception.
             myPointData = _Vector.ToPCDPointData()
             TransformThroughAlignments(myPointData, _wAlignForComputation, _wInitIDAlign,
                                        PCDLRN.ENUM_TRANSFORMATION_TYPES.VECTORDATA_TRANSFORMATION)
@@ -1010,6 +1016,10 @@ Public Class ClsFeature
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message, $"{ConstClassName} - {NAME_ROUTINE}", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             TransformVectorToAlignment = Nothing
+        Finally
+            If myPointData IsNot Nothing Then
+                Common.Math.PCDPointDataExtensions.ReleasePointData(myPointData)
+            End If
         End Try
 
     End Function
