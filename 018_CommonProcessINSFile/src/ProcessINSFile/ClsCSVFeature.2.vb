@@ -80,7 +80,7 @@ Namespace ProcessINSFile
                                                                                ' warning titled, for example, "ClsCSVFeature -
                                                                                ' Command_WriteVectorPointsToPCD", and the grid
                                                                                ' stays usable.
-                                                                               Windows.MessageBox.Show(ex.Message, Caption, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                                                                               System.Windows.MessageBox.Show(ex.Message, Caption, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
                                                                            End Try
                                                                        End Sub,
                                                        Function(obj As Object) As Boolean
@@ -255,6 +255,21 @@ Namespace ProcessINSFile
         End Property
 
         ''' <summary>
+        ''' Removes the group of the selected item, with all that was written into it, from the
+        ''' routine. CanExecute has given the item the wrapper of its group command.
+        ''' </summary>
+        Private Sub _Me_RemoveVectorPointsFromPCD(obj As Object)
+            Try
+                Dim PropertyGridEntry As WpfCustomControlLib.SimplePropertyGrid.PropertyEntry = TryCast(obj, WpfCustomControlLib.SimplePropertyGrid.PropertyEntry)
+                If PropertyGridEntry Is Nothing OrElse PropertyGridEntry.Value Is Nothing Then Exit Sub
+                Dim wStartGroup As Common.PCDWrapper.ClsCommandWrapper = TryCast(CallByName(PropertyGridEntry.Value, "WStartGroup", CallType.Get), Common.PCDWrapper.ClsCommandWrapper)
+                wStartGroup?.Uid.Group?.Delete()
+            Catch ex As System.Exception
+                MessageBox.Show(ex.Message, $"{ConstClassName} - {NameOf(_Me_RemoveVectorPointsFromPCD)}", MessageBoxButton.OK, MessageBoxImage.Warning)
+            End Try
+        End Sub
+
+        ''' <summary>
         ''' Runs a command stored as a property value in the grid, so the grid can offer nested
         ''' actions of the feature.
         ''' </summary>
@@ -292,7 +307,7 @@ Namespace ProcessINSFile
                                                                             SwitchCursor(Input.Cursors.Arrow)
                                                                             ' Errors from the nested command are caught here and
                                                                             ' shown as warnings instead of reaching the grid.
-                                                                            Windows.MessageBox.Show(ex.Message, Caption, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                                                                            System.Windows.MessageBox.Show(ex.Message, Caption, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
                                                                         End Try
                                                                     End Sub,
                                                        Function(obj As Object) As Boolean
@@ -345,7 +360,7 @@ Namespace ProcessINSFile
             Catch ex As System.Exception
                 ' A failure while switching the cursor is only shown as a warning and not
                 ' rethrown. The calling command therefore goes on with its own work.
-                WpfCustomControlLib.CustomMessageBox.Show(ex.Message, Caption, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Warning)
+                WpfCustomControlLib.CustomMessageBox.Show(ex.Message, Caption, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
 
         End Sub
