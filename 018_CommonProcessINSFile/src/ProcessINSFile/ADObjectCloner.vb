@@ -379,7 +379,7 @@ Namespace ProcessINSFile
             End If
 
             ' 3. Propagate cloned TG/TXT/MST into the FeatureInExecutionOrder items
-            For i As Integer = 0 To Math.Min(source.FeatureInExecutionOrder.Count, clonedOPR.FeatureInExecutionOrder.Count) - 1
+            For i As Integer = 0 To System.Math.Min(source.FeatureInExecutionOrder.Count, clonedOPR.FeatureInExecutionOrder.Count) - 1
                 ' Items are paired by index over the shorter list, which relies on Clone() keeping
                 ' FeatureInExecutionOrder in source order. Items beyond that length are left
                 ' untouched.

@@ -7,7 +7,7 @@ Namespace ProcessINSFile
     ''' does.
     ''' </summary>
     Public Function FindByFeat1(ID As String) As ChangeManager_ProfileDimensionCommand
-        For Each item In Me
+        For Each item As ChangeManager_ProfileDimensionCommand In Me
             If item.RefId1 = ID Then
                 Return item
             End If

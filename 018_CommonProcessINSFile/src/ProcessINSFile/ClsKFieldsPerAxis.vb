@@ -27,7 +27,7 @@ Namespace ProcessINSFile
                     ' Tokens must match exactly; unknown tokens and empty entries are ignored. If
                     ' several of IC/SC/CC appear, the last one wins for K2005.
                     Dim ArrStr As String() = _KFieldsItem.Split(";")
-                    For Each str In ArrStr
+                    For Each str As String In ArrStr
                         If Not String.IsNullOrEmpty(str) Then
                             Select Case str
                                 Case "IC"

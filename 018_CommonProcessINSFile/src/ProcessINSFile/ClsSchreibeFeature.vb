@@ -99,7 +99,7 @@ Namespace ProcessINSFile
                         Case OBTYPE.OBTYPE_CON, OBTYPE.OBTYPE_CYL
 
                             'Orientationsvektor
-                            .PutData(CSVFeature.MathAttibutesMTA.FeatureOrientVektorCAD().ToPCDPointData, PCDLRN.FDATA_TYPES.FDATA_ORIENTVEC, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "", PCDLRN.ENUM_PLANE_TYPE.PLANE_NONE)
+                            .PutData(CSVFeature.MathAttibutesMTA.FeatureOrientVektorCAD.ToPCDPointData, PCDLRN.FDATA_TYPES.FDATA_ORIENTVEC, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "", PCDLRN.ENUM_PLANE_TYPE.PLANE_NONE)
 
                             Dim PointOnSurface As Point = New Point(CSVFeature.DVar1, 0, 0)
                             Dim PointOnAxis As Point = New Point(CSVFeature.DVar2, 0, 0)
@@ -301,7 +301,7 @@ Namespace ProcessINSFile
                         Case OBTYPE.OBTYPE_CON
 
                             'Orientationsvektor
-                            .PutData(CSVFeature.MathAttibutesMTA.FeatureOrientVektorCAD().ToPCDPointData, PCDLRN.FDATA_TYPES.FDATA_ORIENTVEC, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "", PCDLRN.ENUM_PLANE_TYPE.PLANE_NONE)
+                            .PutData(CSVFeature.MathAttibutesMTA.FeatureOrientVektorCAD.ToPCDPointData, PCDLRN.FDATA_TYPES.FDATA_ORIENTVEC, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "", PCDLRN.ENUM_PLANE_TYPE.PLANE_NONE)
 
                             Dim PointOnSurface As Point = New Point(CSVFeature.DVar1, 0, 0)
                             Dim PointOnAxis As Point = New Point(CSVFeature.DVar2, 0, 0)

@@ -58,6 +58,11 @@ Namespace ProcessINSFile
       End Set
     End Property
 
+    ''' <summary>
+    ''' The section plane of the hole is taken directly from the CAD surface.
+    ''' </summary>
+    Property AutoDirect() As Boolean
+
 #End Region
 
   End Class

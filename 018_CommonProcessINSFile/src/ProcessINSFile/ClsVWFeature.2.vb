@@ -45,7 +45,7 @@ Namespace ProcessINSFile
 
                     oCmds.InsertionPointAfter(cmd)
                 End If
-                Dim Parent As FeaturesRPS = CSVFeature.Parent
+                Dim Parent As ClsCSVFeatures = CSVFeature.Parent
 
 
                 '2. CSVFeature verändert den PCDCMD
@@ -79,7 +79,7 @@ Namespace ProcessINSFile
                             Case ENUM_AUTOMOVE.SPECIAL
                                 ' A SPECIAL move on a VW hole or slot is stored as INPUT_Z_MINUS
                                 ' rather than SPECIAL.
-                                If Me.VerifyIf.IsVWHoleOrSlot("VW" & CSVFeature.MP) Then
+                                If VerifyIf.IsVWHoleOrSlot("VW" & CSVFeature.MP) Then
                                     cmd.PutToolkitData(CInt(ENUM_AUTOMOVE.INPUT_Z_MINUS), sDP & "AvoidanceMove")
                                 Else
                                     cmd.PutToolkitData(CInt(ENUM_AUTOMOVE.SPECIAL), sDP & "AvoidanceMove")
@@ -462,7 +462,7 @@ Namespace ProcessINSFile
                     ' Only the optical write mode gets these keys, and they carry no sDP prefix.
                     ' Hole and slot strategies are written as "3", all others as "2".
                     If Not CSVFeature.IsWrittenAs Is Nothing AndAlso CSVFeature.IsWrittenAs.IsWrittenAS = ClsWriteMode.ENUM_WRITTEN_AS.ESF_OPTICAL Then
-                        If Me.VerifyIf.IsVWHoleOrSlot(CSVFeature.GetMessStrategyNameFromCSVFeatureOrOPR()) Then
+                        If VerifyIf.IsVWHoleOrSlot(CSVFeature.GetMessStrategyNameFromCSVFeatureOrOPR()) Then
                             cmd.PutToolkitData("3", "MeasurementTypeOptTact") 'Lochmeß
                         Else
                             cmd.PutToolkitData("2", "MeasurementTypeOptTact") 'FormAllg

@@ -22,10 +22,10 @@ Namespace ProcessINSFile
                 Dim _CSV_Elem As New ClsCSVFeature With {.TG = New CSV_TG, .MST = New oCSV_MST, .CSVSettings = CSVSettings}
                 Dim _Firma As String = CSVSettings.Firma
 
-                Dim _VW_CA As ProcessIPDFile.ProcessIPDFile.VW_CA = TryCast(Parent, ProcessIPDFile.ProcessIPDFile.VW_CA)
-                Dim _VW_CB As ProcessIPDFile.ProcessIPDFile.VW_CB = TryCast(Parent, ProcessIPDFile.ProcessIPDFile.VW_CB)
-                Dim _VW_DG As ProcessIPDFile.ProcessIPDFile.VW_DG = TryCast(Parent, ProcessIPDFile.ProcessIPDFile.VW_DG)
-                Dim _VW_GA As ProcessIPDFile.ProcessIPDFile.VW_GA = TryCast(Parent, ProcessIPDFile.ProcessIPDFile.VW_GA)
+                Dim _VW_CA As VW_CA = TryCast(Parent, VW_CA)
+                Dim _VW_CB As VW_CB = TryCast(Parent, VW_CB)
+                Dim _VW_DG As VW_DG = TryCast(Parent, VW_DG)
+                Dim _VW_GA As VW_GA = TryCast(Parent, VW_GA)
                 Dim _VWStandardPart As ClsVWStandardPart = TryCast(Parent, ClsVWStandardPart)
 
                 ' MP takes characters 3 and 4 of the feature's MP, so "VWLE" gives "LE" and the
@@ -273,7 +273,7 @@ Namespace ProcessINSFile
                                 _CSV_Elem.MST.ParamPairs.Add(New oParamPair("TELRILIN_OFFSET_PROBING_PT", String.Format("{0,6:0.000}", _VWStandardPart.ShortDepth)))
                         End Select
 
-                        _CSV_Elem.MST.ParamPairs.Add(New oParamPair("TELRILIN_DIST_PLANE_PT", String.Format("{0,6:0.000}", _VWStandardPart.ArtifactBasePlaneSpacer)))
+                        _CSV_Elem.MST.ParamPairs.Add(New oParamPair("TELRILIN_DIST_PLANE_PT", String.Format("{0,6:0.000}", _VWStandardPart.BasePlaneSpacer)))
                         _CSV_Elem.MST.ParamPairs.Add(New oParamPair("TELRILIN_DIAMETER", String.Format("{0,6:0.000}", _VWStandardPart.ArtifactTheoDiameter)))
 
                         If Not String.IsNullOrEmpty(_VWStandardPart.ArtifactID) Then

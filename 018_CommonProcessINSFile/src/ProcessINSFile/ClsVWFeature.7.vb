@@ -388,7 +388,7 @@ Namespace ProcessINSFile
                         ' Currently selected Measurement Command's Alignment(e.g. {000}).
                         Cmd.Parent.InsertionPointAfter(Cmd)
                         Dim CurrentAlignment As PCDLRN.Command = Cmd.Parent.CurrentAlignment
-                        Dim currentAlignmentCmd As PCDLRN.AlignCmd = CurrentAlignment.AlignmentCommand
+                        Dim currentAlignmentCmd As PCDLRN.AlignCmnd = CurrentAlignment.AlignmentCommand
 
                         ' Actual thickness is read only for global thickness measurement commands.
                         ' Other types keep their previous ActlThickness.

@@ -425,7 +425,7 @@ Namespace ProcessINSFile
                     InputString = InputString.Replace(CChar(","), CChar("."))
 
                     If IsNumeric(InputString) Then
-                        MyReturn = Convert.ToDouble(InputString, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat)
+                        MyReturn = System.Convert.ToDouble(InputString, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat)
                     Else
                     End If
                 End If
@@ -463,7 +463,7 @@ Namespace ProcessINSFile
                 sValue = sValue.Replace(CChar(","), CChar("."))
                 Dim MyCultureInfo = Globalization.CultureInfo.CurrentCulture
                 '' // Den Dezimaltrennernzeichen entsprechend zurückgeben
-                MyReturn = Convert.ToDouble(sValue, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat).ToString("F" & Place)
+                MyReturn = System.Convert.ToDouble(sValue, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat).ToString("F" & Place)
             Catch ex As Exception
                 Dim MyMethod As String = String.Format("{0} - {1}(sValue,sDecimals)", ConstClassName, "ConvertToFormattedString")
                 Call MessageBox.Show(String.Format("{0}{1}{1}{2}{1}{1}{3}", ex.Message, Environment.NewLine, MyOriginalProposedValue, Me.ID), MyMethod, MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -503,7 +503,7 @@ Namespace ProcessINSFile
                     ' Unlike the single-value overload, a missing key or a non-numeric value
                     ' returns an empty string without any dialog.
                     If IsNumeric(InputString) Then
-                        MyReturn = Convert.ToDouble(InputString, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat).ToString("F" & sDecimals)
+                        MyReturn = System.Convert.ToDouble(InputString, Globalization.CultureInfo.GetCultureInfo("en-US").NumberFormat).ToString("F" & sDecimals)
                     Else
                     End If
                 End If
@@ -663,7 +663,7 @@ Namespace ProcessINSFile
                                                                                      ' attributes exist before Execute runs. Any other
                                                                                      ' EnumVWMP disables the command and leaves
                                                                                      ' TELRILINAttributes untouched.
-                                                                                     If Me.EnumVWMP = ClsCSVFeature.ENUM_VWMP.IG Then
+                                                                                     If Me.EnumVWMP = ENUM_VWMP.IG Then
                                                                                          If Me.TELRILINAttributes Is Nothing Then Me.TELRILINAttributes = New ClsTELRILINAttributes(Me) With {.IsExaminePlungedHole = True}
                                                                                          Return True
                                                                                      Else

@@ -28,6 +28,10 @@ Namespace ProcessINSFile
         Public Property ShortDepth As Double
         Public Property LongSpacer As Double
         Public Property ShortSpacer As Double
+        ''' <summary>
+        ''' The standard part (artifact) measured in the hole, if any.
+        ''' </summary>
+        Public Property ArtifactID As String
 
         ''' <summary>
         ''' Reads what all holes keep in their command: ID and unique ID, the VW feature, the
@@ -110,7 +114,6 @@ Namespace ProcessINSFile
     End Class
 
     Partial Public Class ClsVWStandardPart
-        Public Property ArtifactID As String
         Public Property ArtifactTheoDiameter As Double
         Public Property ArtifactMeasDiameter As Double
         Public Property ArtifactTheoVector As New oIJK

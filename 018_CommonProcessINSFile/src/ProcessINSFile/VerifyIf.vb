@@ -634,7 +634,7 @@ Public Class VerifyIf
             Dim CmdsWorkops As PCDLRN.Commands = Cmd.Parent
 
 
-            Dim oPP As PCDLRN.PartProgram = CmdsWorkops.Parent.Parent
+            Dim oPP As PCDLRN.PartProgram = CmdsWorkops.Parent
             Dim RPSCmd As PCDLRN.Command
 
             CmdsWorkops.InsertionPointAfter(Cmd)

@@ -33,6 +33,10 @@ Namespace ProcessINSFile
                 Return New Vektor3(I, J, K)
             End Get
         End Property
+
+        Public Shared Widening Operator CType(p As oPoint) As oXYZ
+            Return If(p Is Nothing, Nothing, New oXYZ With {.X = p.X, .Y = p.Y, .Z = p.Z})
+        End Operator
     End Class
 
     ''' <summary>
@@ -57,6 +61,10 @@ Namespace ProcessINSFile
         Public Property I As Double
         Public Property J As Double
         Public Property K As Double
+
+        Public Shared Widening Operator CType(v As oIJK) As Vektor3
+            Return If(v Is Nothing, Nothing, New Vektor3(v.I, v.J, v.K))
+        End Operator
     End Class
 
     <Serializable>
@@ -115,6 +123,7 @@ Namespace ProcessINSFile
         Public Property Name As String
         Public Property IsValid As Boolean
         Public Property IsReadFromAutomationReturnsZero As Boolean
+        Public Property IsRunoutpointFromAutomationIncorrect As Boolean
         Public Property Point As Point
         Public Property EdgeVector As Vektor3
         Public Property SurfaceVector As Vektor3
@@ -169,9 +178,71 @@ Namespace ProcessINSFile
         End Sub
 
         Public Property Feature As VWContourPoint
+
+        ''' <summary>
+        ''' The distances of the strategy, as the contour point's command keeps them (read into its
+        ''' design points).
+        ''' </summary>
+        Public ReadOnly Property TELRILIN_DIST_FORM_PT1 As Double
+            Get
+                Return Feature.DP1.TELRILIN_DIST_FORM_PT1
+            End Get
+        End Property
+
+        Public ReadOnly Property TELRILIN_DIST_FORM_PT2 As Double
+            Get
+                Return Feature.DP1.TELRILIN_DIST_FORM_PT2
+            End Get
+        End Property
+
+        Public ReadOnly Property TELRILIN_DIST_PRE_PROBING_PT1 As Double
+            Get
+                Return Feature.DP1.TELRILIN_DIST_PRE_PROBING_PT1
+            End Get
+        End Property
+
+        Public ReadOnly Property TELRILIN_DIST_PRE_PROBING_PT2 As Double
+            Get
+                Return Feature.DP1.TELRILIN_DIST_PRE_PROBING_PT2
+            End Get
+        End Property
+
+        Public ReadOnly Property TELRILIN_DIST_FORM_PT_BK As Double
+            Get
+                Return Feature.DP1.TELRILIN_DIST_FORM_PT_BK
+            End Get
+        End Property
+
+        Public ReadOnly Property TELRILIN_DIST_PRE_PROBING_PT_BK As Double
+            Get
+                Return Feature.DP1.TELRILIN_DIST_PRE_PROBING_PT_BK
+            End Get
+        End Property
+
+        Public ReadOnly Property TELRILIN_OFFSET_PROBING_PT As Double
+            Get
+                Return Feature.DP1.TELRILIN_OFFSET_PROBING_PT
+            End Get
+        End Property
     End Class
 
     Public Class BH
+        Inherits BA
+
+        Public Sub New(_Feature As VWContourPoint)
+            MyBase.New(_Feature)
+        End Sub
+    End Class
+
+    Public Class BF
+        Inherits BA
+
+        Public Sub New(_Feature As VWContourPoint)
+            MyBase.New(_Feature)
+        End Sub
+    End Class
+
+    Public Class BK
         Inherits BA
 
         Public Sub New(_Feature As VWContourPoint)

@@ -14,6 +14,11 @@ Namespace VWLochmessung
         Private Const ConstClassName As String = "ClsMP"
 
         ''' <summary>
+        ''' When True, the measuring points also write their debug elements into the routine.
+        ''' </summary>
+        Protected Shared Property DEBUG As Boolean
+
+        ''' <summary>
         ''' This is set to TRUE at the end of the LayoutMesspunkte()-Function called by ProcessINSFile.CalculateParameters()
         ''' </summary>
         Private _IsDoneLayoutMesspunkte As Boolean = False

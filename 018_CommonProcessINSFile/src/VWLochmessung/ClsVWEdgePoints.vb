@@ -383,7 +383,7 @@ Namespace VWLochmessung
             ' When there is nothing to pair against, the feature hits come back in their original
             ' order in a new list, and the flag stays False.
             If hits Is Nothing OrElse hits.Count = 0 OrElse featureHits.Count = 0 Then
-                For Each item In featureHits
+                For Each item As ClsVWHit In featureHits
                     sortedFeatureHits.Add(item)
                 Next
                 Return sortedFeatureHits

@@ -44,7 +44,7 @@ Public Class ClsVWHits : Inherits List(Of ClsVWHit)
         Get
             ' This returns Nothing when the resource is missing or of another type. It needs a
             ' running WPF Application.
-            Dim _Localize As LocalizeCSV = TryCast(Application.Current.TryFindResource(NameOf(AppLocalize)), LocalizeCSV)
+            Dim _Localize As LocalizeCSV = TryCast(System.Windows.Application.Current.TryFindResource("AppLocalize"), LocalizeCSV)
             Return _Localize
         End Get
     End Property

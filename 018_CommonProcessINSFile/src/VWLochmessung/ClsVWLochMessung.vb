@@ -1307,7 +1307,7 @@ Namespace VWLochmessung
             Const NameOfMethod As String = "GetCurrentTheoProbeRad"
             Dim MethodeloggingName As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, NameOfMethod)
             Try
-                If IsLaserProbeActive(Cmd) Then
+                If ProcessINSFile.VerifyIf.IsLaserProbeActive(Cmd) Then
                     Result = 0
                     Exit Function
                 Else

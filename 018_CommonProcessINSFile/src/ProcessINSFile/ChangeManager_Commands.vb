@@ -1,0 +1,198 @@
+Imports System.Windows
+Imports Common.PCDWrapper
+Imports Common.ProcessThePPCommands.ProcessThePPCommands
+
+Namespace ProcessINSFile
+    ''' <summary>
+    ''' A command of a VW feature that the change manager keeps (feature, alignment, move,
+    ''' dimension, comment).
+    ''' </summary>
+    Public Interface IChangeManagerCommand
+    End Interface
+
+    ''' <summary>
+    ''' The feature commands of a VW feature. ReadNominals keeps their nominal position and
+    ''' vector, RestoreNominals puts them back.
+    ''' </summary>
+    Public Class ChangeManager_FeatCmd
+        Inherits PCDCommandClass
+        Implements IChangeManagerCommand
+
+        Private ReadOnly _Nominals As New Dictionary(Of PCDLRN.Command, PCDLRN.PointData())
+
+        Public Sub New(Cmds As PCDCommandClass, CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD, CM_FeatCmds As ChangeManager_FeatCmds)
+            For Each c As PCDLRN.Command In Cmds
+                Add(c)
+            Next
+            Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
+            Me.CM_FeatCmds = CM_FeatCmds
+        End Sub
+
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+        Public Property CM_FeatCmds As ChangeManager_FeatCmds
+
+        Public Sub ReadNominals()
+            _Nominals.Clear()
+            For Each cmd As PCDLRN.Command In Me
+                If Not cmd.IsFeature Then Continue For
+                Dim p As New PCDLRN.PointData, v As New PCDLRN.PointData
+                cmd.FeatureCommand.GetData(p, PCDLRN.FDATA_TYPES.FDATA_CENTROID, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+                cmd.FeatureCommand.GetData(v, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+                _Nominals(cmd) = {p, v}
+            Next
+        End Sub
+
+        Public Sub RestoreNominals()
+            For Each kv In _Nominals
+                kv.Key.FeatureCommand.PutData(kv.Value(0), PCDLRN.FDATA_TYPES.FDATA_CENTROID, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+                kv.Key.FeatureCommand.PutData(kv.Value(1), PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+                kv.Key.ReDraw()
+            Next
+        End Sub
+    End Class
+
+    Public Class ChangeManager_FeatCmds
+        Inherits List(Of ChangeManager_FeatCmd)
+
+        Public Sub New(CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD)
+            Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
+        End Sub
+
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+    End Class
+
+    ''' <summary>
+    ''' The moves of a VW feature. ReadNominals keeps their positions, RestoreNominals puts them
+    ''' back.
+    ''' </summary>
+    Public Class ChangeManager_Move
+        Inherits PCDCommandClass
+        Implements IChangeManagerCommand
+
+        Private ReadOnly _Positions As New Dictionary(Of PCDLRN.Command, PCDLRN.PointData)
+
+        Public Sub New(Cmds As PCDCommandClass, CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD)
+            For Each c As PCDLRN.Command In Cmds
+                Add(c)
+            Next
+            Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
+        End Sub
+
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+
+        Public Sub ReadNominals()
+            _Positions.Clear()
+            For Each cmd As PCDLRN.Command In Me
+                Dim m As PCDLRN.MoveCmd = cmd.MoveCommand
+                If m IsNot Nothing Then _Positions(cmd) = New PCDLRN.PointData With {.X = m.XYZ.X, .Y = m.XYZ.Y, .Z = m.XYZ.Z}
+            Next
+        End Sub
+
+        Public Sub RestoreNominals()
+            For Each kv In _Positions
+                kv.Key.MoveCommand.XYZ = kv.Value
+                kv.Key.ReDraw()
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A flow-control command (label) of a VW feature.
+    ''' </summary>
+    Public Class ChangeManager_FlowCmdClass
+        Inherits PCDCommandClass
+        Implements IChangeManagerCommand
+
+        Public Sub New(Cmd As PCDLRN.Command, CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD)
+            Add(Cmd)
+            Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
+        End Sub
+
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+    End Class
+
+    ''' <summary>
+    ''' The trace-field commands of a VW feature.
+    ''' </summary>
+    Public Class ChangeManager_TraceFieldCmds
+        Inherits List(Of PCDLRN.Command)
+
+        Public Sub New(CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD)
+            Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
+        End Sub
+
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+    End Class
+
+    ''' <summary>
+    ''' The hits of a dimensioned feature.
+    ''' </summary>
+    Public Class ChangeManager_Hits
+        Inherits List(Of PCDLRN.Command)
+    End Class
+
+    ''' <summary>
+    ''' Base of the dimension commands that the change manager reads from the routine.
+    ''' </summary>
+    <Serializable>
+    Public Class ChangeManager_DimensionCommandBase
+        <NonSerialized> Protected _Uid As ClsUID
+
+        Public ReadOnly Property Uid As ClsUID
+            Get
+                Return _Uid
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' A distance dimension of a VW feature and the texts T1 to T3 that it carries.
+    ''' </summary>
+    <Serializable>
+    Public Class ChangeManager_DistanceDimensionCommand
+        Inherits ChangeManager_ProfileDimensionCommand
+
+        Public Sub New(command As PCDLRN.Command)
+            MyBase.New(command)
+        End Sub
+
+        Public Property T1 As String
+        Public Property T2 As String
+        Public Property T3 As String
+    End Class
+
+    <Serializable>
+    Public Class ChangeManager_DistanceDimensions
+        Inherits List(Of ChangeManager_DistanceDimensionCommand)
+
+        Public Function GetFirstDistanceDimensionCommand() As ChangeManager_DistanceDimensionCommand
+            Return FirstOrDefault()
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A location dimension of a VW feature: its start command and the dimensions of its axes.
+    ''' </summary>
+    <Serializable>
+    Public Class ChangeManager_LocationDimensionCommand
+        <NonSerialized> Private _Start As PCDLRN.Command
+
+        Public Property DIMENSION_START_LOCATION As PCDLRN.Command
+            Get
+                Return _Start
+            End Get
+            Set(value As PCDLRN.Command)
+                _Start = value
+            End Set
+        End Property
+
+        Public Property DIMENSION_X_LOCATION As PCDLRN.DimensionCmd
+        Public Property DIMENSION_Y_LOCATION As PCDLRN.DimensionCmd
+        Public Property DIMENSION_Z_LOCATION As PCDLRN.DimensionCmd
+    End Class
+
+    <Serializable>
+    Public Class ChangeManager_LocationDimensionCommands
+        Inherits List(Of ChangeManager_LocationDimensionCommand)
+    End Class
+End Namespace
