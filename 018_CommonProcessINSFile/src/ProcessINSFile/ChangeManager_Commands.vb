@@ -175,13 +175,13 @@ Namespace ProcessINSFile
     ''' </summary>
     <Serializable>
     Public Class ChangeManager_LocationDimensionCommand
-        <NonSerialized> Private _Start As PCDLRN.Command
+        <NonSerialized> Private _Start As PCDLRN.DimensionCmd
 
-        Public Property DIMENSION_START_LOCATION As PCDLRN.Command
+        Public Property DIMENSION_START_LOCATION As PCDLRN.DimensionCmd
             Get
                 Return _Start
             End Get
-            Set(value As PCDLRN.Command)
+            Set(value As PCDLRN.DimensionCmd)
                 _Start = value
             End Set
         End Property
