@@ -31,6 +31,15 @@ Partial Public Class Application
 
     Public Property Visible As Boolean
 
+    Friend m_LockObjectCount As Integer
+
+    ''' <summary>How many command objects this application has handed out.</summary>
+    Public ReadOnly Property LockObjectCount As Integer
+        Get
+            Return m_LockObjectCount
+        End Get
+    End Property
+
 End Class
 
 Public Interface IPartPrograms
@@ -110,7 +119,7 @@ Partial Public Class PartPrograms
 
     ''' <summary>Starts a new, empty routine (with its startup alignment) and makes it active.</summary>
     Public Function Add(Name As String, Units As UNITTYPE, Machine As String, ProbeFile As String) As PartProgram Implements IPartPrograms.Add
-        Dim pp As New PartProgram(Me, Name, Units, Machine, ProbeFile)
+        Dim pp As New PartProgram(Me, Name)
         m_List.Add(pp)
         m_Application.m_ActivePartProgram = pp
         Return pp
@@ -120,7 +129,7 @@ Partial Public Class PartPrograms
         Return Add(Name, Units, Machine, ProbeFile)
     End Function
 
-    Friend Sub Remove(pp As PartProgram)
+    Friend Sub RemoveProgram(pp As PartProgram)
         m_List.Remove(pp)
         If m_Application.m_ActivePartProgram Is pp Then m_Application.m_ActivePartProgram = m_List.LastOrDefault()
     End Sub
@@ -199,18 +208,21 @@ Partial Public Class PartPrograms
 
 End Class
 
+Public Interface IPartProgram
+    ReadOnly Property FullName As String
+    ReadOnly Property Commands As Commands
+End Interface
+
 ''' <summary>One measurement routine: its name and its ordered commands.</summary>
 Partial Public Class PartProgram
+    Implements IPartProgram
 
     Private ReadOnly m_Parent As PartPrograms
     Private ReadOnly m_Commands As Commands
 
-    Friend Sub New(parent As PartPrograms, name As String, units As UNITTYPE, machine As String, probeFile As String)
+    Friend Sub New(parent As PartPrograms, name As String)
         m_Parent = parent
         FullName = name
-        Me.Units = units
-        MachineName = machine
-        Me.ProbeFile = probeFile
         m_Commands = New Commands(Me)
         ' Every routine starts with its startup alignment.
         m_Commands.Add(OBTYPE.START_ALIGN, True).ID = "A0"
@@ -218,10 +230,7 @@ Partial Public Class PartProgram
     End Sub
 
     ''' <summary>Path and file name as given when the routine was made.</summary>
-    Public ReadOnly Property FullName As String
-    Public ReadOnly Property Units As UNITTYPE
-    Public ReadOnly Property MachineName As String
-    Public ReadOnly Property ProbeFile As String
+    Public ReadOnly Property FullName As String Implements IPartProgram.FullName
 
     Public ReadOnly Property Name As String
         Get
@@ -229,16 +238,7 @@ Partial Public Class PartProgram
         End Get
     End Property
 
-    Public ReadOnly Property Path As String
-        Get
-            Dim dir As String = IO.Path.GetDirectoryName(FullName)
-            Return If(String.IsNullOrEmpty(dir), "", dir & IO.Path.DirectorySeparatorChar)
-        End Get
-    End Property
-
-    Public Property PartName As String
-
-    Public ReadOnly Property Commands As Commands
+    Public ReadOnly Property Commands As Commands Implements IPartProgram.Commands
         Get
             Return m_Commands
         End Get
@@ -265,13 +265,18 @@ Partial Public Class PartProgram
         End Get
     End Property
 
+    ''' <summary>The value the routine's last assignment to Name gives; Nothing when there is none.</summary>
+    Public Function GetVariableValue(Name As String) As Variable
+        Return m_Commands.Evaluate(Name, m_Commands.Count)
+    End Function
+
     Public Function Activate() As Boolean
         m_Parent.Application.m_ActivePartProgram = Me
         Return True
     End Function
 
     Public Function Close() As Boolean
-        m_Parent.Remove(Me)
+        m_Parent.RemoveProgram(Me)
         Return True
     End Function
 

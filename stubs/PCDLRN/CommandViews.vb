@@ -20,12 +20,6 @@ Partial Public Class FeatCmd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public Property ID As String Implements IFeatCmd.ID
         Get
             Return m_Command.ID
@@ -79,6 +73,11 @@ Partial Public Class FeatCmd
         Return True
     End Function
 
+    ''' <summary>Takes the hits set into the feature; in memory they are in it as set.</summary>
+    Public Function GenerateHits() As Boolean
+        Return m_NumHits > 0
+    End Function
+
     ''' <summary>The hit as set; Nothing when that hit was never set.</summary>
     Public Function GetHit(Index As Integer, HitType As FHITDATA_TYPES, DataSet As FDATA_DATASET, CoordSys As FDATA_COORDSYS, AlignID As String, Optional PlaneType As ENUM_PLANE_TYPE = ENUM_PLANE_TYPE.PLANE_NONE) As PointData
         Dim v() As Double = Nothing
@@ -117,12 +116,6 @@ Partial Public Class AlignCmnd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public ReadOnly Property ID As String
         Get
             Return m_Command.ID
@@ -131,6 +124,12 @@ Partial Public Class AlignCmnd
 
     Public Property CadToPartMatrix As New DmisMatrix
     Public Property MachineToPartMatrix As New DmisMatrix
+
+    ''' <summary>The ID of the alignment this one starts from.</summary>
+    Public Property InitID As String = ""
+
+    ''' <summary>For an iterative alignment: the label its loop starts at.</summary>
+    Public Property StartLabel As String = ""
 
 End Class
 
@@ -143,12 +142,6 @@ Partial Public Class DimensionCmd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public ReadOnly Property ID As String
         Get
             Return m_Command.ID
@@ -158,7 +151,6 @@ Partial Public Class DimensionCmd
     Public Property Nominal As Double
     Public Property Plus As Double
     Public Property Minus As Double
-    Public Property Measured As Double
     Public Property Feat1 As String = ""
     Public Property Feat2 As String = ""
 
@@ -175,12 +167,6 @@ Partial Public Class FlowControlCmd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
     Public Function SetLeftSideOfAssignment(Expression As String) As Boolean
         m_Left = Expression
         Return True
@@ -191,17 +177,17 @@ Partial Public Class FlowControlCmd
         Return True
     End Function
 
-    Public Function GetLeftSideOfAssignment() As String
+    Public Function GetLeftSideOfExpression() As String
         Return m_Left
     End Function
 
-    Public Function GetRightSideOfAssignment() As String
+    Public Function GetRightSideOfExpression() As String
         Return m_Right
     End Function
 
 End Class
 
-''' <summary>A comment: its lines of text.</summary>
+''' <summary>A comment: its lines of text, 1-based.</summary>
 Partial Public Class Comment
 
     Private ReadOnly m_Command As Command
@@ -211,15 +197,17 @@ Partial Public Class Comment
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property Command As Command
-        Get
-            Return m_Command
-        End Get
-    End Property
-
-    Public Function AddLine(Text As String) As Boolean
-        m_Lines.Add(Text)
+    Public Function SetLine(Index As Integer, Text As String) As Boolean
+        While m_Lines.Count < Index
+            m_Lines.Add("")
+        End While
+        m_Lines(Index - 1) = Text
         Return True
+    End Function
+
+    ''' <summary>The line; an empty string past the last one.</summary>
+    Public Function GetLine(Index As Integer) As String
+        Return If(Index >= 1 AndAlso Index <= m_Lines.Count, m_Lines(Index - 1), "")
     End Function
 
     Public ReadOnly Property Comment As String

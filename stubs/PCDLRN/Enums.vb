@@ -2,10 +2,11 @@
 ' Values are this stand-in's own, except where the code or its comments fix a number.
 
 Public Enum OBTYPE
+    COMMENT = 170
     DIMENSION_END_LOCATION = 2000
     DIMENSION_START_LOCATION = 2001
     END_ALIGN = 2002
-    MOVE_POINT = 2003
+    MOVE_POINT = 150
     OBTYPE_AUTO_PLANE = 2004
     OBTYPE_CIR = 2005
     OBTYPE_CON = 2006
@@ -66,13 +67,15 @@ Public Enum OBTYPE
     OB_TYPE_RLO_6L = 2058
     OB_TYPE_SYP = 2059
     OB_TYPE_USERDEF = 2060
-    OB_TYPE_VECTOR = 2061
+    OB_TYPE_VECTOR = 602
     PCD_CM_CSV_COP = 2062
     PCD_CM_ESFEATURE = 2063
     PCD_CM_HUTMUTTERENDE = 2064
     PCD_CM_HUTMUTTERSTART = 2065
     ROTATE_OFFSET_ALIGN = 2066
     START_ALIGN = 2067
+    TRACEFIELD = 1999
+    WORKPLANE = 1998
     TRANS_OFFSET_ALIGN = 2068
     otAlignFrom = 2069
     otENDALIGN = 2070
@@ -140,22 +143,23 @@ Public Enum ENUM_PLANE_TYPE
     ZPLUS = 9
 End Enum
 
+' The parts name the same six directions in three ways; the names of one direction share its value.
 Public Enum ENUM_AXIS_TYPE
-    ENUM_NEG_X_TYPE = 0
-    ENUM_NEG_Y_TYPE = 1
-    ENUM_NEG_Z_TYPE = 2
-    ENUM_X_TYPE = 3
-    ENUM_Y_TYPE = 4
-    ENUM_Z_TYPE = 5
-    XMINUS = 6
-    XPLUS = 7
-    X_AXIS_TYPE = 8
-    YMINUS = 9
-    YPLUS = 10
-    Y_AXIS_TYPE = 11
-    ZMINUS = 12
-    ZPLUS = 13
-    Z_AXIS_TYPE = 14
+    XPLUS = 0
+    XMINUS = 1
+    YPLUS = 2
+    YMINUS = 3
+    ZPLUS = 4
+    ZMINUS = 5
+    ENUM_X_TYPE = XPLUS
+    ENUM_NEG_X_TYPE = XMINUS
+    ENUM_Y_TYPE = YPLUS
+    ENUM_NEG_Y_TYPE = YMINUS
+    ENUM_Z_TYPE = ZPLUS
+    ENUM_NEG_Z_TYPE = ZMINUS
+    X_AXIS_TYPE = XPLUS
+    Y_AXIS_TYPE = YPLUS
+    Z_AXIS_TYPE = ZPLUS
 End Enum
 
 Public Enum FDATA_DATASET
@@ -227,7 +231,7 @@ Public Enum EVALUATION_TYPES
 End Enum
 
 Public Enum ENUM_CMD_TYPE
-    ctMove = 0
+    ctMove = 150
 End Enum
 
 Public Enum VARIABLE_TYPE_TYPES
@@ -331,5 +335,11 @@ End Enum
 Public Enum OpenRoutineStatus
     OPEN_FAILED = 0
     OPEN_SUCCESS = 1
+End Enum
+
+Public Enum PAXISTYPE
+    X_AXIS_TYPE = 0
+    Y_AXIS_TYPE = 1
+    Z_AXIS_TYPE = 2
 End Enum
 
