@@ -49,9 +49,9 @@ Public Class Application
       With IXVIVANIppExportViewModel.Localize
         ' messageToShow and msgBoxImage are set only in this case, and both are used only when
         ' ImbeddedInspectionFileNotPresent is True.
-        If IXVIVANIppExportViewModel.ExportToIXVIVANIpp.StatusInspectionFileComment = IXVIVANIppExport.ENUM_ERROR.NoImbeddedInspectionFileInOutputfile _
+        If IXVIVANIppExportViewModel.ExportToIXVIVANIpp.StatusInspectionFileComment = IXVIVANIppExport.ENUM_ERROR.IMBEDDED_INSPECTIONFILE_NOT_PRESENT _
         Then
-          messageToShow = $"{IXVIVANIppExportViewModel.Title}{Environment.NewLine}{Environment.NewLine}{IXVIVANIppExport.ENUM_ERROR.NoImbeddedInspectionFileInOutputfile.ToString}{Environment.NewLine}{Environment.NewLine}{.Message.ExportToIXVIVANIppNotPossible}."
+          messageToShow = $"{IXVIVANIppExportViewModel.Title}{Environment.NewLine}{Environment.NewLine}{IXVIVANIppExport.ENUM_ERROR.IMBEDDED_INSPECTIONFILE_NOT_PRESENT.ToString}{Environment.NewLine}{Environment.NewLine}{.Message.ExportToIXVIVANIppNotPossible}."
           msgBoxImage = System.Windows.MessageBoxImage.Error
           IXVIVANIppExportViewModel.ImbeddedInspectionFileNotPresent = True
         End If
@@ -67,7 +67,7 @@ Public Class Application
                                      MessageBoxButton.OK,
                                      msgBoxImage)
           Environment.Exit(-1)
-          Diagnostics.Debugger.Break()
+          System.Diagnostics.Debugger.Break()
         End If
 
         IXVIVANIppExportViewModel.Command_Loaded.Execute(Nothing)
@@ -148,7 +148,7 @@ Public Class Application
     Try
       ' The list includes this process, so a length above 1 means another copy with the same
       ' process name is already running.
-      Dim processes = Diagnostics.Process.GetProcessesByName(Diagnostics.Process.GetCurrentProcess.ProcessName)
+      Dim processes = System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)
 
       Dim MessageBoximage As ImageSource =
                 CustomMessageBox _
