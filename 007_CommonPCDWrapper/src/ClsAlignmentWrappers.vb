@@ -78,6 +78,11 @@ Public Class ClsDmisMatrixWrapper
     Public ReadOnly Property DmisMatrix As PCDLRN.DmisMatrix
     Public ReadOnly Property Name As String
 
+    ''' <summary>The wrapper stands where its coordinate system is asked for.</summary>
+    Public Shared Widening Operator CType(W As ClsDmisMatrixWrapper) As PCDLRN.DmisMatrix
+        Return W?.DmisMatrix
+    End Operator
+
     Public Function TransformDataForward(PointData As PCDLRN.PointData, TransformType As PCDLRN.ENUM_TRANSFORMATION_TYPES) As Boolean
         Return DmisMatrix.TransformDataForward(PointData, TransformType, PCDLRN.ENUM_PLANE_TYPE.PLANE_NONE)
     End Function

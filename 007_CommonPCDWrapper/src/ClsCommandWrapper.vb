@@ -3,15 +3,19 @@ Imports System.ComponentModel
 ''' <summary>
 ''' Wraps one PC-DMIS command: its ID, type, fields and typed views, the routine it belongs to and
 ''' the alignment it is measured in. Prev moves the wrapper itself to the previous command.
+''' The wrapper is itself a command of the routine: the one it wraps.
 ''' </summary>
 Public Class ClsCommandWrapper
+    Inherits PCDLRN.Command
     Implements PCDLRN.ICommand, INotifyPropertyChanged
 
     Public Sub New()
+        MyBase.New(Nothing)
     End Sub
 
     ''' <summary>Wrapping Nothing gives a wrapper without command or Uid.</summary>
     Public Sub New(_Cmd As PCDLRN.Command, Optional _WPP As ClsPPWrapper = Nothing)
+        MyBase.New(_Cmd)
         Cmd = _Cmd
         WPP = _WPP
         If _Cmd IsNot Nothing Then Uid = New ClsUID(_Cmd) With {.WrappedCmd = Me}
@@ -52,7 +56,7 @@ Public Class ClsCommandWrapper
         End Get
     End Property
 
-    Public Property ID As String Implements PCDLRN.ICommand.ID
+    Public Shadows Property ID As String Implements PCDLRN.ICommand.ID
         Get
             Return Cmd.ID
         End Get
@@ -63,31 +67,31 @@ Public Class ClsCommandWrapper
         End Set
     End Property
 
-    Public ReadOnly Property Type As PCDLRN.OBTYPE Implements PCDLRN.ICommand.Type
+    Public Shadows ReadOnly Property Type As PCDLRN.OBTYPE Implements PCDLRN.ICommand.Type
         Get
             Return Cmd.Type
         End Get
     End Property
 
-    Public ReadOnly Property Parent As PCDLRN.Commands Implements PCDLRN.ICommand.Parent
+    Public Shadows ReadOnly Property Parent As PCDLRN.Commands Implements PCDLRN.ICommand.Parent
         Get
             Return Cmd.Parent
         End Get
     End Property
 
-    Public ReadOnly Property IsTraceField As Boolean Implements PCDLRN.ICommand.IsTraceField
+    Public Shadows ReadOnly Property IsTraceField As Boolean Implements PCDLRN.ICommand.IsTraceField
         Get
             Return Cmd.IsTraceField
         End Get
     End Property
 
-    Public ReadOnly Property IsAlignment As Boolean
+    Public Shadows ReadOnly Property IsAlignment As Boolean
         Get
             Return Cmd.IsAlignment
         End Get
     End Property
 
-    Public ReadOnly Property IsComment As Boolean
+    Public Shadows ReadOnly Property IsComment As Boolean
         Get
             Return Cmd.IsComment
         End Get
@@ -100,13 +104,6 @@ Public Class ClsCommandWrapper
                     Return True
             End Select
             Return False
-        End Get
-    End Property
-
-    ''' <summary>An auto feature, measured by the machine on its own.</summary>
-    Public ReadOnly Property IsDCCFeature As Boolean
-        Get
-            Return Cmd.IsFeature AndAlso Cmd.Type.ToString().Contains("AUTO")
         End Get
     End Property
 
@@ -123,7 +120,7 @@ Public Class ClsCommandWrapper
         End Get
     End Property
 
-    Public ReadOnly Property AlignmentCommand As PCDLRN.AlignCmnd
+    Public Shadows ReadOnly Property AlignmentCommand As PCDLRN.AlignCmnd
         Get
             Return Cmd.AlignmentCommand
         End Get
@@ -138,9 +135,17 @@ Public Class ClsCommandWrapper
         End Get
     End Property
 
-    Public ReadOnly Property WComment As PCDLRN.Comment
+    ''' <summary>Nothing when the command is no comment.</summary>
+    Public ReadOnly Property WComment As ClsCommentWrapper
         Get
-            Return Cmd.CommentCommand
+            Return If(MyBase.IsComment, New ClsCommentWrapper(MyBase.CommentCommand), Nothing)
+        End Get
+    End Property
+
+    ''' <summary>Nothing when the command is no dimension.</summary>
+    Public ReadOnly Property WDimension As ClsDimensionCommandWrapper
+        Get
+            Return If(IsDimension, New ClsDimensionCommandWrapper(Me, WPP), Nothing)
         End Get
     End Property
 
@@ -179,37 +184,38 @@ Public Class ClsCommandWrapper
         End Get
     End Property
 
-    Public Function ReDraw() As Boolean
+    Public Shadows Function ReDraw() As Boolean
         Return Cmd.ReDraw()
     End Function
 
-    Public Function SetToggleString(ToggleIndex As Integer, FieldType As PCDLRN.ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
+    Public Shadows Function SetToggleString(ToggleIndex As Integer, FieldType As PCDLRN.ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
         Return Cmd.SetToggleString(ToggleIndex, FieldType, TypeIndex)
     End Function
 
-    Public Function SetExpression(Expression As String, FieldType As PCDLRN.ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
+    Public Shadows Function SetExpression(Expression As String, FieldType As PCDLRN.ENUM_FIELD_TYPES, TypeIndex As Integer) As Boolean
         Return Cmd.SetExpression(Expression, FieldType, TypeIndex)
     End Function
 
-    Public Function GetText(FieldType As PCDLRN.ENUM_FIELD_TYPES, TypeIndex As Integer) As String Implements PCDLRN.ICommand.GetText
+    Public Shadows Function GetText(FieldType As PCDLRN.ENUM_FIELD_TYPES, TypeIndex As Integer) As String Implements PCDLRN.ICommand.GetText
         Return Cmd.GetText(FieldType, TypeIndex)
     End Function
 
-    Public Function GetToolkitData(Key As String) As Object Implements PCDLRN.ICommand.GetToolkitData
+    Public Shadows Function GetToolkitData(Key As String) As Object Implements PCDLRN.ICommand.GetToolkitData
         Return Cmd.GetToolkitData(Key)
     End Function
 
-    Public Function SolveExpression(Expression As String) As PCDLRN.Variable Implements PCDLRN.ICommand.SolveExpression
+    Public Shadows Function SolveExpression(Expression As String) As PCDLRN.Variable Implements PCDLRN.ICommand.SolveExpression
         Return Cmd.SolveExpression(Expression)
     End Function
 
-    Public Sub GetUniqueID(ByRef SequenceNumber As Integer, ByRef PackageNumber As Integer)
+    Public Shadows Sub GetUniqueID(ByRef SequenceNumber As Integer, ByRef PackageNumber As Integer)
         Cmd.GetUniqueID(SequenceNumber, PackageNumber)
     End Sub
 
     ''' <summary>Moves this wrapper to the previous command; False at the start.</summary>
-    Public Function Prev() As Boolean
+    Public Shadows Function Prev() As Boolean
         If Not Cmd.Prev() Then Return False
+        MyBase.Prev()
         Uid = New ClsUID(Cmd) With {.WrappedCmd = Me}
         _WFeature = Nothing
         Return True
@@ -247,6 +253,65 @@ Public Class ClsMoveCommandWrapper
     Public ReadOnly Property WXYZ As Ppmodel.Point
         Get
             Return New Ppmodel.Point(MoveCmd.XYZ)
+        End Get
+    End Property
+
+End Class
+
+''' <summary>A comment command: its text and its lines.</summary>
+Public Class ClsCommentWrapper
+
+    Public Sub New(_CommentCmd As PCDLRN.Comment)
+        CommentCmd = _CommentCmd
+    End Sub
+
+    Public ReadOnly Property CommentCmd As PCDLRN.Comment
+
+    Public ReadOnly Property Comment As String
+        Get
+            Return CommentCmd.Comment
+        End Get
+    End Property
+
+    Public ReadOnly Property CommentLines As List(Of String)
+        Get
+            Dim t As String = Comment
+            Return If(t = "", New List(Of String), t.Split({vbCrLf}, StringSplitOptions.None).ToList())
+        End Get
+    End Property
+
+End Class
+
+''' <summary>A dimension command: the feature it refers to and, for a location dimension, its axis.</summary>
+Public Class ClsDimensionCommandWrapper
+    Inherits ClsCommandWrapper
+
+    Public Sub New(_Cmd As PCDLRN.Command, _WPP As ClsPPWrapper)
+        MyBase.New(_Cmd, _WPP)
+    End Sub
+
+    Public ReadOnly Property Feat1 As String
+        Get
+            Return DimensionCommand.Feat1
+        End Get
+    End Property
+
+    Public ReadOnly Property AxisLetter As String
+        Get
+            Return DimensionCommand.AxisLetter
+        End Get
+    End Property
+
+    ''' <summary>True for an axis line of a location dimension: a dimension behind its start, before its end.</summary>
+    Public ReadOnly Property IsLocationAxis As Boolean
+        Get
+            If Type = PCDLRN.OBTYPE.DIMENSION_START_LOCATION Then Return False
+            Dim c As PCDLRN.Command = GetCommandBefore()
+            Do While c IsNot Nothing AndAlso c.IsDimension AndAlso c.Type <> PCDLRN.OBTYPE.DIMENSION_END_LOCATION
+                If c.Type = PCDLRN.OBTYPE.DIMENSION_START_LOCATION Then Return Type <> PCDLRN.OBTYPE.DIMENSION_END_LOCATION
+                If Not c.Prev() Then Exit Do
+            Loop
+            Return False
         End Get
     End Property
 

@@ -9,6 +9,7 @@ Public Class ClsFeatureCommandWrapper
         FDATA_DIAMETER = 9001
         FDATA_SLOTD = 9002
         FDATA_SLOTL = 9003
+        FDATA_THICKNESS = 9004
     End Enum
 
     Public Sub New(_FeatCmd As PCDLRN.FeatCmd, _WParent As ClsCommandWrapper)
@@ -66,6 +67,25 @@ Public Class ClsFeatureCommandWrapper
         End Get
     End Property
 
+    ''' <summary>
+    ''' The safety distance after the feature: with an avoidance move both ways (3) the distance
+    ''' kept is the second one written; 0 otherwise.
+    ''' </summary>
+    Public ReadOnly Property AutoMoveDistance2 As Double
+        Get
+            Return If(AutoMoveType = 3, AutoMoveDistance, 0.0)
+        End Get
+    End Property
+
+    ''' <summary>The measured thickness of a thickness command.</summary>
+    Public ReadOnly Property Thickness As Double
+        Get
+            Dim pd As New PCDLRN.PointData
+            GetData(pd, ENUM_FDATA_TYPES.FDATA_THICKNESS, PCDLRN.FDATA_DATASET.FDATA_ACTDATA, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+            Return pd.X
+        End Get
+    End Property
+
     ''' <summary>The kind of avoidance move kept with the feature; 0 when none is.</summary>
     Public ReadOnly Property AutoMoveType As Integer
         Get
@@ -112,6 +132,10 @@ Public Class ClsPCDPointDataWrapper
     End Sub
 
     Public Property PointData As PCDLRN.PointData
+
+    Public Shared Widening Operator CType(W As ClsPCDPointDataWrapper) As PCDLRN.PointData
+        Return W?.PointData
+    End Operator
 
     Public Property X As Double
         Get

@@ -108,4 +108,11 @@ Public Class ClsAttachInfo
     Public ReadOnly Property AttachCommand As ClsCommandWrapper
     Public ReadOnly Property ParentPPFullName As String
 
+    ''' <summary>The prefix that the attach command gives the attached routine's IDs.</summary>
+    Public ReadOnly Property partProgramPrefix As String
+        Get
+            Return AttachCommand.GetText(CType(152, PCDLRN.ENUM_FIELD_TYPES), 0)
+        End Get
+    End Property
+
 End Class

@@ -31,6 +31,10 @@ Partial Public Class Application
 
     Public Property Visible As Boolean
 
+    ''' <summary>The host's version, as the client that starts it sets it; 0.0 until then.</summary>
+    Public Property MajorVersion As Integer
+    Public Property MinorVersion As Integer
+
     Friend m_LockObjectCount As Integer
 
     ''' <summary>How many command objects this application has handed out.</summary>
@@ -255,6 +259,9 @@ Partial Public Class PartProgram
             Return m_Parent.Application
         End Get
     End Property
+
+    ''' <summary>The arm (1 or 2) that new commands are measured with on a two-arm machine.</summary>
+    Public Property CurrentArm As Integer = 1
 
     Private m_CadModel As CadModel
 

@@ -295,4 +295,64 @@ Partial Public Class CadModel
         Return If(Filter = ENUM_CAD_GEOMETRY_FILTER_FLAGS.CAD_GEOMETRY_FILTER_SURFACE, ENUM_CAD_RESULT.CAD_POINTPROJECT, ENUM_CAD_RESULT.CAD_OK)
     End Function
 
+    Private Iterator Function AllPoints() As IEnumerable(Of CadPointOnSurfaceClass)
+        For Each st In m_PolyLineSets
+            For Each pl In st.m_Lines
+                For Each p In CType(pl.CadPoints, CadPointsOnSurfaceClass).m_Points
+                    Yield p
+                Next
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Where the line through X, Y, Z along I, J, K meets the surface: the model point nearest to
+    ''' the line gives the surface there (its tangent plane), and the line is cut with it. Fails
+    ''' when the model holds no points; with CAD_ITX_SLICE_ALL the hit counts as the primary
+    ''' of the alternatives along the line.
+    ''' </summary>
+    Public Function CADIntersectLine(X As Double, Y As Double, Z As Double, I As Double, J As Double, K As Double, Filter As ENUM_CAD_GEOMETRY_FILTER_FLAGS, VectorOption As ENUM_CAD_VECTOR_OPTION, BoundaryOption As ENUM_CAD_SURFACE_BOUNDARY_OPTION, Flags As ENUM_CAD_LINE_INTERSECT_FLAGS,
+                                     ByRef OutX As Double, ByRef OutY As Double, ByRef OutZ As Double, ByRef OutI As Double, ByRef OutJ As Double, ByRef OutK As Double, Handle As CadHandle) As ENUM_CAD_RESULT
+        Dim l As Double = System.Math.Sqrt(I * I + J * J + K * K)
+        Dim best As CadPointOnSurfaceClass = Nothing
+        Dim bestD As Double = Double.MaxValue
+        For Each p In AllPoints()
+            Dim t As Double = ((p.X - X) * I + (p.Y - Y) * J + (p.Z - Z) * K) / (l * l)
+            Dim d As Double = (p.X - X - t * I) ^ 2 + (p.Y - Y - t * J) ^ 2 + (p.Z - Z - t * K) ^ 2
+            If d < bestD Then bestD = d : best = p
+        Next
+        If best Is Nothing Then Return ENUM_CAD_RESULT.CAD_NO_GEOMETRY
+        Dim dn As Double = I * best.I + J * best.J + K * best.K
+        Dim s As Double = If(System.Math.Abs(dn) < 0.000000001, ((best.X - X) * I + (best.Y - Y) * J + (best.Z - Z) * K) / (l * l),
+                             ((best.X - X) * best.I + (best.Y - Y) * best.J + (best.Z - Z) * best.K) / dn)
+        OutX = X + s * I : OutY = Y + s * J : OutZ = Z + s * K
+        Dim sign As Double = If(VectorOption = ENUM_CAD_VECTOR_OPTION.ENUM_CAD_VECTOR_REVERSE, -1.0, 1.0)
+        OutI = sign * best.I : OutJ = sign * best.J : OutK = sign * best.K
+        Return If(Flags = ENUM_CAD_LINE_INTERSECT_FLAGS.CAD_ITX_SLICE_ALL, ENUM_CAD_RESULT.CAD_SUCCESS_FOUND_PRIMARY_ALT, ENUM_CAD_RESULT.CAD_OK)
+    End Function
+
+    ''' <summary>
+    ''' The model cut with the plane through X, Y, Z with normal I, J, K: of each polyline the points
+    ''' within Tolerance of the plane (and within CutoffDistance of X, Y, Z when that is above 0),
+    ''' laid onto the plane when ProjectPoints is set. Sorting and tessellation leave the held points as they are.
+    ''' </summary>
+    Public Function CADSliceEx(X As Double, Y As Double, Z As Double, I As Double, J As Double, K As Double, Tolerance As Double, ProjectPoints As Boolean, SortPolylines As Boolean, CutoffDistance As Double, TessellationFactor As Double) As CadPolyLinesOnSurface
+        Dim l As Double = System.Math.Sqrt(I * I + J * J + K * K)
+        Dim result As New CadPolyLinesOnSurfaceClass(Me)
+        For Each st In m_PolyLineSets
+            For Each pl In st.m_Lines
+                Dim cut As CadPolyLineOnSurfaceClass = Nothing
+                For Each p In CType(pl.CadPoints, CadPointsOnSurfaceClass).m_Points
+                    Dim d As Double = ((p.X - X) * I + (p.Y - Y) * J + (p.Z - Z) * K) / l
+                    If System.Math.Abs(d) > Tolerance Then Continue For
+                    If CutoffDistance > 0 AndAlso (p.X - X) ^ 2 + (p.Y - Y) ^ 2 + (p.Z - Z) ^ 2 > CutoffDistance ^ 2 Then Continue For
+                    Dim f As Double = If(ProjectPoints, d / l, 0.0)
+                    If cut Is Nothing Then cut = result.AddPolyLine()
+                    cut.AddPoint(p.X - f * I, p.Y - f * J, p.Z - f * K, p.I, p.J, p.K)
+                Next
+            Next
+        Next
+        Return result
+    End Function
+
 End Class

@@ -30,9 +30,18 @@ Partial Public Class FeatCmd
     End Property
 
     ''' <summary>Works the feature out from the data put into it; in memory the data stands as put.</summary>
-    Public Function Evaluate(EvalType As EVALUATION_TYPES) As Boolean
+    Public Function Evaluate(Optional EvalType As EVALUATION_TYPES = EVALUATION_TYPES.EVAluateCreate) As Boolean
         Return m_Command.Compute()
     End Function
+
+    ''' <summary>The nominal diameter, as put under FDATA_DIA1 into the theoretical data.</summary>
+    Public ReadOnly Property TheoDiam As Double
+        Get
+            Dim d, y, z As Double
+            Read(Key(FDATA_TYPES.FDATA_DIA1, FDATA_DATASET.FDATA_THEO), d, y, z)
+            Return d
+        End Get
+    End Property
 
     Private Shared Function Key(DataType As [Enum], DataSet As FDATA_DATASET) As String
         Return $"{DataType}|{CInt(DataSet)}"
@@ -122,6 +131,19 @@ Partial Public Class AlignCmnd
         End Get
     End Property
 
+    ''' <summary>A command can stand where its alignment view is given.</summary>
+    Public Shared Widening Operator CType(Align As AlignCmnd) As Command
+        Return If(Align Is Nothing, Nothing, New Command(Align.m_Command.Parent, Align.m_Command.m_Data))
+    End Operator
+
+    ''' <summary>For an offset alignment: the axis it works along.</summary>
+    Public Property AXIS As ENUM_AXIS_TYPE
+
+    ''' <summary>For an iterative alignment: the axes that its level, rotate and origin features set.</summary>
+    Public Property IterativeLevelAxis As PAXISTYPE
+    Public Property IterativeRotateAxis As PAXISTYPE
+    Public Property IterativeOriginAxis As PAXISTYPE
+
     Public Property CadToPartMatrix As New DmisMatrix
     Public Property MachineToPartMatrix As New DmisMatrix
 
@@ -142,10 +164,13 @@ Partial Public Class DimensionCmd
         m_Command = cmd
     End Sub
 
-    Public ReadOnly Property ID As String
+    Public Property ID As String
         Get
             Return m_Command.ID
         End Get
+        Set(value As String)
+            m_Command.ID = value
+        End Set
     End Property
 
     Public Property Nominal As Double
@@ -153,6 +178,9 @@ Partial Public Class DimensionCmd
     Public Property Minus As Double
     Public Property Feat1 As String = ""
     Public Property Feat2 As String = ""
+
+    ''' <summary>For an axis line of a location dimension: its axis (X, Y, Z, RT ...).</summary>
+    Public Property AxisLetter As String = ""
 
 End Class
 

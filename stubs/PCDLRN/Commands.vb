@@ -62,6 +62,28 @@ Partial Public Class Commands
         Return Cursor(d)
     End Function
 
+    ''' <summary>Adds a toolkit command, made by the add-in that CreationGuid names, as Add does.</summary>
+    Public Function AddByCreationGuid(CreationGuid As String, AutoPosition As Boolean) As Command
+        Dim c As Command = Add(OBTYPE.OB_TYPE_USERDEF, AutoPosition)
+        c.m_Data.CreationGuid = CreationGuid
+        Return c
+    End Function
+
+    ''' <summary>The command's number (1-based, as Item takes it); 0 when it is not in the routine.</summary>
+    Public Function IndexOf(Cmd As Command) As Integer
+        Return m_List.IndexOf(Cmd.m_Data) + 1
+    End Function
+
+    ''' <summary>Removes the commands from FromCmd to ToCmd, both included.</summary>
+    Public Function RemoveCommandRange(FromCmd As Command, ToCmd As Command) As Boolean
+        Dim a As Integer = m_List.IndexOf(FromCmd.m_Data), b As Integer = m_List.IndexOf(ToCmd.m_Data)
+        If a < 0 OrElse b < a Then Return False
+        For Each d In m_List.GetRange(a, b - a + 1)
+            RemoveData(d)
+        Next
+        Return True
+    End Function
+
     ''' <summary>By number (1-based) or by ID; Nothing when none matches.</summary>
     Public Function Item(NameOrNum As Object) As Command
         If TypeOf NameOrNum Is String Then
@@ -175,6 +197,9 @@ Friend Class CommandData
     Friend ReadOnly UniqueID As Integer
     Friend ID As String = ""
     Friend Marked As Boolean
+    ' Set for a toolkit command (AddByCreationGuid).
+    Friend CreationGuid As String
+    Friend Arm As ENUM_ARMASSIGNMENT = ENUM_ARMASSIGNMENT.NOTDEFINED
     Friend ReadOnly Texts As New Dictionary(Of String, String)
     Friend ReadOnly Toggles As New Dictionary(Of String, Integer)
     Friend ReadOnly Expressions As New Dictionary(Of String, String)
@@ -200,6 +225,55 @@ Partial Public Class Command
         m_Parent = parent
         m_Data = data
     End Sub
+
+    ''' <summary>A command that stands for the one Cmd is on (for wrappers of a command).</summary>
+    Protected Sub New(Cmd As Command)
+        If Cmd Is Nothing Then Return
+        m_Parent = Cmd.m_Parent
+        m_Data = Cmd.m_Data
+    End Sub
+
+    Public ReadOnly Property Application As Application
+        Get
+            Return m_Parent.Application
+        End Get
+    End Property
+
+    ''' <summary>The command before this one; Nothing at the start.</summary>
+    Public Function GetCommandBefore() As Command
+        Dim c As Command = Fixed()
+        Return If(c.Prev(), c, Nothing)
+    End Function
+
+    Public Sub SetMasterArm()
+        m_Data.Arm = ENUM_ARMASSIGNMENT.ARM1
+    End Sub
+
+    Public Sub SetSlaveArm()
+        m_Data.Arm = ENUM_ARMASSIGNMENT.ARM2
+    End Sub
+
+    Public Sub SetBothArms()
+        m_Data.Arm = ENUM_ARMASSIGNMENT.BOTHARMS
+    End Sub
+
+    Public ReadOnly Property MasterArm As Boolean
+        Get
+            Return m_Data.Arm = ENUM_ARMASSIGNMENT.ARM1
+        End Get
+    End Property
+
+    Public ReadOnly Property SlaveArm As Boolean
+        Get
+            Return m_Data.Arm = ENUM_ARMASSIGNMENT.ARM2
+        End Get
+    End Property
+
+    Public ReadOnly Property BothArms As Boolean
+        Get
+            Return m_Data.Arm = ENUM_ARMASSIGNMENT.BOTHARMS
+        End Get
+    End Property
 
     Public ReadOnly Property Parent As Commands Implements ICommand.Parent
         Get
@@ -358,6 +432,25 @@ Partial Public Class Command
             If n = "" Then Return (t >= 500 AndAlso t < 700) OrElse (t >= 1100 AndAlso t < 1200) OrElse t = 9235
             Return (n.StartsWith("OB_TYPE_") OrElse n.StartsWith("OBTYPE_")) AndAlso Not IsDimension AndAlso t <> OBTYPE.OB_TYPE_NO_TYPE AndAlso
                    Not n.Contains("GRP") AndAlso Not n.Contains("EV_RESULTS")
+        End Get
+    End Property
+
+    ''' <summary>An auto feature, measured by the machine on its own.</summary>
+    Public ReadOnly Property IsDCCFeature As Boolean
+        Get
+            Return IsFeature AndAlso TypeName.Contains("AUTO")
+        End Get
+    End Property
+
+    Public ReadOnly Property IsMove As Boolean
+        Get
+            Return TypeName.Contains("MOVE")
+        End Get
+    End Property
+
+    Public ReadOnly Property IsToolkitCommand As Boolean
+        Get
+            Return m_Data.CreationGuid IsNot Nothing
         End Get
     End Property
 

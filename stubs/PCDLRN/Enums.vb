@@ -253,7 +253,8 @@ Public Enum ENUM_CAD_RESULT
     CAD_POINTPROJECT = 1
     CAD_SUCCESS_FOUND_PRIMARY_ALT = 2
     CAD_SUCCESS_FOUND_SECONDARY_ALT = 3
-    ENUM_CAD_SUCCESS = 4
+    ' Success, as the parts name it in two ways.
+    ENUM_CAD_SUCCESS = CAD_OK
 End Enum
 
 Public Enum ENUM_CAD_GEOMETRY_FILTER_FLAGS

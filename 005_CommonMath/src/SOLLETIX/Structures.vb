@@ -74,6 +74,24 @@ Namespace SOLLETIX
                 Return V * D
             End Operator
 
+            Public Shared Operator +(ByVal V As Vektor3) As Vektor3
+                Return V
+            End Operator
+
+            Public Shared Operator /(ByVal V As Vektor3, ByVal D As Double) As Vektor3
+                Return New Vektor3(V.I / D, V.J / D, V.K / D)
+            End Operator
+
+            ''' <summary>The vector turned the other way; this one stays.</summary>
+            Public Function Reverse() As Vektor3
+                Return -Me
+            End Function
+
+            ''' <summary>The point reached from the origin along this vector.</summary>
+            Public Function ToPoint() As Point
+                Return New Point(I, J, K)
+            End Function
+
             Public Shared Function Dot(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Double
                 Return V1.I * V2.I + V1.J * V2.J + V1.K * V2.K
             End Function
