@@ -173,6 +173,13 @@ Partial Public Class DimensionCmd
         End Set
     End Property
 
+    ''' <summary>The command of this dimension.</summary>
+    Public ReadOnly Property Parent As Command
+        Get
+            Return New Command(m_Command.Parent, m_Command.m_Data)
+        End Get
+    End Property
+
     Public Property Nominal As Double
     Public Property Plus As Double
     Public Property Minus As Double
