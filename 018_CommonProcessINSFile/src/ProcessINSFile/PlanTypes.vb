@@ -251,3 +251,17 @@ Namespace ProcessINSFile
         Inherits List(Of Common.PCDWrapper.ClsUID)
     End Class
 End Namespace
+
+Namespace ProcessINSFile
+    ''' <summary>
+    ''' The DMIS view of a VW feature that is written as a DMIS element.
+    ''' </summary>
+    <Serializable>
+    Public Class DMISFeature
+        Public Sub New(_VWFeature As ClsVWFeature)
+            VWFeature = _VWFeature
+        End Sub
+
+        Public Property VWFeature As ClsVWFeature
+    End Class
+End Namespace
