@@ -295,16 +295,6 @@ Partial Public Class CadModel
         Return If(Filter = ENUM_CAD_GEOMETRY_FILTER_FLAGS.CAD_GEOMETRY_FILTER_SURFACE, ENUM_CAD_RESULT.CAD_POINTPROJECT, ENUM_CAD_RESULT.CAD_OK)
     End Function
 
-    Private Iterator Function AllPoints() As IEnumerable(Of CadPointOnSurfaceClass)
-        For Each st In m_PolyLineSets
-            For Each pl In st.m_Lines
-                For Each p In CType(pl.CadPoints, CadPointsOnSurfaceClass).m_Points
-                    Yield p
-                Next
-            Next
-        Next
-    End Function
-
     ''' <summary>
     ''' Where the line through X, Y, Z along I, J, K meets the surface: the model point nearest to
     ''' the line gives the surface there (its tangent plane), and the line is cut with it. Fails
@@ -316,12 +306,21 @@ Partial Public Class CadModel
         Dim l As Double = System.Math.Sqrt(I * I + J * J + K * K)
         Dim best As CadPointOnSurfaceClass = Nothing
         Dim bestD As Double = Double.MaxValue
-        For Each p In AllPoints()
-            Dim t As Double = ((p.X - X) * I + (p.Y - Y) * J + (p.Z - Z) * K) / (l * l)
-            Dim d As Double = (p.X - X - t * I) ^ 2 + (p.Y - Y - t * J) ^ 2 + (p.Z - Z - t * K) ^ 2
-            If d < bestD Then bestD = d : best = p
+        Dim bestLine, bestSet As Integer
+        For st = 0 To m_PolyLineSets.Count - 1
+            For pl = 0 To m_PolyLineSets(st).m_Lines.Count - 1
+                For Each p In CType(m_PolyLineSets(st).m_Lines(pl).CadPoints, CadPointsOnSurfaceClass).m_Points
+                    Dim t As Double = ((p.X - X) * I + (p.Y - Y) * J + (p.Z - Z) * K) / (l * l)
+                    Dim d As Double = (p.X - X - t * I) ^ 2 + (p.Y - Y - t * J) ^ 2 + (p.Z - Z - t * K) ^ 2
+                    If d < bestD Then bestD = d : best = p : bestLine = pl + 1 : bestSet = st + 1
+                Next
+            Next
         Next
         If best Is Nothing Then Return ENUM_CAD_RESULT.CAD_NO_GEOMETRY
+        If Handle IsNot Nothing Then
+            Handle.Collection = bestSet
+            Handle.CadSequence = bestLine
+        End If
         Dim dn As Double = I * best.I + J * best.J + K * best.K
         Dim s As Double = If(System.Math.Abs(dn) < 0.000000001, ((best.X - X) * I + (best.Y - Y) * J + (best.Z - Z) * K) / (l * l),
                              ((best.X - X) * best.I + (best.Y - Y) * best.J + (best.Z - Z) * best.K) / dn)
