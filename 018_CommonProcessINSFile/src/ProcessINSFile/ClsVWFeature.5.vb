@@ -283,10 +283,10 @@ Namespace ProcessINSFile
                     _ListWithDimensionCommand.Add(New ClsCommandWrapper(_ReturnCommand, Nothing))
                     _ReturnCommand.Next()
                 Loop
-                Dim _ListWithDimensionCommandWr As List(Of ClsDimensionCommandWrapperNew) = (From x As ClsCommandWrapper In _ListWithDimensionCommand Select x.WDimension).ToList
+                Dim _ListWithDimensionCommandWr As List(Of ClsDimensionCommandWrapper) = (From x As ClsCommandWrapper In _ListWithDimensionCommand Select x.WDimension).ToList
 
 
-                For Each _DimensionWr As ClsDimensionCommandWrapperNew In _ListWithDimensionCommandWr
+                For Each _DimensionWr As ClsDimensionCommandWrapper In _ListWithDimensionCommandWr
                     ' Axis flags are only ever set to True here, never cleared. Flags set by
                     ' earlier calls stay set.
                     If _DimensionWr.IsLocationAxis = True Then

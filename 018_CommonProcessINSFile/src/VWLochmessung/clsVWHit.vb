@@ -446,8 +446,8 @@ Public Class ClsVWHit
                 cmd.SetToggleString(1, PCDLRN.ENUM_FIELD_TYPES.ENUM_MEASPLAN_FIELDS_FEAT_MANSP_BRUTTO, 0)
 
                 .PutData(Vector.ToPCDPointData(), PCDLRN.FDATA_TYPES.FD_VECTOR, PCDLRN.FDATA_DATASET.FD_DATASET_DEVICE, PCDLRN.FDATA_COORDSYS.FD_CS_BASE, "")
-                ' The line length is passed as a Point built from the single value _Laenge.
-                .PutData(New SOLLETIX.Point(_Laenge).ToPCDPointData, PCDLRN.FDATA_TYPES.FD_LENGTH, PCDLRN.FDATA_DATASET.FD_DATASET_DEVICE, PCDLRN.FDATA_COORDSYS.FD_CS_BASE, "")
+                ' The line length is passed as the X of a Point.
+                .PutData(New SOLLETIX.Point(_Laenge, 0, 0).ToPCDPointData, PCDLRN.FDATA_TYPES.FD_LENGTH, PCDLRN.FDATA_DATASET.FD_DATASET_DEVICE, PCDLRN.FDATA_COORDSYS.FD_CS_BASE, "")
                 .PutData(_Mittelpunkt.ToPCDPointData, PCDLRN.FDATA_TYPES.FD_POINT, PCDLRN.FDATA_DATASET.FD_DATASET_DEVICE, PCDLRN.FDATA_COORDSYS.FD_CS_BASE, "")
                 .Evaluate(True)
 
