@@ -57,6 +57,19 @@ Public Class Part018Tests
     End Sub
 
     <Fact>
+    Public Sub PlanFileIsCleanedOfControlCharactersInPlace()
+        Dim file As String = IO.Path.GetTempFileName()
+        Try
+            IO.File.WriteAllText(file, "TOL,T1" & vbTab & ",10" & vbCrLf & "TXT," & ChrW(1) & "MP" & vbCrLf)
+            ClsCSVFeatures.SubCleanCSVDatei(file)
+            Assert.Equal({"TOL,T1,10", "TXT,MP"}, IO.File.ReadAllLines(file))
+            Assert.False(IO.File.Exists(file & "_tmp"))
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LanromexSupportsOnlyItsFeatureTypes()
         Dim settings As New oCSVSettings With {.Firma = ENUM_COMPANIES.LANROMEX}
         Assert.True(New ClsCSVFeature With {.CSVSettings = settings, .CSVFeatureType = "SLT"}.IsFeatureSupported)
