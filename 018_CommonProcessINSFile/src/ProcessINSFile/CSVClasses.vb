@@ -1,4 +1,3 @@
-Imports System.Collections.ObjectModel
 Imports Common.PCDWrapper
 
 Namespace ProcessINSFile
@@ -52,7 +51,6 @@ Namespace ProcessINSFile
         Public Property IsUnsupported As Boolean
         Public Property Missing_TELRILIN_Rolenames As New List(Of String)
         Public Property Mandatory_TELRILIN_Rolenames As New List(Of String)
-        Public Property RecentAddedCommandsList As ObservableCollection(Of ClsCommandWrapper)
         Public Property UidCollection As ClsUIDs
         Public Property IsHoleWithHitsFromCSVFiles As Boolean
 
