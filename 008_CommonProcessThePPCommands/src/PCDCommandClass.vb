@@ -1,4 +1,4 @@
-Namespace Global.Common.ProcessThePPCommands.ProcessThePPCommands
+Namespace ProcessThePPCommands
     ''' <summary>
     ''' The routine commands that make up one command of a VW feature (a feature, an alignment, a
     ''' move, a dimension, a comment ...), in routine order.
