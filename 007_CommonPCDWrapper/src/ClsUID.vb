@@ -16,25 +16,8 @@ Public Class ClsUID
         If _Cmd.Type = PCDLRN.OBTYPE.OB_GROUP Then Group = New ClsGroup(Me)
     End Sub
 
-    Private _Hi As Integer
     Public Property Hi As Integer
-        Get
-            Return _Hi
-        End Get
-        Set(value As Integer)
-            _Hi = value
-        End Set
-    End Property
-
-    Private _Lo As Integer
     Public Property Lo As Integer
-        Get
-            Return _Lo
-        End Get
-        Set(value As Integer)
-            _Lo = value
-        End Set
-    End Property
 
     Public Property ID As String
     Public Property Cmds As PCDLRN.Commands
@@ -111,8 +94,7 @@ Public Class ClsGroup
         Dim grp As PCDLRN.Command = cmds.Add(PCDLRN.OBTYPE.OB_GROUP, True)
         grp.ID = _GroupName
         grp.ReDraw()
-        StartGroup = New ClsUID With {.Cmds = cmds, .ID = _GroupName}
-        grp.GetUniqueID(StartGroup.Hi, StartGroup.Lo)
+        StartGroup = New ClsUID(grp, cmds)
         Return grp
     End Function
 
@@ -131,8 +113,10 @@ Public Class ClsGroup
         If cmd Is Nothing Then Return False
         Dim toRemove As New List(Of PCDLRN.Command)
         Dim depth As Integer = 0
+        Dim hi, lo As Integer
         Do
-            toRemove.Add(StartGroup.Cmds.FindByUniqueID(UidOf(cmd), StartGroup.Lo))
+            cmd.GetUniqueID(hi, lo)
+            toRemove.Add(StartGroup.Cmds.FindByUniqueID(hi, lo))
             If cmd.Type = PCDLRN.OBTYPE.OB_GROUP Then depth += 1
             If cmd.Type = PCDLRN.OBTYPE.OB_ENDGROUP Then depth -= 1
         Loop While depth > 0 AndAlso cmd.Next()
@@ -140,12 +124,6 @@ Public Class ClsGroup
             c.Remove()
         Next
         Return True
-    End Function
-
-    Private Shared Function UidOf(cmd As PCDLRN.Command) As Integer
-        Dim hi, lo As Integer
-        cmd.GetUniqueID(hi, lo)
-        Return hi
     End Function
 
 End Class

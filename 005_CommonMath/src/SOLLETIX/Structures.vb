@@ -119,7 +119,6 @@ Namespace SOLLETIX
                 Return Cross(V1, V2).Lenght <= 0.000001 * V1.Lenght * V2.Lenght
             End Function
 
-            ''' <summary>True when the two vectors point into opposite half-spaces.</summary>
             ''' <summary>V2 without its part along V1.</summary>
             Public Shared Function GetOrthoganalProjectedVector(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Vektor3
                 Return GetOrthoganalProjectedVectorToPlane(V2, V1)
@@ -166,6 +165,7 @@ Namespace SOLLETIX
                 Return New Vektor3(pd)
             End Function
 
+            ''' <summary>True when the two vectors point into opposite half-spaces.</summary>
             Public Function IstGegenläufig(ByVal V As Vektor3) As Boolean
                 Return Dot(Me, V) < 0
             End Function
