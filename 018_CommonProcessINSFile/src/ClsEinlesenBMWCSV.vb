@@ -212,21 +212,21 @@ Public Class ClsMathAttributes
                 Me.CSVFeature.K2 = Me.CSVFeature.K
             End If
             Dim LocalCenterCAD As Common.Math.SOLLETIX.Point = Me.CSVFeature.Point
-            Dim LocalVektorCAD As Common.Math.SOLLETIX.Structures.Vektor3 = Me.CSVFeature.Vector.Normalize()
-            Dim LocalOrientVektorCAD As New Common.Math.SOLLETIX.Structures.Vektor3
-            Dim LocalPlaneVektorCAD As Common.Math.SOLLETIX.Structures.Vektor3 = Me.CSVFeature.PlaneVector.Normalize()
-            Dim LocalPlaneOrientVektorCAD As New Common.Math.SOLLETIX.Structures.Vektor3
+            Dim LocalVektorCAD As Common.Math.SOLLETIX.Vektor3 = Me.CSVFeature.Vector.Normalize()
+            Dim LocalOrientVektorCAD As New Common.Math.SOLLETIX.Vektor3
+            Dim LocalPlaneVektorCAD As Common.Math.SOLLETIX.Vektor3 = Me.CSVFeature.PlaneVector.Normalize()
+            Dim LocalPlaneOrientVektorCAD As New Common.Math.SOLLETIX.Vektor3
             Dim CAD1 As PCDLRN.ENUM_AXIS_TYPE = Common.Math.SOLLETIX.Structures.Vektor3.GetPCDLevelAxisForVW(LocalPlaneVektorCAD, False)
             ' Without I1, the orientation defaults from the plane normal's axis. Z or Y gives
             ' (1,0,0), and X gives (0,1,0).
             If String.IsNullOrEmpty(Me.CSVFeature.I1) Then
                 Select Case CAD1
                     Case PCDLRN.ENUM_AXIS_TYPE.ZPLUS, PCDLRN.ENUM_AXIS_TYPE.ZMINUS
-                        LocalOrientVektorCAD = New Common.Math.SOLLETIX.Structures.Vektor3(1, 0, 0)
+                        LocalOrientVektorCAD = New Common.Math.SOLLETIX.Vektor3(1, 0, 0)
                     Case PCDLRN.ENUM_AXIS_TYPE.YPLUS, PCDLRN.ENUM_AXIS_TYPE.YMINUS
-                        LocalOrientVektorCAD = New Common.Math.SOLLETIX.Structures.Vektor3(1, 0, 0)
+                        LocalOrientVektorCAD = New Common.Math.SOLLETIX.Vektor3(1, 0, 0)
                     Case PCDLRN.ENUM_AXIS_TYPE.XPLUS, PCDLRN.ENUM_AXIS_TYPE.XMINUS
-                        LocalOrientVektorCAD = New Common.Math.SOLLETIX.Structures.Vektor3(0, 1, 0)
+                        LocalOrientVektorCAD = New Common.Math.SOLLETIX.Vektor3(0, 1, 0)
                 End Select
             Else
                 LocalOrientVektorCAD = Me.CSVFeature.OrientVector
@@ -238,7 +238,7 @@ Public Class ClsMathAttributes
             Dim aLine = New Common.Math.SOLLETIX.Line(v4, LocalVektorCAD)
             Dim CADP As New Common.Math.SOLLETIX.Point
             LocalPlaneOrientVektorCAD = (Common.Math.SOLLETIX.Structures.Point3.IntersectLinePlane(aLine, New Common.Math.SOLLETIX.Plane(LocalCenterCAD, LocalPlaneVektorCAD, "")) - LocalCenterCAD).ToVector.Normalize()
-            Dim PlaneNormalenVorschub As New Common.Math.SOLLETIX.Structures.Vektor3
+            Dim PlaneNormalenVorschub As New Common.Math.SOLLETIX.Vektor3
             ' Two cross products make the plane orientation exactly perpendicular to the plane
             ' normal. The orientation must not be parallel to the normal, or the cross product is
             ' zero.
@@ -246,14 +246,14 @@ Public Class ClsMathAttributes
             LocalPlaneOrientVektorCAD = Common.Math.SOLLETIX.Structures.Vektor3.Cross(LocalPlaneVektorCAD, PlaneNormalenVorschub).Normalize
             ' The same step for the feature. For example, orientation (1,0,1) with vector (0,0,1)
             ' gives an intermediate of (0,-1,0) and a final orientation of (1,0,0).
-            Dim OrientierungZeilenvorschub As Common.Math.SOLLETIX.Structures.Vektor3 = Common.Math.SOLLETIX.Structures.Vektor3.Cross(LocalOrientVektorCAD, LocalVektorCAD).Normalize
+            Dim OrientierungZeilenvorschub As Common.Math.SOLLETIX.Vektor3 = Common.Math.SOLLETIX.Structures.Vektor3.Cross(LocalOrientVektorCAD, LocalVektorCAD).Normalize
             LocalOrientVektorCAD = Common.Math.SOLLETIX.Structures.Vektor3.Cross(LocalVektorCAD, OrientierungZeilenvorschub).Normalize
             Me._PCDLevelAxis = Common.Math.SOLLETIX.Structures.Vektor3.GetPCDLevelAxis(LocalVektorCAD)
             Me._PCDRotateAxis = Common.Math.SOLLETIX.Structures.Vektor3.GetPCDRotateAxisForVW(LocalOrientVektorCAD, Me.PCDLevelAxis)
             Common.Math.SOLLETIX.Structures.Vektor3.GetPCDFeatureVectorAxisForVW(OrientierungZeilenvorschub)
 
             ' The CAD system is the identity: Z levels, X rotates, and the origin is at 0.
-            Dim PCDInternalMatrixCAD As PCDLRN.DmisMatrix = Me.Create_InternalDMISMatrix(New Common.Math.SOLLETIX.Structures.Vektor3(0, 0, 1), New Common.Math.SOLLETIX.Point(0, 0, 0), New Common.Math.SOLLETIX.Structures.Vektor3(1, 0, 0), PCDLRN.ENUM_AXIS_TYPE.ZPLUS, PCDLRN.ENUM_AXIS_TYPE.XPLUS)
+            Dim PCDInternalMatrixCAD As PCDLRN.DmisMatrix = Me.Create_InternalDMISMatrix(New Common.Math.SOLLETIX.Vektor3(0, 0, 1), New Common.Math.SOLLETIX.Point(0, 0, 0), New Common.Math.SOLLETIX.Vektor3(1, 0, 0), PCDLRN.ENUM_AXIS_TYPE.ZPLUS, PCDLRN.ENUM_AXIS_TYPE.XPLUS)
             ' The plane and feature matrices both use the level and rotate axes derived from the
             ' feature vector.
             Dim PCDInternalMatrixPlane As PCDLRN.DmisMatrix = Me.Create_InternalDMISMatrix(LocalPlaneVektorCAD, LocalCenterCAD, LocalPlaneOrientVektorCAD, Me.PCDLevelAxis, Me.PCDRotateAxis)
@@ -277,10 +277,10 @@ Public Class ClsMathAttributes
 
     End Sub
     Public FeatureCenterCAD As Common.Math.SOLLETIX.Point
-    Public FeatureVektorCAD As Common.Math.SOLLETIX.Structures.Vektor3
-    Public FeatureOrientVektorCAD As Common.Math.SOLLETIX.Structures.Vektor3
-    Public PlaneVektorCAD As Common.Math.SOLLETIX.Structures.Vektor3
-    Public PlaneOrientVektorCAD As Common.Math.SOLLETIX.Structures.Vektor3
+    Public FeatureVektorCAD As Common.Math.SOLLETIX.Vektor3
+    Public FeatureOrientVektorCAD As Common.Math.SOLLETIX.Vektor3
+    Public PlaneVektorCAD As Common.Math.SOLLETIX.Vektor3
+    Public PlaneOrientVektorCAD As Common.Math.SOLLETIX.Vektor3
     Public _IsDefiniertInDurchzugsrichtung As Boolean? = Nothing
     Private _PCDLevelAxis As PCDLRN.ENUM_AXIS_TYPE
     Private _PCDRotateAxis As PCDLRN.ENUM_AXIS_TYPE
@@ -313,7 +313,7 @@ Public Class ClsMathAttributes
         End Get
     End Property
 
-    Private Function Create_InternalDMISMatrixWrapper(LevelVector As Common.Math.SOLLETIX.Structures.Vektor3, Center As Common.Math.SOLLETIX.Point, RotateVector As Common.Math.SOLLETIX.Structures.Vektor3, LevelAxis As PCDLRN.ENUM_AXIS_TYPE, RotateAxis As PCDLRN.ENUM_AXIS_TYPE) As PCDWrapper.ClsDmisMatrixWrapper
+    Private Function Create_InternalDMISMatrixWrapper(LevelVector As Common.Math.SOLLETIX.Vektor3, Center As Common.Math.SOLLETIX.Point, RotateVector As Common.Math.SOLLETIX.Vektor3, LevelAxis As PCDLRN.ENUM_AXIS_TYPE, RotateAxis As PCDLRN.ENUM_AXIS_TYPE) As PCDWrapper.ClsDmisMatrixWrapper
         Create_InternalDMISMatrixWrapper = Nothing
         Dim proc As String = $"{NameOf(ClsMathAttributes)} - {NameOf(Create_InternalDMISMatrixWrapper)}"
         Try
@@ -328,7 +328,7 @@ Public Class ClsMathAttributes
     ''' Builds a PC-DMIS matrix whose LevelAxis column holds LevelVector and whose RotateAxis column
     ''' holds RotateVector. The third column comes from a cross product.
     ''' </summary>
-    Private Function Create_InternalDMISMatrix(LevelVector As Common.Math.SOLLETIX.Structures.Vektor3, Center As Common.Math.SOLLETIX.Point, RotateVector As Common.Math.SOLLETIX.Structures.Vektor3, LevelAxis As PCDLRN.ENUM_AXIS_TYPE, RotateAxis As PCDLRN.ENUM_AXIS_TYPE) As PCDLRN.DmisMatrix
+    Private Function Create_InternalDMISMatrix(LevelVector As Common.Math.SOLLETIX.Vektor3, Center As Common.Math.SOLLETIX.Point, RotateVector As Common.Math.SOLLETIX.Vektor3, LevelAxis As PCDLRN.ENUM_AXIS_TYPE, RotateAxis As PCDLRN.ENUM_AXIS_TYPE) As PCDLRN.DmisMatrix
         ' The matrix is created before the Try, so after an error a partly filled matrix is
         ' returned rather than Nothing.
         Create_InternalDMISMatrix = CType(CreateObject("PCDLRN.DmisMatrix"), PCDLRN.DmisMatrix)
@@ -341,7 +341,7 @@ Public Class ClsMathAttributes
             NewPoint.XYZ(Center.X, Center.Y, Center.Z)
             LevelVector = LevelVector.Normalize
             RotateVector = RotateVector.Normalize
-            Dim crossVektor As New Common.Math.SOLLETIX.Structures.Vektor3
+            Dim crossVektor As New Common.Math.SOLLETIX.Vektor3
             Select Case LevelAxis
                 ' A minus axis means the vector points against that axis. Reversing it stores the
                 ' positive direction in the column.

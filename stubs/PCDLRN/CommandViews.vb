@@ -101,10 +101,6 @@ Partial Public Class FeatCmd
         Return True
     End Function
 
-    Public Function GetPoint(PointType As FPOINT_TYPES, DataSet As FDATA_DATASET, ByRef X As Double, ByRef Y As Double, ByRef Z As Double) As Boolean
-        Return Read(Key(PointType, DataSet), X, Y, Z)
-    End Function
-
     Public Function PutVector(VectorType As FVECTOR_TYPES, DataSet As FDATA_DATASET, I As Double, J As Double, K As Double) As Boolean
         m_Data(Key(VectorType, DataSet)) = {I, J, K}
         Return True

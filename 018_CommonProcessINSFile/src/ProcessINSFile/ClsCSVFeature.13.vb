@@ -268,7 +268,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
                 Return Nothing
             End If
 
-            Dim VectorOfBEF_flipped As Math.SOLLETIX.Structures.Vektor3
+            Dim VectorOfBEF_flipped As Math.SOLLETIX.Vektor3
             Dim PointOnFormLine As Math.SOLLETIX.Point
             Dim PointUsedInPlaneDefinition As Math.SOLLETIX.Point
             Dim PlaneForProjection As Math.SOLLETIX.Plane
@@ -281,7 +281,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 
             'Repräsentiert Messpunkt auf der Formlinie mit offsetvector
             PointOnFormLine = New Math.SOLLETIX.Point(CDbl(CSVFeature_TELRILIN_FORM_PT1.X), CDbl(CSVFeature_TELRILIN_FORM_PT1.Y), CDbl(CSVFeature_TELRILIN_FORM_PT1.Z))
-            VectorOfBEF_flipped = New Math.SOLLETIX.Structures.Vektor3(CDbl(CSVFeature_TELRILIN_FORM_PT1.I), CDbl(CSVFeature_TELRILIN_FORM_PT1.J), CDbl(CSVFeature_TELRILIN_FORM_PT1.K))
+            VectorOfBEF_flipped = New Math.SOLLETIX.Vektor3(CDbl(CSVFeature_TELRILIN_FORM_PT1.I), CDbl(CSVFeature_TELRILIN_FORM_PT1.J), CDbl(CSVFeature_TELRILIN_FORM_PT1.K))
 
             PointUsedInPlaneDefinition = New Math.SOLLETIX.Point(CDbl(Me.X), CDbl(Me.Y), CDbl(Me.Z))
 
@@ -373,7 +373,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
             Dim NewPoint As New Math.SOLLETIX.Point(CDbl(Me.X), CDbl(Me.Y), CDbl(Me.Z))
             ' The unflipped vector is used on purpose, so the result does not depend on FlipVector
             ' having run.
-            Dim NewVector As New Math.SOLLETIX.Structures.Vektor3(CDbl(Me.IUnflipped), CDbl(Me.JUnflipped), CDbl(Me.KUnflipped))
+            Dim NewVector As New Math.SOLLETIX.Vektor3(CDbl(Me.IUnflipped), CDbl(Me.JUnflipped), CDbl(Me.KUnflipped))
             NewVectorPoint = New Math.SOLLETIX.VectorPoint(NewPoint, NewVector)
 
 

@@ -23,18 +23,18 @@ Namespace ProcessINSFile
             Dim CSVFeature As ClsCSVFeature = Me
             Dim mathatt As ClsMathAttributes = CSVFeature.MathAttibutesMTA
             Dim loccenter As Common.Math.SOLLETIX.Point = mathatt.FeatureCenterCAD
-            Dim locfeaturevektor As Common.Math.SOLLETIX.Structures.Vektor3 = mathatt.FeatureVektorCAD.Normalize
-            Dim locorientvektor As Common.Math.SOLLETIX.Structures.Vektor3 = mathatt.FeatureOrientVektorCAD.Normalize
-            Dim locplanevektor As Common.Math.SOLLETIX.Structures.Vektor3 = mathatt.PlaneVektorCAD.Normalize
-            Dim locplaneorientvektor As Common.Math.SOLLETIX.Structures.Vektor3 = mathatt.PlaneOrientVektorCAD.Normalize
+            Dim locfeaturevektor As Common.Math.SOLLETIX.Vektor3 = mathatt.FeatureVektorCAD.Normalize
+            Dim locorientvektor As Common.Math.SOLLETIX.Vektor3 = mathatt.FeatureOrientVektorCAD.Normalize
+            Dim locplanevektor As Common.Math.SOLLETIX.Vektor3 = mathatt.PlaneVektorCAD.Normalize
+            Dim locplaneorientvektor As Common.Math.SOLLETIX.Vektor3 = mathatt.PlaneOrientVektorCAD.Normalize
             ' The line of sight is perpendicular to both the orient and the feature vector. The
             ' orient vector must not be parallel to the feature vector, or the cross product is
             ' zero. It serves as the side direction for slot and rectangle hits and as the tilt
             ' axis for ball and cone hits.
-            Dim loclineofsight As Common.Math.SOLLETIX.Structures.Vektor3 = Common.Math.SOLLETIX.Structures.Vektor3.Cross(locorientvektor, locfeaturevektor).Normalize
+            Dim loclineofsight As Common.Math.SOLLETIX.Vektor3 = Common.Math.SOLLETIX.Structures.Vektor3.Cross(locorientvektor, locfeaturevektor).Normalize
             ' Same construction as above, from the plane orient and plane vectors. In this method
             ' it is used only as the hit direction of the two width sides of a rectangle.
-            Dim loclineofsightPlaneOrient As Common.Math.SOLLETIX.Structures.Vektor3 = Common.Math.SOLLETIX.Structures.Vektor3.Cross(locplaneorientvektor, locplanevektor).Normalize
+            Dim loclineofsightPlaneOrient As Common.Math.SOLLETIX.Vektor3 = Common.Math.SOLLETIX.Structures.Vektor3.Cross(locplaneorientvektor, locplanevektor).Normalize
 
             Dim minAxisLevel As PCDLRN.ENUM_AXIS_TYPE = mathatt.PCDLevelAxis
             Dim minAxisTurnX As PCDLRN.ENUM_AXIS_TYPE = mathatt.PCDRotateAxis
@@ -163,7 +163,7 @@ Namespace ProcessINSFile
                         End Select
 
                         '#
-                        Dim locSightVektor As New Common.Math.SOLLETIX.Structures.Vektor3
+                        Dim locSightVektor As New Common.Math.SOLLETIX.Vektor3
                         ' Every projection below runs along this sight vector. Some cases reassign
                         ' it to the same normalized feature vector.
                         locSightVektor = locfeaturevektor
@@ -173,7 +173,7 @@ Namespace ProcessINSFile
 
                         '#
                         locDmisMatrixOnPlaneVektor_CAD = Create_InternalDMISMatrix_HitPattern(locSightVektor, loccenter, locorientvektor, minAxisLevel, minAxisTurnX)
-                        Dim locFeatureOrientVektorHitPatter As Common.Math.SOLLETIX.Structures.Vektor3 = CSVFeature.MathAttibutesMTA.PlaneVektorCAD
+                        Dim locFeatureOrientVektorHitPatter As Common.Math.SOLLETIX.Vektor3 = CSVFeature.MathAttibutesMTA.PlaneVektorCAD
                         'damit ist die gesamte Ebenen Zerlegung gemeint
 
                         '#
@@ -236,12 +236,12 @@ Namespace ProcessINSFile
                              "TELRILIN_GD"
                                 '#
                                 Dim dVar1 As Double = CDbl(CSVFeature.Var1)
-                                Dim locVector30 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVector90 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVector150 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVector210 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVector270 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVector330 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVector30 As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVector90 As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVector150 As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVector210 As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVector270 As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVector330 As New Common.Math.SOLLETIX.Vektor3
 
                                 ' These are six directions 60 degrees apart, starting at −30. The
                                 ' surface hits use every second one (−30, −150, −270) with outward
@@ -268,7 +268,7 @@ Namespace ProcessINSFile
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dVar1 / 2.0 * locVector330, -locVector330))
 
                                 '#Create VWPlaneOnTop
-                                Dim locVector As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVector As New Common.Math.SOLLETIX.Vektor3
                                 locVector = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -30.0R)
                                 ' The single plane-on-top hit has the same position and vector as
                                 ' the first surface hit.
@@ -286,10 +286,10 @@ Namespace ProcessINSFile
                                 Else
                                     '#'Fall 3 only 3 points for Lage best
 
-                                    Dim locvectorA As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locvectorB As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locvectorC As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locvectorD As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim locvectorA As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locvectorB As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locvectorC As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locvectorD As New Common.Math.SOLLETIX.Vektor3
 
                                     locvectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                     locvectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -270)
@@ -337,9 +337,9 @@ Namespace ProcessINSFile
                                     locdVar1 = CType(CSVFeature.Var1, Double)
                                 End If
 
-                                Dim sVectoABC_1 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim sVectoABC_2 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim sVectoABC_3 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim sVectoABC_1 As New Common.Math.SOLLETIX.Vektor3
+                                Dim sVectoABC_2 As New Common.Math.SOLLETIX.Vektor3
+                                Dim sVectoABC_3 As New Common.Math.SOLLETIX.Vektor3
 
                                 ' Three surface hits, 120 degrees apart at 0, −120 and −240, with
                                 ' outward vectors on radius Var1 / 2.
@@ -350,10 +350,10 @@ Namespace ProcessINSFile
                                 locVWSurfaceHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locdVar1 / 2.0 * sVectoABC_2, sVectoABC_2))
                                 locVWSurfaceHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locdVar1 / 2.0 * sVectoABC_3, sVectoABC_3))
 
-                                Dim sVectoD_1 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim sVectoD_2 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim sVectoD_3 As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim sVectoD_4 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim sVectoD_1 As New Common.Math.SOLLETIX.Vektor3
+                                Dim sVectoD_2 As New Common.Math.SOLLETIX.Vektor3
+                                Dim sVectoD_3 As New Common.Math.SOLLETIX.Vektor3
+                                Dim sVectoD_4 As New Common.Math.SOLLETIX.Vektor3
                                 sVectoD_1 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                 sVectoD_2 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -90)
                                 sVectoD_3 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -180)
@@ -367,7 +367,7 @@ Namespace ProcessINSFile
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locdVar1 / 2.0 * sVectoD_3, -sVectoD_3))
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locdVar1 / 2.0 * sVectoD_4, -sVectoD_4))
 
-                                Dim sVectoE As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim sVectoE As New Common.Math.SOLLETIX.Vektor3
                                 sVectoE = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                 ' The plane-on-top hit has the same position and vector as the
                                 ' first surface hit.
@@ -428,9 +428,9 @@ Namespace ProcessINSFile
                                 locSightVektor = locfeaturevektor
 
                                 '#
-                                Dim locFeatureVektorA As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locFeatureVektorB As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locFeatureVektorC As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locFeatureVektorA As New Common.Math.SOLLETIX.Vektor3
+                                Dim locFeatureVektorB As New Common.Math.SOLLETIX.Vektor3
+                                Dim locFeatureVektorC As New Common.Math.SOLLETIX.Vektor3
 
                                 '# obere oberfläche
                                 locFeatureVektorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 90)
@@ -448,14 +448,14 @@ Namespace ProcessINSFile
                                 ' degrees, about 90 − 38.94 = 51.06. The orient vector is tilted
                                 ' by this angle about the line of sight to get the lower band.
                                 Dim dwinkelX As Double = 90.0 - System.Math.Asin(1 / 3) * 360 / System.Math.PI ' wird alle 120 wiederholt
-                                Dim locVector1 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVector1 As New Common.Math.SOLLETIX.Vektor3
                                 locVector1 = Common.Math.SOLLETIX.Structures.Vektor3.RotateVectorAboutVector(locorientvektor, loclineofsight, dwinkelX)
 
-                                Dim locFeatureVektorD As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locFeatureVektorE As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorNZAE As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorNZAF As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locFeatureOrientVektorA As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locFeatureVektorD As New Common.Math.SOLLETIX.Vektor3
+                                Dim locFeatureVektorE As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorNZAE As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorNZAF As New Common.Math.SOLLETIX.Vektor3
+                                Dim locFeatureOrientVektorA As New Common.Math.SOLLETIX.Vektor3
 
                                 '#unterer band
                                 locVectorNZAF = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locSightVektor, 0)
@@ -486,7 +486,7 @@ Namespace ProcessINSFile
                                 ' The surface probes start that far out along their vectors.
                                 CSVFeature.MeasureSpacer = dDA / 2 + 5
 
-                                Dim dvectorA As New Common.Math.SOLLETIX.Structures.Vektor3, dvectorB As New Common.Math.SOLLETIX.Structures.Vektor3, dvectorC As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim dvectorA As New Common.Math.SOLLETIX.Vektor3, dvectorB As New Common.Math.SOLLETIX.Vektor3, dvectorC As New Common.Math.SOLLETIX.Vektor3
 
                                 dvectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 90)
                                 dvectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -497,9 +497,9 @@ Namespace ProcessINSFile
                                 locVWSurfaceHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dD / 2.0 * dvectorC, dvectorC))
 
                                 '#
-                                Dim febA As New Common.Math.SOLLETIX.Structures.Vektor3, febB As New Common.Math.SOLLETIX.Structures.Vektor3, febC As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim febD As New Common.Math.SOLLETIX.Structures.Vektor3, febE As New Common.Math.SOLLETIX.Structures.Vektor3, febF As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim febG As New Common.Math.SOLLETIX.Structures.Vektor3, febH As New Common.Math.SOLLETIX.Structures.Vektor3, febI As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim febA As New Common.Math.SOLLETIX.Vektor3, febB As New Common.Math.SOLLETIX.Vektor3, febC As New Common.Math.SOLLETIX.Vektor3
+                                Dim febD As New Common.Math.SOLLETIX.Vektor3, febE As New Common.Math.SOLLETIX.Vektor3, febF As New Common.Math.SOLLETIX.Vektor3
+                                Dim febG As New Common.Math.SOLLETIX.Vektor3, febH As New Common.Math.SOLLETIX.Vektor3, febI As New Common.Math.SOLLETIX.Vektor3
 
                                 ' These are nine feature hits in three sets of 70, 0 and −70, the
                                 ' middle set in reverse order. The index decides the height later:
@@ -528,7 +528,7 @@ Namespace ProcessINSFile
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dD / 2.0 * febI, febI))
 
                                 '#
-                                Dim dvectorPlaneOnTop As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim dvectorPlaneOnTop As New Common.Math.SOLLETIX.Vektor3
                                 dvectorPlaneOnTop = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
 
                                 'wenn DA = 0 dann D
@@ -558,9 +558,9 @@ Namespace ProcessINSFile
                                 Dim dD2 As Double = CSVFeature.Normteil.Hutmutter.D2
 
                                 '#
-                                Dim dvectorA As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             dvectorB As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             dvectorC As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim dvectorA As New Common.Math.SOLLETIX.Vektor3,
+                             dvectorB As New Common.Math.SOLLETIX.Vektor3,
+                             dvectorC As New Common.Math.SOLLETIX.Vektor3
 
                                 dvectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 70)
                                 dvectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -574,7 +574,7 @@ Namespace ProcessINSFile
                                 locVWSurfaceHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dDA / 2 * dvectorC, dvectorC))
 
                                 '#
-                                Dim febA As New Common.Math.SOLLETIX.Structures.Vektor3, febB As New Common.Math.SOLLETIX.Structures.Vektor3, febC As New Common.Math.SOLLETIX.Structures.Vektor3, febD As New Common.Math.SOLLETIX.Structures.Vektor3, febE As New Common.Math.SOLLETIX.Structures.Vektor3, febF As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim febA As New Common.Math.SOLLETIX.Vektor3, febB As New Common.Math.SOLLETIX.Vektor3, febC As New Common.Math.SOLLETIX.Vektor3, febD As New Common.Math.SOLLETIX.Vektor3, febE As New Common.Math.SOLLETIX.Vektor3, febF As New Common.Math.SOLLETIX.Vektor3
 
                                 febA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 70)
                                 febB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -593,14 +593,14 @@ Namespace ProcessINSFile
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dD1 / 2 * febE, febE))
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dD1 / 2 * febF, febF))
 
-                                Dim dvectorPlaneOnTop As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim dvectorPlaneOnTop As New Common.Math.SOLLETIX.Vektor3
 
                                 dvectorPlaneOnTop = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                 locVWPlaneOnTopHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + dDA / 2 * dvectorPlaneOnTop, dvectorPlaneOnTop))
 
-                                Dim dvectorA2 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             dvectorB2 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             dvectorC2 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim dvectorA2 As New Common.Math.SOLLETIX.Vektor3,
+                             dvectorB2 As New Common.Math.SOLLETIX.Vektor3,
+                             dvectorC2 As New Common.Math.SOLLETIX.Vektor3
                                 dvectorA2 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 90)
                                 dvectorB2 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                 dvectorC2 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -90)
@@ -638,9 +638,9 @@ Namespace ProcessINSFile
                                 CSVFeature.MeasureSpacer = 3
 
                                 If dur_z > 0 Then
-                                    Dim durvectorA As New Common.Math.SOLLETIX.Structures.Vektor3,
-                                 durvectorB As New Common.Math.SOLLETIX.Structures.Vektor3,
-                                 durvectorC As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim durvectorA As New Common.Math.SOLLETIX.Vektor3,
+                                 durvectorB As New Common.Math.SOLLETIX.Vektor3,
+                                 durvectorC As New Common.Math.SOLLETIX.Vektor3
 
                                     durvectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -70)
                                     durvectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -652,12 +652,12 @@ Namespace ProcessINSFile
 
                                 End If
 
-                                Dim fea_feb_A As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             fea_feb_B As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             fea_feb_C As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             fea_feb_D As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             fea_feb_E As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             fea_feb_F As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim fea_feb_A As New Common.Math.SOLLETIX.Vektor3,
+                             fea_feb_B As New Common.Math.SOLLETIX.Vektor3,
+                             fea_feb_C As New Common.Math.SOLLETIX.Vektor3,
+                             fea_feb_D As New Common.Math.SOLLETIX.Vektor3,
+                             fea_feb_E As New Common.Math.SOLLETIX.Vektor3,
+                             fea_feb_F As New Common.Math.SOLLETIX.Vektor3
 
                                 fea_feb_A = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 70)
                                 fea_feb_B = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -680,7 +680,7 @@ Namespace ProcessINSFile
                                 '#
                                 If locMessStrategyName = "TELRILIN_LB" Then
 
-                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Vektor3
 
                                     locVectorPlaneOnTop = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                     ' Placed on radius dur_z / 2, which is the center unless the
@@ -689,9 +689,9 @@ Namespace ProcessINSFile
 
                                 End If
 
-                                Dim lagebestVectorA As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             lagebestVectorB As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             lagebestVectorC As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim lagebestVectorA As New Common.Math.SOLLETIX.Vektor3,
+                             lagebestVectorB As New Common.Math.SOLLETIX.Vektor3,
+                             lagebestVectorC As New Common.Math.SOLLETIX.Vektor3
                                 lagebestVectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 70)
                                 lagebestVectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                 lagebestVectorC = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -70)
@@ -702,9 +702,9 @@ Namespace ProcessINSFile
 
                                 CSVFeature.MeasureDepth_LageErkennung = 0
 
-                                Dim locVectorFeatB_0_I As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             locVectorFeatB_120_II As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             locVectorFeatB_240_III As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVectorFeatB_0_I As New Common.Math.SOLLETIX.Vektor3,
+                             locVectorFeatB_120_II As New Common.Math.SOLLETIX.Vektor3,
+                             locVectorFeatB_240_III As New Common.Math.SOLLETIX.Vektor3
 
                                 locVectorFeatB_0_I = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 120)
                                 locVectorFeatB_120_II = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -733,7 +733,7 @@ Namespace ProcessINSFile
                                 ' then tilted by this angle about the line of sight, so the
                                 ' feature hits lie on the cone flank.
                                 Dim CSVVWKegelWinkel As Double = System.Math.Atan(((zb / 2) - (w / 2)) / dku) * 180 / System.Math.PI
-                                Dim locVector1 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVector1 As New Common.Math.SOLLETIX.Vektor3
                                 locVector1 = Common.Math.SOLLETIX.Structures.Vektor3.RotateVectorAboutVector(locorientvektor, loclineofsight, CSVVWKegelWinkel)
 
                                 ' The probing heights are 25/40 and 32.5/40 of the cone height, so
@@ -759,9 +759,9 @@ Namespace ProcessINSFile
                                 ' The surface hits depend on DA being above 0, but they are placed
                                 ' on radius D2 / 2.
                                 If z > 0 Then
-                                    Dim kegelvectorA0 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                                 kegelvectorB0 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                                 kegelvectorC0 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim kegelvectorA0 As New Common.Math.SOLLETIX.Vektor3,
+                                 kegelvectorB0 As New Common.Math.SOLLETIX.Vektor3,
+                                 kegelvectorC0 As New Common.Math.SOLLETIX.Vektor3
 
                                     kegelvectorA0 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -70)
                                     kegelvectorB0 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -773,12 +773,12 @@ Namespace ProcessINSFile
 
                                 End If
 
-                                Dim kegelAllVectors0 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors1 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors2 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors3 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors4 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors5 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim kegelAllVectors0 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors1 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors2 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors3 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors4 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors5 As New Common.Math.SOLLETIX.Vektor3
 
                                 kegelAllVectors0 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locVector1, 70)
                                 kegelAllVectors1 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locVector1, 0)
@@ -802,15 +802,15 @@ Namespace ProcessINSFile
                                 'IN2-576
                                 If locMessStrategyName = "TELRILIN_LA" Then
 
-                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Vektor3
 
                                     locVectorPlaneOnTop = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                     locVWPlaneOnTopHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + zb / 2 * locVectorPlaneOnTop, locVectorPlaneOnTop))
                                 End If
 
-                                Dim kegelAllVectors6 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors7 As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             kegelAllVectors8 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim kegelAllVectors6 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors7 As New Common.Math.SOLLETIX.Vektor3,
+                             kegelAllVectors8 As New Common.Math.SOLLETIX.Vektor3
 
                                 kegelAllVectors6 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locVector1, 90)
                                 kegelAllVectors7 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locVector1, 0)
@@ -824,9 +824,9 @@ Namespace ProcessINSFile
                                 CSVFeature.MeasureDepth_LageErkennung = 0
 
                                 '#
-                                Dim locVectorFeatB_0_I As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             locVectorFeatB_120_II As New Common.Math.SOLLETIX.Structures.Vektor3,
-                             locVectorFeatB_240_III As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVectorFeatB_0_I As New Common.Math.SOLLETIX.Vektor3,
+                             locVectorFeatB_120_II As New Common.Math.SOLLETIX.Vektor3,
+                             locVectorFeatB_240_III As New Common.Math.SOLLETIX.Vektor3
 
                                 locVectorFeatB_0_I = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 120)
                                 locVectorFeatB_120_II = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -849,10 +849,10 @@ Namespace ProcessINSFile
                                 Dim locVar1 As Double = CSVFeature.Var1
                                 Dim locVar2 As Double = CSVFeature.Var2
 
-                                Dim locVectorA As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorB As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorC As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorD As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVectorA As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorB As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorC As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorD As New Common.Math.SOLLETIX.Vektor3
 
                                 locVectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
                                 locVectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -90)
@@ -876,12 +876,12 @@ Namespace ProcessINSFile
                                 ' three feature hits lies on radius Var1 / 2 around a point 6
                                 ' either side of the center along orient.
                                 Dim afterSpacerDist As Double = (locVar2 - locVar1) / 2
-                                Dim locVectorG As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorH As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorI As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorJ As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorK As New Common.Math.SOLLETIX.Structures.Vektor3
-                                Dim locVectorL As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locVectorG As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorH As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorI As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorJ As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorK As New Common.Math.SOLLETIX.Vektor3
+                                Dim locVectorL As New Common.Math.SOLLETIX.Vektor3
 
                                 locVectorG = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -70)
                                 locVectorH = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 0)
@@ -899,7 +899,7 @@ Namespace ProcessINSFile
                                 locVWFeatureHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + afterSpacerDist * locorientvektor + locVar1 / 2.0 * locVectorI, -locVectorI))
 
                                 '#
-                                Dim locRectVWLagebestD_Vector3 As New Common.Math.SOLLETIX.Structures.Vektor3
+                                Dim locRectVWLagebestD_Vector3 As New Common.Math.SOLLETIX.Vektor3
                                 locRectVWLagebestD_Vector3 = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 90)
                                 Dim locLanglochDiff As Double
 
@@ -995,16 +995,16 @@ Namespace ProcessINSFile
                                 End If
 
                                 If CSVFeature.IsLangesRechteckloch Then
-                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Vektor3
                                     locVectorPlaneOnTop = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 90)
                                     locVWPlaneOnTopHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locVar1 / 2.0 * locVectorPlaneOnTop, locVectorPlaneOnTop))
 
-                                    Dim locVectorA As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locVectorB As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locVectorC As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locVectorD As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locVectorE As New Common.Math.SOLLETIX.Structures.Vektor3
-                                    Dim locVectorF As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim locVectorA As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locVectorB As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locVectorC As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locVectorD As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locVectorE As New Common.Math.SOLLETIX.Vektor3
+                                    Dim locVectorF As New Common.Math.SOLLETIX.Vektor3
 
                                     locVectorA = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -90)
                                     locVectorB = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, -270)
@@ -1023,7 +1023,7 @@ Namespace ProcessINSFile
                                     locVWLagebestHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locVar2 / 2.0 * locVectorE, -locVectorE))
                                     locVWLagebestHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locVar2 / 2.0 * locVectorF, -locVectorF))
                                 Else
-                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Structures.Vektor3
+                                    Dim locVectorPlaneOnTop As New Common.Math.SOLLETIX.Vektor3
                                     locVectorPlaneOnTop = Me.Get_RotatedVectorInCADRefernce(locDmisMatrixOnPlaneVektor_CAD, locorientvektor, 90)
                                     locVWPlaneOnTopHits.Add(New Common.Math.SOLLETIX.VectorPoint(loccenter + locVar1 / 2.0 * locVectorPlaneOnTop, locVectorPlaneOnTop))
 

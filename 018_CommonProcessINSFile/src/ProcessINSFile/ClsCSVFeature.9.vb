@@ -99,8 +99,8 @@ Partial Public Class ClsCSVFeature
     End Property
 
     Public Shadows Property TargetPoint As Common.Math.SOLLETIX.Point Implements ICSVFeature.TargetPoint
-    Public Shadows Property ReportVectorSoll As Common.Math.SOLLETIX.Structures.Vektor3 Implements ICSVFeature.ReportVectorSoll
-    Public Shadows Property UnflippedSurfaceVector As Common.Math.SOLLETIX.Structures.Vektor3 Implements ICSVFeature.UnflippedSurfaceVector
+    Public Shadows Property ReportVectorSoll As Common.Math.SOLLETIX.Vektor3 Implements ICSVFeature.ReportVectorSoll
+    Public Shadows Property UnflippedSurfaceVector As Common.Math.SOLLETIX.Vektor3 Implements ICSVFeature.UnflippedSurfaceVector
 
     Public Shadows Property TransOffset_List As List(Of PCDLRN.Command) Implements ICSVFeature.TransOffset_List
 
@@ -127,10 +127,10 @@ Partial Public Class ClsCSVFeature
 
                     ' This getter has no Try block, so if I, J, K, I2, J2, K2 or Thick do not
                     ' convert to numbers, the exception reaches the caller.
-                    Dim surfaceVectorToMachine As New Common.Math.SOLLETIX.Structures.Vektor3(CDbl(Me.I), CDbl(Me.J), CDbl(Me.K))
+                    Dim surfaceVectorToMachine As New Common.Math.SOLLETIX.Vektor3(CDbl(Me.I), CDbl(Me.J), CDbl(Me.K))
                     surfaceVectorToMachine.Normalize()
 
-                    Dim thicknessVectorToMachine As New Common.Math.SOLLETIX.Structures.Vektor3(CDbl(Me.I2), CDbl(Me.J2), CDbl(Me.K2))
+                    Dim thicknessVectorToMachine As New Common.Math.SOLLETIX.Vektor3(CDbl(Me.I2), CDbl(Me.J2), CDbl(Me.K2))
                     ' The thickness vector is replaced by its projection against the surface
                     ' vector. It is normalized again afterwards so the angle is taken between two
                     ' unit vectors.
@@ -633,7 +633,7 @@ Partial Public Class ClsCSVFeature
         Dim ReturnValue As PCDLRN.ENUM_AXIS_TYPE = CType(1, PCDLRN.ENUM_AXIS_TYPE)
 
         Try
-            Dim theoVectorOriginal As New Common.Math.SOLLETIX.Structures.Vektor3(CDbl(Me.I), CDbl(Me.J), CDbl(Me.K))
+            Dim theoVectorOriginal As New Common.Math.SOLLETIX.Vektor3(CDbl(Me.I), CDbl(Me.J), CDbl(Me.K))
             ' The vector is normalized before the level axis is chosen.
             theoVectorOriginal.Normalize()
             ReturnValue = CType(Common.Math.SOLLETIX.Structures.Vektor3.GetPCDLevelAxisForVW(theoVectorOriginal, False), PCDLRN.ENUM_AXIS_TYPE)

@@ -644,18 +644,18 @@ Namespace ProcessINSFile
 				' The vectors are created here so that XYZ and the IJK properties are not Nothing
 				' after construction.
 				_XYZ = New SOLLETIX.Point
-				_IJK = New SOLLETIX.Structures.Vektor3
-				_IJK_1 = New SOLLETIX.Structures.Vektor3
-				_IJK_2 = New SOLLETIX.Structures.Vektor3
+				_IJK = New SOLLETIX.Vektor3
+				_IJK_1 = New SOLLETIX.Vektor3
+				_IJK_2 = New SOLLETIX.Vektor3
 			Catch ex As Exception
 				MessageBox.Show(ex.Message, "Class MathData - Sub New()", MessageBoxButton.OK, MessageBoxImage.Warning)
 			End Try
 		End Sub
 
 		Public Overridable Property XYZ As SOLLETIX.Point
-		Public Overridable Property IJK As SOLLETIX.Structures.Vektor3
-		Public Overridable Property IJK_1 As SOLLETIX.Structures.Vektor3
-		Public Overridable Property IJK_2 As SOLLETIX.Structures.Vektor3
+		Public Overridable Property IJK As SOLLETIX.Vektor3
+		Public Overridable Property IJK_1 As SOLLETIX.Vektor3
+		Public Overridable Property IJK_2 As SOLLETIX.Vektor3
 
 		Public Overridable Property Thick As Double
 

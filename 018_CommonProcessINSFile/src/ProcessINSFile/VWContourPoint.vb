@@ -599,8 +599,8 @@ Namespace ProcessINSFile
                                                            .Name = CStr(cmd.GetToolkitData("Runout1"))}
                     R2RunoutPoint = New oRunoutPoint With {.Name = "R2"}
 
-                    Dim vecEdgeDirectionR1 As New Math.SOLLETIX.Structures.Vektor3
-                    Dim vecEdgeDirectionR2 As New Math.SOLLETIX.Structures.Vektor3
+                    Dim vecEdgeDirectionR1 As New Math.SOLLETIX.Vektor3
+                    Dim vecEdgeDirectionR2 As New Math.SOLLETIX.Vektor3
 
                     ' Normal of the slice plane. Every edge vector below is built by crossing with
                     ' it, so it must be set before the type-specific steps.

@@ -32,7 +32,7 @@ Public Class VerifyIf
     Public Shared Function IsValidVector3D(_Vector3D As IppDMSServiceLibraryNS.IppDmsNS.Vector3D) As Boolean
         Dim blnIsValidVector3D As Boolean = False
         Try
-            Dim vektor As Common.Math.SOLLETIX.Structures.Vektor3 = New Common.Math.SOLLETIX.Structures.Vektor3(_Vector3D.x, _Vector3D.y, _Vector3D.z)
+            Dim vektor As Common.Math.SOLLETIX.Vektor3 = New Common.Math.SOLLETIX.Vektor3(_Vector3D.x, _Vector3D.y, _Vector3D.z)
             ' Only an exact zero length is rejected: (0, 0, 0) fails, (0, 0, 1E-12) passes.
             If vektor.Lenght = 0.0 Then
                 Return False

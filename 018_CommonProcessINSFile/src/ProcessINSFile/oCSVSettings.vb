@@ -108,7 +108,7 @@ Namespace ProcessINSFile
 		<DebuggerBrowsable(DebuggerBrowsableState.Never)> Protected _OffsetTaster_T2A0B0 As SOLLETIX.Point
 		<DebuggerBrowsable(DebuggerBrowsableState.Never)> Protected _OffsetTaster_T3A0B0 As SOLLETIX.Point
 
-		<DebuggerBrowsable(DebuggerBrowsableState.Never)> Protected _T2Vector As SOLLETIX.Structures.Vektor3
+		<DebuggerBrowsable(DebuggerBrowsableState.Never)> Protected _T2Vector As SOLLETIX.Vektor3
 
 		<DebuggerBrowsable(DebuggerBrowsableState.Never)> Protected _Resolution_BAxis As Double
 		<DebuggerBrowsable(DebuggerBrowsableState.Never)> Protected _InkrementB As Double
@@ -763,11 +763,11 @@ Namespace ProcessINSFile
 			End Set
 		End Property
 
-		Public Property T2Vector() As SOLLETIX.Structures.Vektor3
+		Public Property T2Vector() As SOLLETIX.Vektor3
 			Get
 				Return _T2Vector
 			End Get
-			Set(ByVal value As SOLLETIX.Structures.Vektor3)
+			Set(ByVal value As SOLLETIX.Vektor3)
 				_T2Vector = value
 			End Set
 		End Property

@@ -130,8 +130,8 @@ Namespace VWLochmessung
 
 
         Public Property FeaturePCDLevelAxis As PCDLRN.ENUM_AXIS_TYPE
-        Public Property FeatureOrientVector As Math.SOLLETIX.Structures.Vektor3
-        Public Property FeatureNormalVector As Math.SOLLETIX.Structures.Vektor3
+        Public Property FeatureOrientVector As Math.SOLLETIX.Vektor3
+        Public Property FeatureNormalVector As Math.SOLLETIX.Vektor3
         Public Property FeatureCenter As Math.SOLLETIX.Point
 
         Public Property CSVFeature As ProcessINSFile.ClsCSVFeature
@@ -165,9 +165,9 @@ Namespace VWLochmessung
             Return String.Format("ID = {0} - {1}", ID, CSVFeature.MathAttibutesMTA.FeatureCenterCAD)
         End Function
 
-        Public Function Get_RotatedVectorInCADRefernce(LocalKS As PCDLRN.DmisMatrix, VectorToRotate As Math.SOLLETIX.Structures.Vektor3, Angle As Double) As Math.SOLLETIX.Structures.Vektor3
+        Public Function Get_RotatedVectorInCADRefernce(LocalKS As PCDLRN.DmisMatrix, VectorToRotate As Math.SOLLETIX.Vektor3, Angle As Double) As Math.SOLLETIX.Vektor3
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Get_RotatedVectorInCADRefernce")
-            Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+            Dim curVector As New Math.SOLLETIX.Vektor3
             Try
 
                 Dim PLTYP_PCDLevel As PCDLRN.ENUM_PLANE_TYPE = 0
@@ -201,7 +201,7 @@ Namespace VWLochmessung
                 ' transform runs. The result is VectorToRotate turned by Angle in the level plane,
                 ' and the caller's matrix (usually KS) ends in its starting orientation.
                 LocalKS.RotateByAngle(Angle, PLTYP_PCDLevel)
-                Dim tempVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim tempVector As New Math.SOLLETIX.Vektor3
 
 
                 tempVector = Transform_VectorForward_CADToPart(LocalKS, VectorToRotate)
@@ -223,9 +223,9 @@ Namespace VWLochmessung
         ''' The vector transform type is used, so only IJK is set on the PointData. The ByRef
         ''' argument is not written. On an exception, the freshly constructed Vektor3 is returned.
         ''' </summary>
-        Public Function Transform_VectorForward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Structures.Vektor3) As Math.SOLLETIX.Structures.Vektor3
+        Public Function Transform_VectorForward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Vektor3) As Math.SOLLETIX.Vektor3
 
-            Dim resultVector As New Math.SOLLETIX.Structures.Vektor3
+            Dim resultVector As New Math.SOLLETIX.Vektor3
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Transform_VectorForward_CADToPart")
 
             Try
@@ -246,9 +246,9 @@ Namespace VWLochmessung
         ''' The inverse of Transform_VectorForward_CADToPart with the same matrix. It has the same
         ''' error behavior.
         ''' </summary>
-        Public Function Transform_VectorBackward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Structures.Vektor3) As Math.SOLLETIX.Structures.Vektor3
+        Public Function Transform_VectorBackward_CADToPart(curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Math.SOLLETIX.Vektor3) As Math.SOLLETIX.Vektor3
 
-            Dim resultVector As New Math.SOLLETIX.Structures.Vektor3
+            Dim resultVector As New Math.SOLLETIX.Vektor3
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Transform_VectorBackward_CADToPart")
 
             Try
@@ -321,7 +321,7 @@ Namespace VWLochmessung
                     SmallerCircle = ADiffFlipped
                 End If
 
-                Dim DE As Math.SOLLETIX.Structures.Vektor3 = SmallerCircle.ToVector.ProjectedToVector(SchnittPlaneSmallerCircle.Vector)
+                Dim DE As Math.SOLLETIX.Vektor3 = SmallerCircle.ToVector.ProjectedToVector(SchnittPlaneSmallerCircle.Vector)
 
                 ' Für den Messorientvektor des Lochs
                 VWLochmessung._PlungedHoleHeight = SmallerCircle.Lenght
@@ -448,7 +448,7 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFeatureBoundaryPointsForCircle")
             Try
 
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
                 For Each Winkel As Double In WinkelArray
@@ -473,7 +473,7 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFeatureBoundaryPointsForHexagon")
             Try
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
                 For Each Winkel As Double In WinkelArray
@@ -505,7 +505,7 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetSurfaceBoundaryPointsForCircle")
             Try
 
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim Name As String = "SurfBP"
                 If _Name IsNot Nothing Then
@@ -532,15 +532,15 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetSixSurfaceBoundaryPointsForRoundSlot")
             Try
 
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector5 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector6 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Vektor3
+                Dim Vector5 As New Math.SOLLETIX.Vektor3
+                Dim Vector6 As New Math.SOLLETIX.Vektor3
 
                 ' The two arc centers lie (L - W) / 2 on either side of the center. For L = 20 and
                 ' W = 8 that is 6, with points placed at radius 4 around each arc center.
@@ -668,12 +668,12 @@ Namespace VWLochmessung
 
 
                 Dim L6 As Double = (L - W) / 2
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector5 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector6 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Vektor3
+                Dim Vector5 As New Math.SOLLETIX.Vektor3
+                Dim Vector6 As New Math.SOLLETIX.Vektor3
 
                 ' At least six angles are required. With fewer, the exception occurs before any
                 ' point is added, and an empty list is returned.
@@ -720,10 +720,10 @@ Namespace VWLochmessung
             Try
 
 
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
 
 
                 ' Only the first angle is used. An empty array throws, and the list returns empty.
@@ -746,13 +746,13 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFourSurfaceBoundaryPointsForRoundSlot")
             Try
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Vektor3
                 If WinkelArray.Length >= 1 Then
                     Vector1 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(0))
                     Dim NewItem As New ClsVectorPoint(FeatureCenter + (L / 2) * Vector1, Vector1, "SurfBP_1")
@@ -784,13 +784,13 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetFourSurfaceBoundaryPointsForRoundSlot")
             Try
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Vektor3
 
 
                 If WinkelArray.Length >= 1 Then
@@ -825,13 +825,13 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format("{0} - {1}", ConstClassName, "LayoutFourLageBestBoundaryPointsForRoundSlot")
             Try
-                Dim curVector As New Math.SOLLETIX.Structures.Vektor3
+                Dim curVector As New Math.SOLLETIX.Vektor3
                 Dim curPoint As New Math.SOLLETIX.Point
                 Dim counter As Integer = 0
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Vektor3
 
                 Vector1 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(0))
                 Vector2 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(1))
@@ -861,12 +861,12 @@ Namespace VWLochmessung
             Try
                 If CSVFeature.IsLangesRechteckloch Then
 
-                    Dim Vector1 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                    Dim Vector2 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
-                    Dim Vector3 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
-                    Dim Vector4 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                    Dim Vector5 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -180)
-                    Dim Vector6 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
+                    Dim Vector1 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                    Dim Vector2 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
+                    Dim Vector3 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -270)
+                    Dim Vector4 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                    Dim Vector5 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -180)
+                    Dim Vector6 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
 
                     ' Long slots get two point pairs 2 along the orient vector on either side of
                     ' the center, plus one point at each end.
@@ -881,10 +881,10 @@ Namespace VWLochmessung
                 End If
                 If Not CSVFeature.IsLangesRechteckloch Then
 
-                    Dim Vector1 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 90)
-                    Dim Vector2 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
-                    Dim Vector3 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 270)
-                    Dim Vector4 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
+                    Dim Vector1 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 90)
+                    Dim Vector2 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
+                    Dim Vector3 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 270)
+                    Dim Vector4 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
                     Dim NewItem1 As New ClsVectorPoint(FeatureCenter + (W / 2) * Vector1, -Vector1, "LageBestBP_1")
                     Dim NewItem2 As New ClsVectorPoint(FeatureCenter + (L / 2) * Vector2, -Vector2, "LageBestBP_2")
                     Dim NewItem3 As New ClsVectorPoint(FeatureCenter + (W / 2) * Vector3, -Vector3, "LageBestBP_3")
@@ -905,10 +905,10 @@ Namespace VWLochmessung
             Dim VectorPoints As New ClsVectorPoints
             Dim ClassName = String.Format("{0} - {1}", ConstClassName, "LayoutFourOrientationAlignmentPointsForRoundSlot")
             Try
-                Dim Vector1 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector2 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector3 As New Math.SOLLETIX.Structures.Vektor3
-                Dim Vector4 As New Math.SOLLETIX.Structures.Vektor3
+                Dim Vector1 As New Math.SOLLETIX.Vektor3
+                Dim Vector2 As New Math.SOLLETIX.Vektor3
+                Dim Vector3 As New Math.SOLLETIX.Vektor3
+                Dim Vector4 As New Math.SOLLETIX.Vektor3
 
                 Vector1 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(0))
                 Vector2 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, WinkelArray(1))
@@ -933,10 +933,10 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "GetOrientationAlignmentPointsForSquareSlot")
             Try
 
-                Dim Vector1 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                Dim Vector2 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
-                Dim Vector3 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
-                Dim Vector4 As Math.SOLLETIX.Structures.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
+                Dim Vector1 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                Dim Vector2 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, -90)
+                Dim Vector3 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 0)
+                Dim Vector4 As Math.SOLLETIX.Vektor3 = Get_RotatedVectorInCADRefernce(KS, FeatureOrientVector, 180)
 
                 ' The distance is the same as DistanceCenterToPuntC in the square-slot boundary
                 ' points. For L = 30 and radius 3 it gives 11.
@@ -2064,7 +2064,7 @@ Namespace VWLochmessung
                 Dim ret As PCDLRN.ENUM_CAD_RESULT
                 Dim FilterFlag As PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS = Me.GetCADGeometryFilter(PCD, CType(4, PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS))
                 Dim FC As Math.SOLLETIX.Point = VWHitItem.Point
-                Dim FV As Math.SOLLETIX.Structures.Vektor3 = VWHitItem.Vector
+                Dim FV As Math.SOLLETIX.Vektor3 = VWHitItem.Vector
                 Dim _HitItemID As String = If(_HitID, String.Empty)
 
                 ' So wird nicht der Mantel als solcher durchdrungen. Vielmehr wird die Normalenrichtung vorgegeben, 

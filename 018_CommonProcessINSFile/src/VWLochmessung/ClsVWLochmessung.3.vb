@@ -52,17 +52,17 @@ Public Class ClsSchnittebene
         ' The cut vector is perpendicular to both the direction and the normal. For example,
         ' direction (1,0,0) and normal (0,0,1) give a vector along the Y axis. Negating Direction
         ' negates this vector too.
-        SectionCutVector = Math.SOLLETIX.Structures.Vektor3.Cross(Direction, NormalVector)
+        SectionCutVector = Math.SOLLETIX.Vektor3.Cross(Direction, NormalVector)
 
     End Sub
 
     Public Property Point As Math.SOLLETIX.Point
 
-    Public Property NormalVector As Math.SOLLETIX.Structures.Vektor3
+    Public Property NormalVector As Math.SOLLETIX.Vektor3
 
-    Public Property SectionCutVector As Math.SOLLETIX.Structures.Vektor3
+    Public Property SectionCutVector As Math.SOLLETIX.Vektor3
 
-    Public Property Direction As Math.SOLLETIX.Structures.Vektor3
+    Public Property Direction As Math.SOLLETIX.Vektor3
 
     ''' <summary>
     ''' cmd is ByRef. On return it refers to the new line, so repeated calls chain each line behind
@@ -118,7 +118,7 @@ Public Class ClsSchnittebene
     ''' <summary>
     ''' The same vector goes into three field triplets: the plain one, "last" and "first".
     ''' </summary>
-    Private Sub UpdateEdgeVector(cmd As Command, vector As Math.SOLLETIX.Structures.Vektor3)
+    Private Sub UpdateEdgeVector(cmd As Command, vector As Math.SOLLETIX.Vektor3)
         Dim sErrorDescription As String = $"{NameOf(ConstClassName)} - {NameOf(WriteToPCDAsAutoLineFeature)}"
         Try
             'i

@@ -13,7 +13,7 @@ Public Class ClsVectorPoint
     ''' <summary>
     ''' Vectorpoint eines Punktes + Norimalenvektor
     ''' </summary>
-    Public Sub New(ByVal _P As Common.Math.SOLLETIX.Point, ByVal _V As Common.Math.SOLLETIX.Structures.Vektor3, Optional ByVal _ID As String = Nothing)
+    Public Sub New(ByVal _P As Common.Math.SOLLETIX.Point, ByVal _V As Common.Math.SOLLETIX.Vektor3, Optional ByVal _ID As String = Nothing)
         ' Vector and Point are stored on the base; ID is replaced only when _ID is given,
         ' otherwise the base keeps its own.
         MyBase.Vector = _V

@@ -53,7 +53,7 @@ Public Class ClsVectorPoints
             Dim newvp As ClsVectorPoint = vp.Clone
             ' A new Vektor3 is assigned instead of negating the shared one, so the source point
             ' keeps its direction. Example: (0, 0, 1) becomes (0, 0, -1).
-            newvp.Vector = New Common.Math.SOLLETIX.Structures.Vektor3(-vp.Vector.I, -vp.Vector.J, -vp.Vector.K)
+            newvp.Vector = New Common.Math.SOLLETIX.Vektor3(-vp.Vector.I, -vp.Vector.J, -vp.Vector.K)
             ret.Add(newvp)
         Next
         Return ret

@@ -93,7 +93,7 @@ Public Class ClsVWHit
         Try
 
             Me.VP.Point = New SOLLETIX.Point(_CSVFeature.X, _CSVFeature.Y, _CSVFeature.Z)
-            Me.VP.Vector = New SOLLETIX.Structures.Vektor3(_CSVFeature.I, _CSVFeature.J, _CSVFeature.K)
+            Me.VP.Vector = New SOLLETIX.Vektor3(_CSVFeature.I, _CSVFeature.J, _CSVFeature.K)
             Me.ID = _CSVFeature.CSVFeatureName
 
         Catch ex As Exception
@@ -108,7 +108,7 @@ Public Class ClsVWHit
     ''' <param name="_Vektor"></param>
     ''' <param name="_ID"></param>
     ''' <remarks></remarks>
-    Public Sub New(ByVal _Point As SOLLETIX.Point, ByVal _Vektor As SOLLETIX.Structures.Vektor3, ByVal _ID As String)
+    Public Sub New(ByVal _Point As SOLLETIX.Point, ByVal _Vektor As SOLLETIX.Vektor3, ByVal _ID As String)
         Try
             Me.Point = _Point
             Me.Vector = _Vektor
@@ -164,7 +164,7 @@ Public Class ClsVWHit
                      PCDLRN.FDATA_COORDSYS.FD_CS_KOSY_ACTUAL_TO_BASE, _
                      CurrentAlignment.ID, PCDLRN.ENUM_PLANE_TYPE.ENUM_INVALID_PLANE)
                 Me.VP.Point = New SOLLETIX.Point(pt)
-                Me.VP.Vector = New SOLLETIX.Structures.Vektor3(ve)
+                Me.VP.Vector = New SOLLETIX.Vektor3(ve)
                 Me.ID = _cmd.ID
             End If
 
@@ -210,11 +210,11 @@ Public Class ClsVWHit
     ''' <value>Vektor Objekt</value>
     ''' <returns>Vektor Objekt</returns>
     ''' <remarks></remarks>
-    Public Property Vector() As SOLLETIX.Structures.Vektor3
+    Public Property Vector() As SOLLETIX.Vektor3
         Get
             Return Me.VP.Vector
         End Get
-        Set(ByVal Value As SOLLETIX.Structures.Vektor3)
+        Set(ByVal Value As SOLLETIX.Vektor3)
             Me.VP.Vector = Value
         End Set
     End Property
@@ -553,7 +553,7 @@ Public Class ClsVWHit
             ' The CAD model comes from the feature's part program, not from WCadHandle.
             With CType(_CSVFeature.Cmds.Parent(), PCDLRN.PartProgram).CadModel
                 Dim _Point As SOLLETIX.Point = Me.Point
-                Dim _Vector As SOLLETIX.Structures.Vektor3 = Me.Vector
+                Dim _Vector As SOLLETIX.Vektor3 = Me.Vector
                 Dim _Tolerance As Double = 0
                 Dim _SortPolylines As Boolean = True
                 Dim _ProjectPoints As Boolean = True
@@ -714,7 +714,7 @@ Public Class ClsVWHit
     Public Function Clone() As Object Implements System.ICloneable.Clone
         ' Only point, vector and ID are copied, into new objects. Winkel, WCadHandle, polylines,
         ' move, Radienauslauf points and Schnittebene are not carried into the clone.
-        Return New ClsVWHit(New SOLLETIX.Point(Me.Point.X, Me.Point.Y, Me.Point.Z), New SOLLETIX.Structures.Vektor3(Me.Vector.I, Me.Vector.J, Me.Vector.K), Me.ID)
+        Return New ClsVWHit(New SOLLETIX.Point(Me.Point.X, Me.Point.Y, Me.Point.Z), New SOLLETIX.Vektor3(Me.Vector.I, Me.Vector.J, Me.Vector.K), Me.ID)
     End Function
 
 #End Region
