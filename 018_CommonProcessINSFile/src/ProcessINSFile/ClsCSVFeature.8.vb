@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Imports Common.CommonEnumerations
 Imports Common.ProcessThePPCommands
 Imports Common.ProcessIPDFile.Interfaces
-Imports PCDLib = Common.ProcessINSFile.ProcessINSFile
+Imports PCDLib = PCDLRN
 
 Namespace ProcessINSFile
     Partial Public Class ClsCSVFeature

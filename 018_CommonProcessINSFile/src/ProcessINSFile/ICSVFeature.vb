@@ -77,7 +77,7 @@ Namespace ProcessINSFile
         Function GetMaximumPrehitAndRetract(Cmd As PCDLRN.Command) As Double
         Function GetCurrentTheoProbeRad(Cmd As PCDLRN.Command) As Double
         ReadOnly Property IsMeasuredFeature As Boolean
-        Property ArmAssignment As ENUM_ARMASSIGNMENT
+        Property ArmAssignment As PCDLRN.ENUM_ARMASSIGNMENT
         Property LineNumberInPP As Integer
         Property IsMarkedForWriteIt As Boolean
         Property IsMarkedForFlipVector As Boolean
