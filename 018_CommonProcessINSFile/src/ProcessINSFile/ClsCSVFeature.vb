@@ -102,7 +102,7 @@ Namespace ProcessINSFile
 #End Region
 
 #Region "String Properties"
-Protected _CSVFeatureName As String
+        Protected _CSVFeatureName As String
         Protected _DirectionOfCheck As String
         Protected _FlangeHeight As String
         Protected _FlangeRadius As String
