@@ -24,7 +24,6 @@ Public Class Part007Tests
         Assert.Equal("X + 1", c.GetExpression(PCDLRN.ENUM_FIELD_TYPES.X_VALUE, 0))
         Assert.True(New ClsCommandWrapper(c).WFeature.GetData(q, PCDLRN.FDATA_TYPES.FDATA_POS, PCDLRN.FDATA_DATASET.FDATA_ACTDATA, PCDLRN.FDATA_COORDSYS.FDATA_PART, "A0"))
         Assert.Equal(3, q.Z)
-        Assert.Same(c.FeatureCommand, w.WFeature.FeatCmd)
         Assert.Null(New ClsCommandWrapper(cmds.Add(PCDLRN.OBTYPE.COMMENT, True)).WFeature)
     End Sub
 

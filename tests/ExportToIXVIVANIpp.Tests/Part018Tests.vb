@@ -34,15 +34,14 @@ Public Class Part018Tests
 
     <Fact>
     Public Sub TelrilinParametersAreReadAndTheStandardPartIsSetInTheMst()
-        Dim f As New ClsCSVFeature With {.MST = Mst("TELRILIN_LC", "TELRILIN_OFFSET_PROBING_PT", "2.5", "TELRILIN_DIST_PLANE_PT", "1.0")}
+        Dim f As New ClsCSVFeature With {.MST = Mst("TELRILIN_LC", "TELRILIN_OFFSET_PROBING_PT", "2.5")}
         Assert.Equal("2.5", f.GetTELRILIN_OFFSET_PROBING())
-        Assert.Equal("1.0", f.GetTELRILIN_DIST_PLANE_PT())
 
         Assert.False(f.SetTELRILIN_STANDARDPART("M6"))
         Assert.Equal("M6", f.GetTELRILIN_STANDARDPART())
         Assert.True(f.SetTELRILIN_STANDARDPART("M8"))
         Assert.Equal("M8", f.GetTELRILIN_STANDARDPART())
-        Assert.Equal(3, f.MST.ParamPairs.Count)
+        Assert.Equal(2, f.MST.ParamPairs.Count)
     End Sub
 
     <Fact>

@@ -32,9 +32,6 @@ Namespace ProcessINSFile
         Public Const CONST_TMPSTART_LABEL As String = "TMP_STRUKTUR_START"
         Public Const CONST_TMPEND_LABEL As String = "TMP_STRUKTUR_END"
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(_CSVFeature As ClsCSVFeature)
             MyBase.New(_CSVFeature)
         End Sub
