@@ -55,7 +55,7 @@ Public Class ClsFeatureCommandWrapper
         Return FeatCmd.PutVector(VectorType, DataSet, I, J, K)
     End Function
 
-    Public Function Evaluate(EvalType As PCDLRN.EVALUATION_TYPES) As Boolean
+    Public Function Evaluate(Optional EvalType As PCDLRN.EVALUATION_TYPES = PCDLRN.EVALUATION_TYPES.EVAluateCreate) As Boolean
         Return FeatCmd.Evaluate(EvalType)
     End Function
 

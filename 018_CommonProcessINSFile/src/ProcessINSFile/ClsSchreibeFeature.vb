@@ -713,7 +713,7 @@ Namespace ProcessINSFile
 
                 ' Redraw happens only when Evaluate succeeds. A failed evaluation still leaves the
                 ' plane and its hits in the program.
-                If prMP.WFeature.Evaluate(PCDLRN.EVALUATION_TYPES.EVAluateCreate) Then
+                If prMP.WFeature.Evaluate() Then
                     prMP.ReDraw()
 
                 End If
@@ -810,7 +810,7 @@ Namespace ProcessINSFile
 
                 End With
 
-                If prMP.WFeature.Evaluate(PCDLRN.EVALUATION_TYPES.EVAluateCreate) Then
+                If prMP.WFeature.Evaluate() Then
                     prMP.ReDraw()
 
                 End If
@@ -895,7 +895,7 @@ Namespace ProcessINSFile
 
                 ' Redraw happens only when Evaluate succeeds. An unevaluated feature still stays
                 ' in the program.
-                If prMP.WFeature.Evaluate(PCDLRN.EVALUATION_TYPES.EVAluateCreate) Then
+                If prMP.WFeature.Evaluate() Then
                     cmdMP.ReDraw()
 
                 End If
