@@ -331,13 +331,13 @@ Public Class ClsMathAttributes
     Private Function Create_InternalDMISMatrix(LevelVector As Common.Math.SOLLETIX.Vektor3, Center As Common.Math.SOLLETIX.Point, RotateVector As Common.Math.SOLLETIX.Vektor3, LevelAxis As PCDLRN.ENUM_AXIS_TYPE, RotateAxis As PCDLRN.ENUM_AXIS_TYPE) As PCDLRN.DmisMatrix
         ' The matrix is created before the Try, so after an error a partly filled matrix is
         ' returned rather than Nothing.
-        Create_InternalDMISMatrix = CType(CreateObject("PCDLRN.DmisMatrix"), PCDLRN.DmisMatrix)
+        Create_InternalDMISMatrix = CType(New PCDLRN.DmisMatrix, PCDLRN.DmisMatrix)
         Dim proc As String = $"{NameOf(ClsMathAttributes)} - {NameOf(Create_InternalDMISMatrix)}"
         Try
-            Dim IAxis As PCDLRN.PointData = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
-            Dim JAxis As PCDLRN.PointData = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
-            Dim KAxis As PCDLRN.PointData = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
-            Dim NewPoint As PCDLRN.PointData = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
+            Dim IAxis As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            Dim JAxis As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            Dim KAxis As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            Dim NewPoint As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
             NewPoint.XYZ(Center.X, Center.Y, Center.Z)
             LevelVector = LevelVector.Normalize
             RotateVector = RotateVector.Normalize

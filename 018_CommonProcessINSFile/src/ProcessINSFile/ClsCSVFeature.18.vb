@@ -149,15 +149,15 @@ Partial Public Class ClsCSVFeature
     Public Shared Function GetRotatedVectorForHexagon(ByVal curCSVHexagon As ClsCSVFeature, AngleToRotate As Double) As PCDLRN.PointData
         GetRotatedVectorForHexagon = Nothing
         Try
-            Dim curDmisMatrix As PCDLRN.DmisMatrix = CType(CreateObject("PCDLRN.DmisMatrix"), PCDLRN.DmisMatrix)
+            Dim curDmisMatrix As PCDLRN.DmisMatrix = CType(New PCDLRN.DmisMatrix, PCDLRN.DmisMatrix)
             Dim SourcePoint1 As PCDLRN.PointData
             Dim SourcePoint2 As PCDLRN.PointData
             Dim SourcePoint3 As PCDLRN.PointData
             Dim TargetPoint1 As PCDLRN.PointData
-            SourcePoint1 = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
-            SourcePoint2 = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
-            SourcePoint3 = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
-            TargetPoint1 = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
+            SourcePoint1 = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            SourcePoint2 = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            SourcePoint3 = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            TargetPoint1 = CType(New PCDLRN.PointData, PCDLRN.PointData)
 
             ' The first vector and the X,Y,Z point set the matrix. It is then turned to the second
             ' vector (I1,J1,K1) and rotated by the given angle.

@@ -3,7 +3,7 @@ Imports System.Globalization
 
 Imports CommonDataStorage
 
-Imports Interop.PCDLRN
+Imports PCDLRN
 
 Imports System.Windows
 Imports System.Windows.Automation

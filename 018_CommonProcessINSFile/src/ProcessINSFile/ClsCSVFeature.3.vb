@@ -169,7 +169,7 @@ Namespace ProcessINSFile
                         locSightVektor = locfeaturevektor
                         Common.Math.SOLLETIX.Structures.Vektor3.WinkelZwischen(locplanevektor, locSightVektor)
                         '#
-                        Dim locDmisMatrixOnPlaneVektor_CAD As PCDLRN.DmisMatrix = CType(CreateObject("PCDLRN.DmisMatrix"), PCDLRN.DmisMatrix)
+                        Dim locDmisMatrixOnPlaneVektor_CAD As PCDLRN.DmisMatrix = CType(New PCDLRN.DmisMatrix, PCDLRN.DmisMatrix)
 
                         '#
                         locDmisMatrixOnPlaneVektor_CAD = Create_InternalDMISMatrix_HitPattern(locSightVektor, loccenter, locorientvektor, minAxisLevel, minAxisTurnX)

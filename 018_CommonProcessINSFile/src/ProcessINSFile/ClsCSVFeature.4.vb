@@ -151,7 +151,7 @@ Namespace ProcessINSFile
         Private Function Transform_VectorForward_CADToPart_HitPattern(ByVal curCADToPartDMISMatrix As PCDLRN.DmisMatrix, ByRef curVector As Vektor3) As Vektor3
             Dim retVal As New Vektor3
             Try
-                Dim tmpVector As PCDLRN.PointData = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
+                Dim tmpVector As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
                 tmpVector.IJK(curVector.I, curVector.J, curVector.K)
 
                 ' ROTATION_TYPE applies only the rotational part, so a direction vector is not
@@ -169,7 +169,7 @@ Namespace ProcessINSFile
             Dim retVal As New Vektor3
 
             Try
-                Dim tmpVector As PCDLRN.PointData = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
+                Dim tmpVector As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
                 tmpVector.IJK(curVector.I, curVector.J, curVector.K)
 
                 ' Inverse of the forward transform with the same rotation-only type and plane.
@@ -189,7 +189,7 @@ Namespace ProcessINSFile
                                                               ByVal LevelAxis As PCDLRN.ENUM_AXIS_TYPE,
                                                               ByVal RotateAxis As PCDLRN.ENUM_AXIS_TYPE) As PCDLRN.DmisMatrix
 
-            Dim newMatrix As PCDLRN.DmisMatrix = CType(CreateObject("PCDLRN.DmisMatrix"), PCDLRN.DmisMatrix)
+            Dim newMatrix As PCDLRN.DmisMatrix = CType(New PCDLRN.DmisMatrix, PCDLRN.DmisMatrix)
 
             Dim newPrimaryAxis As PCDLRN.PointData
             Dim newSecondaryAxis As PCDLRN.PointData
@@ -197,10 +197,10 @@ Namespace ProcessINSFile
             Dim newOrigin As PCDLRN.PointData
 
             Try
-                newPrimaryAxis = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
-                newSecondaryAxis = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
-                newTertiaryAxis = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
-                newOrigin = CType(CreateObject("PCDLRN.POINTDATA"), PCDLRN.PointData)
+                newPrimaryAxis = CType(New PCDLRN.PointData, PCDLRN.PointData)
+                newSecondaryAxis = CType(New PCDLRN.PointData, PCDLRN.PointData)
+                newTertiaryAxis = CType(New PCDLRN.PointData, PCDLRN.PointData)
+                newOrigin = CType(New PCDLRN.PointData, PCDLRN.PointData)
                 newOrigin.XYZ(Center.X, Center.Y, Center.Z)
                 ' Normalized first so the axes passed to the matrix are unit vectors whatever
                 ' length the caller supplies.

@@ -229,7 +229,7 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Transform_VectorForward_CADToPart")
 
             Try
-                Dim curPoint As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+                Dim curPoint As PCDLRN.PointData = New PCDLRN.PointData
                 curPoint.IJK(curVector.I, curVector.J, curVector.K)
 
                 curCADToPartDMISMatrix.TransformDataForward(curPoint, ENUM_TRANSFORMATION_TYPES.TRANSFORMATION_PPS_VECTOR, ENUM_PLANE_TYPE.DMISNONE)
@@ -252,7 +252,7 @@ Namespace VWLochmessung
             Dim ClassName = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Transform_VectorBackward_CADToPart")
 
             Try
-                Dim curPoint As PCDLRN.PointData = CreateObject("PCDLRN.PointData")
+                Dim curPoint As PCDLRN.PointData = New PCDLRN.PointData
                 curPoint.IJK(curVector.I, curVector.J, curVector.K)
 
                 curCADToPartDMISMatrix.TransformDataBack(curPoint, ENUM_TRANSFORMATION_TYPES.TRANSFORMATION_PPS_VECTOR, ENUM_PLANE_TYPE.DMISNONE)

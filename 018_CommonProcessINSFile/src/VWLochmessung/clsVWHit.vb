@@ -140,8 +140,8 @@ Public Class ClsVWHit
             Dim cmd As PCDLRN.Command = CType(_cmd.GetCommandBefore, PCDLRN.Command)
             Dim cmdParent As PCDLRN.Commands = cmd.Parent
 
-            Dim pt As PCDLRN.PointData = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
-            Dim ve As PCDLRN.PointData = CType(CreateObject("PCDLRN.PointData"), PCDLRN.PointData)
+            Dim pt As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
+            Dim ve As PCDLRN.PointData = CType(New PCDLRN.PointData, PCDLRN.PointData)
 
             ' Commands that are not features leave the hit unfilled: no point, vector or ID is
             ' taken from them.
