@@ -12,7 +12,7 @@ Public Class DebugSettingsPresenter
     Inherits ToolViewModel
 
 #Region "Logfile Writing"
-    Private LogfileWriter As Global.Common.BasisKlassen.LogfileWriter
+    Private LogfileWriter As CSVConverter.Common.ILogfileWriter
 #End Region
 
 #Region "New/Const/Finalize"
@@ -24,7 +24,7 @@ Public Class DebugSettingsPresenter
     ReadOnly _IsInTestViewConfiguration As Boolean = False
     ReadOnly _IsInPerformanceViewConfiguration As Boolean = False
     Public Sub New(ByVal _DebugSettings As CSVConverter.Common.DebugSettings,
-                   ByVal _LogfileWriter As Global.Common.BasisKlassen.LogfileWriter,
+                   ByVal _LogfileWriter As CSVConverter.Common.ILogfileWriter,
                    _InTestViewConfiguration As Boolean,
                    _InPerformanceViewConfiguration As Boolean)
         Dim Msg As String = $"{ConstClassName} - Sub New()"
@@ -166,6 +166,11 @@ Public Class DebugSettingsPresenter
     End Property
     Private Sub OpenLogfileIfRequested()
         Dim Msg As String = $"{ConstClassName} - {NameOf(OpenLogfileIfRequested)}"
+        Try
+            If DebugSettings.OpenLogfile Then LogfileWriter.OpenLogfile()
+        Catch ex As Exception
+            CustomMessageBox.Show(ex.Message, Msg, MessageBoxButton.OK, MessageBoxImage.Warning)
+        End Try
     End Sub
 #End Region ' Log File
 
