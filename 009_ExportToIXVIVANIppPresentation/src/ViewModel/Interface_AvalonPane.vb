@@ -1,14 +1,9 @@
 Namespace ViewModel
 	''' <summary>
-	''' Shared contract of the docking panes: documents and anchorables.
+	''' Shared contract of the docking panes, documents and anchorables: the pane contract of the
+	''' docking layout, which the measured-features pane implements too.
 	''' </summary>
 	Public Interface Interface_AvalonPane
-		Property Title As String
-		Property IconSource As System.Windows.Media.ImageSource
-		Property ContentId As String
-		Property IsSelected As Boolean
-		Property IsActive As Boolean
-		Property CanClose As Boolean
-		Property IsVisible As Boolean
+		Inherits AvalonDock.Presentation.ViewModel.IAvalonPane
 	End Interface
 End Namespace
