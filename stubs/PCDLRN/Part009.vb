@@ -7,14 +7,7 @@ End Class
 
 Partial Public Class Application
 
-    Private m_ApplicationEvents As ApplicationObjectEvents
-
-    Public ReadOnly Property ApplicationEvents As ApplicationObjectEvents
-        Get
-            If m_ApplicationEvents Is Nothing Then m_ApplicationEvents = New ApplicationObjectEvents()
-            Return m_ApplicationEvents
-        End Get
-    End Property
+    Public ReadOnly Property ApplicationEvents As New ApplicationObjectEvents
 
 End Class
 
