@@ -59,13 +59,14 @@ Namespace Global.Common.WpfCustomControlLib
                 .Title = caption,
                 .SizeToContent = SizeToContent.WidthAndHeight,
                 .ResizeMode = ResizeMode.NoResize,
-                .ShowInTaskbar = owner Is Nothing,
+                .ShowInTaskbar = owner Is Nothing OrElse Not owner.IsVisible,
                 .MinWidth = 280,
                 .MaxWidth = 640,
                 .WindowStartupLocation = WindowStartupLocation.CenterScreen
             }
-            If owner Is Nothing AndAlso app IsNot Nothing AndAlso app.MainWindow IsNot Nothing AndAlso app.MainWindow.IsVisible Then owner = app.MainWindow
-            If owner IsNot Nothing Then
+            If owner Is Nothing AndAlso app IsNot Nothing Then owner = app.MainWindow
+            ' WPF refuses an owner that was never shown (the main window of a silent export).
+            If owner IsNot Nothing AndAlso owner.IsVisible Then
                 box.Owner = owner
                 box.WindowStartupLocation = WindowStartupLocation.CenterOwner
             End If
