@@ -607,8 +607,8 @@ Public Class ClsFeature
 
             ' Take Length of Vector and if parallel to polaire rotation, it is positive else negtive
             Dim dRTL As Double = RT.Lenght
-            ' The sign depends on SindVektorenParallel. Measured (1,2,-3) gives -3 only if it
-            ' reports false for opposite directions. A measured point lying in the plane
+            ' SindVektorenParallel is false for opposite directions, so measured (1,2,-3)
+            ' gives -3. A measured point lying in the plane
             ' through the nominal point gives a zero RT and a result of 0. Any exception, for
             ' example with a Nothing point or vector, also yields 0.0.
             If Vektor3.SindVektorenParallel(RT, NominalVector) Then

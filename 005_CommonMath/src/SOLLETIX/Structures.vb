@@ -115,8 +115,9 @@ Namespace SOLLETIX
                 Return System.Math.Acos(System.Math.Max(-1.0, System.Math.Min(1.0, c))) * 180.0 / System.Math.PI
             End Function
 
+            ''' <summary>True for vectors of the same direction (a zero vector counts as such), False for opposite ones.</summary>
             Public Shared Function SindVektorenParallel(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Boolean
-                Return Cross(V1, V2).Lenght <= 0.000001 * V1.Lenght * V2.Lenght
+                Return Cross(V1, V2).Lenght <= 0.000001 * V1.Lenght * V2.Lenght AndAlso Dot(V1, V2) >= 0
             End Function
 
             ''' <summary>V2 without its part along V1.</summary>
