@@ -73,4 +73,39 @@ Public Class Part015Tests
         Assert.Equal(ENUM_LED.OFF, vm.LED_PP)
     End Sub
 
+    <Fact>
+    Public Sub FirstConnectShowsPCDmisLaterOnesReportItsStateAndTheHeaderReadKeepsItVisible()
+        Dim vm As New ViewModel_PCDConnect
+        ' The wrapper that the timer runs: it keeps the returned instance in vm.PCD.
+        vm.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(Nothing, Nothing)
+        Assert.NotNull(vm.PCD)
+        ' The licence check stays in force: the key is never valid.
+        Assert.Equal(STATUS.SOFTWARE_KEY_NOT_VALID, PCDConnect.CONNECT_STATUS)
+        ' A new PC-DMIS application starts hidden; the first connection shows it.
+        Assert.True(vm.PCD.Visible)
+        Assert.True(vm.IsPCDVisible)
+        Assert.False(vm.IsFirstPCDConnectAfterStart)
+
+        ' Hidden from outside: the next connection reports it hidden and leaves it hidden.
+        Dim pcd = vm.PCD
+        pcd.Visible = False
+        vm.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(Nothing, Nothing)
+        Assert.Same(pcd, vm.PCD)
+        Assert.False(vm.IsPCDVisible)
+        Assert.False(pcd.Visible)
+
+        ' Shown from outside: reported visible again.
+        pcd.Visible = True
+        vm.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(Nothing, Nothing)
+        Assert.True(vm.IsPCDVisible)
+
+        ' What MainViewModel.ReadHeaderFromMeasurementRoutine does: read the flag, hide PC-DMIS
+        ' while reading, write the flag back in its Finally.
+        Dim bPCDVisibilityState As Boolean = vm.IsPCDVisible
+        If bPCDVisibilityState Then vm.PCD.Visible = False
+        vm.IsPCDVisible = bPCDVisibilityState
+        Assert.True(pcd.Visible)
+        Assert.True(vm.IsPCDVisible)
+    End Sub
+
 End Class

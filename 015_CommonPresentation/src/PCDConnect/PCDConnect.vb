@@ -21,8 +21,8 @@ Namespace Global.Common.PCDConnect
 
         ''' <summary>
         ''' Returns the PC-DMIS instance the view model already holds, or connects to PC-DMIS, and
-        ''' takes over its active measurement routine. Returns Nothing when no connection is
-        ''' possible.
+        ''' takes over its visibility (the first connection after start shows it) and its active
+        ''' measurement routine. Returns Nothing when no connection is possible.
         ''' </summary>
         Public Shared Function Get_PCDMISInstanceIfPossibleAndMangeAllErrors(sender As Object, e As EventArgs, VM As ViewModel_PCDConnect, Caller As String) As PCDLRN.Application
             Dim PCD As PCDLRN.Application = Nothing
@@ -34,6 +34,7 @@ Namespace Global.Common.PCDConnect
                     VM.IsPCDAccessible = True
                     VM.LED_PCD = ENUM_LED.GREEN
                     VM.TooltipPCDConnect = "PC-DMIS connected"
+                    TakeOverVisibility(PCD, VM)
                     OpenActivePartProgram(PCD, VM)
                 End If
             Catch ex As Exception
@@ -51,6 +52,20 @@ Namespace Global.Common.PCDConnect
             End Try
             Return PCD
         End Function
+
+        ''' <summary>
+        ''' The first connection after start shows PC-DMIS; every later one takes the flag from
+        ''' PC-DMIS, so a window hidden or shown from outside (or by the export) is reported as it
+        ''' is. PCD.Visible is written directly because on the first connection the view model
+        ''' does not hold the instance yet.
+        ''' </summary>
+        Private Shared Sub TakeOverVisibility(PCD As PCDLRN.Application, VM As ViewModel_PCDConnect)
+            If VM.IsFirstPCDConnectAfterStart Then
+                PCD.Visible = True
+                VM.IsFirstPCDConnectAfterStart = False
+            End If
+            VM.IsPCDVisible = PCD.Visible
+        End Sub
 
         ''' <summary>
         ''' Takes the active measurement routine of PC-DMIS into the view model; with none open,

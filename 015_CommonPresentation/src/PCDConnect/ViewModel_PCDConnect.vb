@@ -89,7 +89,8 @@ Namespace Global.Common.PCDConnect.ViewModel
 
         Private _IsPCDVisible As Boolean
         ''' <summary>
-        ''' Shows or hides the PC-DMIS window.
+        ''' Shows or hides the PC-DMIS window. Every connection sets it from PCD.Visible (the first
+        ''' one after start shows PC-DMIS first), so reading it and writing it back keeps the state.
         ''' </summary>
         Public Property IsPCDVisible As Boolean
             Get
@@ -101,6 +102,10 @@ Namespace Global.Common.PCDConnect.ViewModel
             End Set
         End Property
 
+        ''' <summary>
+        ''' True until the first connection, which shows PC-DMIS (PCDConnect). The export clears it
+        ''' before it hides PC-DMIS.
+        ''' </summary>
         Public Property IsFirstPCDConnectAfterStart As Boolean = True
         Public Property IsPCDConnectFromSwitch As Boolean
         Public Property IsUpdateTooltipFromInside As Boolean = True
