@@ -1,11 +1,12 @@
 Imports System.ComponentModel
 Imports System.Windows
+Imports System.Windows.Input
 Imports ExportToIXVIVANIpp.Presentation
 
 ''' <summary>
 ''' Main window of the tool. It shows the documents of the main view model (the main view and the
 ''' measured features) with the menu and the status bar, and hands its Loaded, Closing and
-''' SizeChanged events to the view model's commands.
+''' SizeChanged events to the view model's commands and its mouse wheel to the status bar's zoom.
 ''' </summary>
 Partial Public Class MainWindow
     Inherits Window
@@ -32,6 +33,14 @@ Partial Public Class MainWindow
 
     Private Sub MainWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
         ViewModel.Command_SizeChanged.Execute(e)
+    End Sub
+
+    ''' <summary>
+    ''' Ctrl+mouse wheel zooms the window (the command checks Ctrl and then marks the event
+    ''' handled); the wheel alone keeps scrolling the content.
+    ''' </summary>
+    Private Sub MainWindow_PreviewMouseWheel(sender As Object, e As MouseWheelEventArgs) Handles Me.PreviewMouseWheel
+        ViewModel.VM_MainWindow?.VM_StatusBar?.Command_MouseWheelZoom.Execute(e)
     End Sub
 
     ''' <summary>

@@ -54,11 +54,41 @@ Public Class ClsStatusBarInfo
     Public ReadOnly Property ProgressbarOne As New ClsProgressbar
     Public ReadOnly Property ProgressbarTwo As New ClsProgressbar
 
-    ' Second progress bar, for the inner loop of a two-level operation.
+    ' Second progress bar, for the inner loop of a two-level operation: the Two_* properties
+    ' are the values of ProgressbarTwo, as PGBMaximum is ProgressbarOne.Maximum.
+    ''' <summary>True when ProgressbarTwo is shown (Visible); False collapses it.</summary>
     Public Property Two_IsActive As Boolean
+        Get
+            Return ProgressbarTwo.Visibility = Visibility.Visible
+        End Get
+        Set(value As Boolean)
+            ProgressbarTwo.Visibility = If(value, Visibility.Visible, Visibility.Collapsed)
+        End Set
+    End Property
     Public Property Two_Maximum As Integer
+        Get
+            Return ProgressbarTwo.Maximum
+        End Get
+        Set(value As Integer)
+            ProgressbarTwo.Maximum = value
+        End Set
+    End Property
     Public Property Two_Value As Integer
+        Get
+            Return ProgressbarTwo.Value
+        End Get
+        Set(value As Integer)
+            ProgressbarTwo.Value = value
+        End Set
+    End Property
     Public Property Two_Text As String
+        Get
+            Return ProgressbarTwo.Text
+        End Get
+        Set(value As String)
+            ProgressbarTwo.Text = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Sets Value and PGBMaximum and reports this info to the worker about once per hundredth of
