@@ -769,6 +769,7 @@ Public Class MainViewModel
             ' digits reach the progress bar.
             _ProgressBarViewModel.Value = value.ToString(CultureInfo.InvariantCulture)
             _ProgressBarViewModel.IsIndeterminate = info.IsIndeterminate
+            VM_MainWindow.VM_StatusBar.UpdateProgressBarTwo(info.ProgressbarTwo)
 
             If _ProgressBarViewModel.IsIndeterminate Then
                 ' Busy mode — show message, hide progress count
