@@ -37,12 +37,15 @@ Public Class ClsUID
         Return cmd
     End Function
 
-    ''' <summary>New commands then go directly in front of this one.</summary>
+    ''' <summary>
+    ''' New commands then go directly in front of this one. Returns the command before it, behind
+    ''' which they go; Nothing when this one is the first (or is gone).
+    ''' </summary>
     Public Function FindCommandAndPositionCursorAboveIt() As PCDLRN.Command
         Dim cmd As PCDLRN.Command = FindCommandFromUid()
         If cmd Is Nothing Then Return Nothing
-        Dim before As PCDLRN.Command = FindCommandFromUid()
-        If before.Prev() Then Cmds.InsertionPointAfter(before)
+        If Not cmd.Prev() Then cmd = Nothing
+        Cmds.InsertionPointAfter(cmd)
         Return cmd
     End Function
 
@@ -81,9 +84,13 @@ Public Class ClsGroup
     Public Sub New()
     End Sub
 
+    ''' <summary>A group that stands in the routine already, with its end.</summary>
     Friend Sub New(_Start As ClsUID)
         StartGroup = _Start
+        m_StoodInRoutine = True
     End Sub
+
+    Private m_StoodInRoutine As Boolean
 
     Public Property StartGroup As ClsUID
     Public Property EndGroup As ClsUID
@@ -98,28 +105,43 @@ Public Class ClsGroup
         Return grp
     End Function
 
-    ''' <summary>Writes the end of the group at the insertion point; new commands go behind it.</summary>
+    ''' <summary>
+    ''' Writes the end of a group written here at the insertion point; a group that stood in the
+    ''' routine keeps its end. New commands go behind the end.
+    ''' </summary>
     Public Function CloseGroupAndPositionCursonBehindEndGroupCommand() As PCDLRN.Command
         Dim cmds As PCDLRN.Commands = StartGroup.Cmds
-        Dim endCmd As PCDLRN.Command = cmds.Add(PCDLRN.OBTYPE.OB_ENDGROUP, True)
-        endCmd.ReDraw()
+        Dim endCmd As PCDLRN.Command = If(m_StoodInRoutine, Commands().LastOrDefault(), Nothing)
+        If endCmd Is Nothing OrElse endCmd.Type <> PCDLRN.OBTYPE.OB_ENDGROUP Then
+            endCmd = cmds.Add(PCDLRN.OBTYPE.OB_ENDGROUP, True)
+            endCmd.ReDraw()
+        Else
+            cmds.InsertionPointAfter(endCmd)
+        End If
         EndGroup = New ClsUID(endCmd, cmds)
         Return endCmd
     End Function
 
-    ''' <summary>Removes the group with everything in it, nested groups included.</summary>
-    Public Function Delete() As Boolean
+    ''' <summary>The commands from the start to its end, nested groups included; to the last one when the end is missing.</summary>
+    Private Function Commands() As List(Of PCDLRN.Command)
+        Dim result As New List(Of PCDLRN.Command)
         Dim cmd As PCDLRN.Command = StartGroup?.FindCommandFromUid()
-        If cmd Is Nothing Then Return False
-        Dim toRemove As New List(Of PCDLRN.Command)
+        If cmd Is Nothing Then Return result
         Dim depth As Integer = 0
         Dim hi, lo As Integer
         Do
             cmd.GetUniqueID(hi, lo)
-            toRemove.Add(StartGroup.Cmds.FindByUniqueID(hi, lo))
+            result.Add(StartGroup.Cmds.FindByUniqueID(hi, lo))
             If cmd.Type = PCDLRN.OBTYPE.OB_GROUP Then depth += 1
             If cmd.Type = PCDLRN.OBTYPE.OB_ENDGROUP Then depth -= 1
         Loop While depth > 0 AndAlso cmd.Next()
+        Return result
+    End Function
+
+    ''' <summary>Removes the group with everything in it, nested groups included.</summary>
+    Public Function Delete() As Boolean
+        Dim toRemove As List(Of PCDLRN.Command) = Commands()
+        If toRemove.Count = 0 Then Return False
         For Each c In toRemove
             c.Remove()
         Next

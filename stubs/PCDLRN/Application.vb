@@ -260,6 +260,14 @@ Partial Public Class PartProgram
         End Get
     End Property
 
+    ''' <summary>
+    ''' The probe's tip diameter (0 for a laser probe) and the prehit and retract distances where
+    ''' no prehit or retract command sets them, as the client sets them; 0 until then.
+    ''' </summary>
+    Public Property ProbeTipDiameter As Double
+    Public Property Prehit As Double
+    Public Property Retract As Double
+
     ''' <summary>The arm (1 or 2) that new commands are measured with on a two-arm machine.</summary>
     Public Property CurrentArm As Integer = 1
 

@@ -22,8 +22,9 @@ Partial Public Class Commands
 
     Private ReadOnly m_Parent As PartProgram
     Friend ReadOnly m_List As New List(Of CommandData)
-    ' Nothing: new commands are appended at the end.
+    ' Nothing: new commands are appended at the end, or go first while m_AtStart is set.
     Private m_InsertAfter As CommandData
+    Private m_AtStart As Boolean
 
     Friend Sub New(parent As PartProgram)
         m_Parent = parent
@@ -56,9 +57,12 @@ Partial Public Class Commands
     ''' <summary>Adds a command of Type at the insertion point; AutoPosition moves the point behind it.</summary>
     Public Function Add(Type As OBTYPE, AutoPosition As Boolean) As Command
         Dim d As New CommandData(Type)
-        Dim at As Integer = If(m_InsertAfter Is Nothing, m_List.Count, m_List.IndexOf(m_InsertAfter) + 1)
+        Dim at As Integer = If(m_AtStart, 0, If(m_InsertAfter Is Nothing, m_List.Count, m_List.IndexOf(m_InsertAfter) + 1))
         m_List.Insert(at, d)
-        If AutoPosition Then m_InsertAfter = d
+        If AutoPosition Then
+            m_InsertAfter = d
+            m_AtStart = False
+        End If
         Return Cursor(d)
     End Function
 
@@ -107,13 +111,16 @@ Partial Public Class Commands
         End Get
     End Property
 
+    ''' <summary>New commands then go behind Cmd; for Nothing, in front of the first command.</summary>
     Public Function InsertionPointAfter(Cmd As Command) As Boolean
         If Cmd Is Nothing Then
             m_InsertAfter = Nothing
+            m_AtStart = True
             Return True
         End If
         If Not m_List.Contains(Cmd.m_Data) Then Return False
         m_InsertAfter = Cmd.m_Data
+        m_AtStart = False
         Return True
     End Function
 
@@ -123,9 +130,10 @@ Partial Public Class Commands
         End Get
     End Property
 
-    ''' <summary>The command at the insertion point.</summary>
+    ''' <summary>The command at the insertion point; Nothing in front of the first command.</summary>
     Public ReadOnly Property CurrentCommand As Command Implements ICommands.CurrentCommand
         Get
+            If m_AtStart Then Return Nothing
             Return Cursor(If(m_InsertAfter, m_List.LastOrDefault()))
         End Get
     End Property
@@ -134,7 +142,7 @@ Partial Public Class Commands
     Public ReadOnly Property CurrentAlignment As Command
         Get
             Dim cur As CommandData = If(m_InsertAfter, m_List.LastOrDefault())
-            If cur Is Nothing Then Return Nothing
+            If cur Is Nothing OrElse m_AtStart Then Return Nothing
             For n = m_List.IndexOf(cur) To 0 Step -1
                 If m_List(n).Type = OBTYPE.START_ALIGN Then Return Cursor(m_List(n))
             Next
@@ -149,18 +157,24 @@ Partial Public Class Commands
     Friend Sub RemoveData(d As CommandData)
         Dim n As Integer = m_List.IndexOf(d)
         If n < 0 Then Return
-        If m_InsertAfter Is d Then m_InsertAfter = If(n > 0, m_List(n - 1), Nothing)
+        If m_InsertAfter Is d Then
+            m_InsertAfter = If(n > 0, m_List(n - 1), Nothing)
+            m_AtStart = n = 0
+        End If
         m_List.RemoveAt(n)
     End Sub
 
     ''' <summary>
     ''' Works out an expression as it stands before command number upTo (0-based): a number, a
-    ''' quoted text, or a variable that an assignment above gave a value. Other expressions are
-    ''' not worked out in memory.
+    ''' quoted text, a variable that an assignment above gave a value, the prehit or retract
+    ''' distance in force (GetSetting) and the probe's tip diameter (PROBEDATA("TDIAM")). Other
+    ''' expressions are not worked out in memory.
     ''' </summary>
     Friend Function Evaluate(Expression As String, upTo As Integer) As Variable
         Dim e As String = Expression.Trim()
         Dim d As Double
+        Dim fn As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(e, "^(\w+)\(\s*""(\w+)""\s*\)$")
+        If fn.Success Then Return EvaluateSetting(fn.Groups(1).Value.ToUpperInvariant() & "|" & fn.Groups(2).Value.ToUpperInvariant(), upTo)
         If e.Length >= 2 AndAlso e.StartsWith("""") AndAlso e.EndsWith("""") Then
             Return New Variable(VARIABLE_TYPE_TYPES.VARIABLE_TYPE_STRING, e.Substring(1, e.Length - 2))
         End If
@@ -175,6 +189,31 @@ Partial Public Class Commands
             End If
         Next
         Return Nothing
+    End Function
+
+    ' A prehit or retract distance is the one that the last such command above (the command at
+    ' upTo included) sets, else the routine's own; the tip diameter is the routine's probe's.
+    Private Function EvaluateSetting(nameAndKey As String, upTo As Integer) As Variable
+        Dim type As OBTYPE
+        Select Case nameAndKey
+            Case "PROBEDATA|TDIAM"
+                Return New Variable(VARIABLE_TYPE_TYPES.VARIABLE_TYPE_DOUBLE, m_Parent.ProbeTipDiameter)
+            Case "GETSETTING|PREHIT"
+                type = OBTYPE.OB_MODAL_PREHIT
+            Case "GETSETTING|RETRACT"
+                type = OBTYPE.OB_MODAL_RETRACT
+            Case Else
+                Return Nothing
+        End Select
+        Dim value As Double = If(type = OBTYPE.OB_MODAL_PREHIT, m_Parent.Prehit, m_Parent.Retract)
+        Dim s As String = Nothing
+        For n = System.Math.Min(upTo, m_List.Count - 1) To 0 Step -1
+            If m_List(n).Type = type AndAlso m_List(n).Texts.TryGetValue($"{CInt(ENUM_FIELD_TYPES.FLD_PREHIT_DIST_VALUE)}|0", s) Then
+                value = Double.Parse(s)
+                Exit For
+            End If
+        Next
+        Return New Variable(VARIABLE_TYPE_TYPES.VARIABLE_TYPE_DOUBLE, value)
     End Function
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -203,7 +242,8 @@ Friend Class CommandData
     Friend ReadOnly Texts As New Dictionary(Of String, String)
     Friend ReadOnly Toggles As New Dictionary(Of String, Integer)
     Friend ReadOnly Expressions As New Dictionary(Of String, String)
-    Friend ReadOnly ToolkitData As New Dictionary(Of String, Object)
+    ' Names in the host ignore case.
+    Friend ReadOnly ToolkitData As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
     Friend Feature As FeatCmd
     Friend Alignment As AlignCmnd
     Friend Dimension As DimensionCmd
@@ -421,7 +461,7 @@ Partial Public Class Command
         Get
             Dim n As String = TypeName
             If n = "" Then Return m_Data.Type >= 1000 AndAlso m_Data.Type < 1100
-            Return n.Contains("DIM") OrElse n.Contains("_DIS")
+            Return n.Contains("DIM")
         End Get
     End Property
 

@@ -37,7 +37,8 @@ Public Enum OBTYPE
     OB_MODAL_PREHIT = 2029
     OB_MODAL_RETRACT = 2030
     OB_MOVETOPOINT = 2031
-    OB_STARTGROUP = 2032
+    ' The parts name the start of a group in two ways.
+    OB_STARTGROUP = OB_GROUP
     OB_TYPE_ABS = 2033
     OB_TYPE_ANZ = 2034
     OB_TYPE_AUTO_CIRCLE = 2035

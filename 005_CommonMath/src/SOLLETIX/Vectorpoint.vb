@@ -262,14 +262,10 @@ Public Class VectorPoint
                 ' WRITE Istvektorpunkt, Dreh
                 Cmd.ReDraw()
             Finally
-                ' Runs even when a PutData call throws, so both COM objects are released before
+                ' Runs even when a PutData call throws, so both point data are released before
                 ' the outer Catch reports the error.
-                If pcdPoint IsNot Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pcdPoint)
-                End If
-                If pcdVektor IsNot Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pcdVektor)
-                End If
+                PCDPointDataExtensions.ReleasePointData(pcdPoint)
+                PCDPointDataExtensions.ReleasePointData(pcdVektor)
             End Try
 
             parent.InsertionPointAfter(Cmd)

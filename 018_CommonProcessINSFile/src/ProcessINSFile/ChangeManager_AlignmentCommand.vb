@@ -485,7 +485,7 @@ Namespace ProcessINSFile
         ''' <remarks></remarks>
         <NonSerialized()>
         Protected _CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
-        Public Property CM_VWFeatureInPCD() As ChangeManager_VWFeatureInPCD
+        Public Property CM_VWFeatureInPCD() As ChangeManager_VWFeatureInPCD Implements IChangeManagerCommand.CM_VWFeatureInPCD
             Get
                 Return _CM_VWFeatureInPCD
             End Get

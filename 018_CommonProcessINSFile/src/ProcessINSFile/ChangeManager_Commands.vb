@@ -8,6 +8,7 @@ Namespace ProcessINSFile
     ''' dimension, comment).
     ''' </summary>
     Public Interface IChangeManagerCommand
+        Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
     End Interface
 
     ''' <summary>
@@ -28,7 +29,7 @@ Namespace ProcessINSFile
             Me.CM_FeatCmds = CM_FeatCmds
         End Sub
 
-        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD Implements IChangeManagerCommand.CM_VWFeatureInPCD
         Public Property CM_FeatCmds As ChangeManager_FeatCmds
 
         Public Sub ReadNominals()
@@ -36,16 +37,16 @@ Namespace ProcessINSFile
             For Each cmd As PCDLRN.Command In Me
                 If Not cmd.IsFeature Then Continue For
                 Dim p As New PCDLRN.PointData, v As New PCDLRN.PointData
-                cmd.FeatureCommand.GetData(p, PCDLRN.FDATA_TYPES.FDATA_CENTROID, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
-                cmd.FeatureCommand.GetData(v, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+                cmd.FeatureCommand.GetData(p, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+                cmd.FeatureCommand.GetData(v, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
                 _Nominals(cmd) = {p, v}
             Next
         End Sub
 
         Public Sub RestoreNominals()
             For Each kv In _Nominals
-                kv.Key.FeatureCommand.PutData(kv.Value(0), PCDLRN.FDATA_TYPES.FDATA_CENTROID, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
-                kv.Key.FeatureCommand.PutData(kv.Value(1), PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.FDATA_THEO, PCDLRN.FDATA_COORDSYS.FDATA_PART, "")
+                kv.Key.FeatureCommand.PutData(kv.Value(0), PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+                kv.Key.FeatureCommand.PutData(kv.Value(1), PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
                 kv.Key.ReDraw()
             Next
         End Sub
@@ -78,7 +79,7 @@ Namespace ProcessINSFile
             Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
         End Sub
 
-        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD Implements IChangeManagerCommand.CM_VWFeatureInPCD
 
         Public Sub ReadNominals()
             _Positions.Clear()
@@ -108,7 +109,7 @@ Namespace ProcessINSFile
             Me.CM_VWFeatureInPCD = CM_VWFeatureInPCD
         End Sub
 
-        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+        Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD Implements IChangeManagerCommand.CM_VWFeatureInPCD
     End Class
 
     ''' <summary>

@@ -54,7 +54,7 @@ Namespace ProcessINSFile
 #End Region 'Constructors
 
 #Region "Properties"
-        Public Property CM_VWFeatureInPCD() As ChangeManager_VWFeatureInPCD
+        Public Property CM_VWFeatureInPCD() As ChangeManager_VWFeatureInPCD Implements IChangeManagerCommand.CM_VWFeatureInPCD
             Get
                 Return _CM_VWFeatureInPCD
             End Get

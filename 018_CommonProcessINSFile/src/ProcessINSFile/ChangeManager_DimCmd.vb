@@ -96,7 +96,7 @@ Namespace ProcessINSFile
         MessageBox.Show(strErrormessage, "ChangeManager_DimCmd  - Sub New()", MessageBoxButton.OK, MessageBoxImage.Warning)
       End Try
     End Sub
-    Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD
+    Public Property CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD Implements IChangeManagerCommand.CM_VWFeatureInPCD
       Get
         Return _CM_VWFeatureInPCD
       End Get

@@ -74,6 +74,7 @@ Namespace ProcessINSFile
                 ' this returns. Both new commands are marked, and the group text is the given ID.
                 _cmd = _Cmds.Add(OBTYPE.OB_STARTGROUP, True)
                 _cmd.PutText(sCommand, ENUM_FIELD_TYPES.FLD_CUSTOM_TEXT, 0)
+                _cmd.ID = sCommand
                 _cmd.Marked = True
                 wStartGroup = New PCDWrapper.ClsCommandWrapper(_cmd, Nothing)
 
