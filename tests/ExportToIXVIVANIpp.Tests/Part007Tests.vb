@@ -49,6 +49,44 @@ Public Class Part007Tests
     End Sub
 
     <Fact>
+    Public Sub GroupWrittenWithItsEndIsFoundByNameFilledClosedBehindItsEndAndRemoved()
+        Dim cmds = NewRoutine().Commands
+        cmds.Add(PCDLRN.OBTYPE.OB_TYPE_AUTO_CIRCLE, True)
+        cmds.Add(PCDLRN.OBTYPE.OB_STARTGROUP, True).ID = "HITS_H1"
+        Dim wEndGroup As New ClsCommandWrapper(cmds.Add(PCDLRN.OBTYPE.OB_ENDGROUP, True))
+        cmds.Add(PCDLRN.OBTYPE.OB_TYPE_AUTO_PLANE, True)
+        Dim wStartGroup As New ClsCommandWrapper(cmds.Item("hits_h1"))
+
+        Dim groupCmd = wEndGroup.Uid.FindCommandAndPositionCursorAboveIt()
+        cmds.Add(PCDLRN.OBTYPE.OB_TYPE_VECTOR, True)
+        cmds.Add(PCDLRN.OBTYPE.OB_TYPE_VECTOR, True)
+        Dim endCmd = wStartGroup.Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand()
+        Dim types = cmds.Cast(Of PCDLRN.Command).Select(Function(c) c.Type).Skip(2).ToList()
+
+        Assert.Equal("HITS_H1", groupCmd.ID)
+        Assert.Equal({PCDLRN.OBTYPE.OB_TYPE_AUTO_CIRCLE, PCDLRN.OBTYPE.OB_GROUP, PCDLRN.OBTYPE.OB_TYPE_VECTOR, PCDLRN.OBTYPE.OB_TYPE_VECTOR, PCDLRN.OBTYPE.OB_ENDGROUP, PCDLRN.OBTYPE.OB_TYPE_AUTO_PLANE}, types)
+        Assert.Equal(7, cmds.IndexOf(endCmd))
+        Assert.Equal(7, cmds.IndexOf(cmds.CurrentCommand))
+        Assert.True(New ClsUID(cmds.Item("HITS_H1")).Group.Delete())
+        Assert.Equal({PCDLRN.OBTYPE.OB_TYPE_AUTO_CIRCLE, PCDLRN.OBTYPE.OB_TYPE_AUTO_PLANE}, cmds.Cast(Of PCDLRN.Command).Select(Function(c) c.Type).Skip(2))
+    End Sub
+
+    <Fact>
+    Public Sub CursorAboveACommandStandsBehindTheOneBeforeItOrAtTheTop()
+        Dim cmds = NewRoutine().Commands
+        cmds.Add(PCDLRN.OBTYPE.OB_TYPE_AUTO_CIRCLE, True).ID = "KRE_1"
+        Dim plane = cmds.Add(PCDLRN.OBTYPE.OB_TYPE_AUTO_PLANE, True)
+
+        Assert.Equal("KRE_1", New ClsUID(plane).FindCommandAndPositionCursorAboveIt().ID)
+        cmds.Add(PCDLRN.OBTYPE.COMMENT, True).ID = "ABOVE_PLANE"
+        Assert.Equal("ABOVE_PLANE", cmds.Item(4).ID)
+
+        Assert.Null(New ClsUID(cmds.Item(1)).FindCommandAndPositionCursorAboveIt())
+        cmds.Add(PCDLRN.OBTYPE.COMMENT, True).ID = "TOP"
+        Assert.Equal("TOP", cmds.Item(1).ID)
+    End Sub
+
+    <Fact>
     Public Sub CommandsWrapperSortsTheRoutineAndFindsEachFeaturesAlignment()
         Dim pp = NewRoutine()
         Dim cmds = pp.Commands
@@ -94,6 +132,34 @@ Public Class Part007Tests
         Dim flags = {alone, start, x, y, [end], after}.Select(Function(c) New ClsCommandWrapper(c).WDimension.IsLocationAxis)
         Assert.Equal({False, False, True, True, False, False}, flags)
         Assert.Null(New ClsCommandWrapper(cmds.Add(PCDLRN.OBTYPE.COMMENT, True)).WDimension)
+    End Sub
+
+End Class
+
+Public Class Part018ChangeManagerTests
+
+    <Fact>
+    Public Sub FeatureNominalsThatTheWritersPutAreKeptAndRestored()
+        Dim cmds = New PCDLRN.Application().PartPrograms.Add("C:\Routines\Part.prg", PCDLRN.UNITTYPE.MM, "", "").Commands
+        Dim line = cmds.Add(PCDLRN.OBTYPE.OBTYPE_LINE, True)
+        Dim put = Sub(type As PCDLRN.FDATA_TYPES, x As Double, y As Double, z As Double)
+                      Dim p As New PCDLRN.PointData
+                      p.XYZ(x, y, z)
+                      line.FeatureCommand.PutData(p, type, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+                  End Sub
+        put(PCDLRN.FDATA_TYPES.FDATA_POINT, 10, 20, 30)
+        put(PCDLRN.FDATA_TYPES.FDATA_VECTOR, 0, 0, 1)
+        Dim cm As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_FeatCmd(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {line, cmds.Add(PCDLRN.OBTYPE.COMMENT, True)}, Nothing, Nothing)
+
+        cm.ReadNominals()
+        put(PCDLRN.FDATA_TYPES.FDATA_POINT, 0, 0, 0)
+        put(PCDLRN.FDATA_TYPES.FDATA_VECTOR, 1, 0, 0)
+        cm.RestoreNominals()
+
+        Dim q As New PCDLRN.PointData, v As New PCDLRN.PointData
+        line.FeatureCommand.GetData(q, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+        line.FeatureCommand.GetData(v, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+        Assert.Equal({10.0, 20.0, 30.0, 0.0, 0.0, 1.0}, {q.X, q.Y, q.Z, v.X, v.Y, v.Z})
     End Sub
 
 End Class
