@@ -8,7 +8,6 @@ Namespace ProcessINSFile
     ''' </summary>
     <Serializable>
     Public Class CSV_OPR
-        Inherits ClsCSVFeature
         Implements ICSVFeature, ICloneable
 
         Public Sub New()
@@ -53,11 +52,187 @@ Namespace ProcessINSFile
         Public Property Mandatory_TELRILIN_Rolenames As New List(Of String)
         Public Property UidCollection As ClsUIDs
         Public Property IsHoleWithHitsFromCSVFiles As Boolean
+        Public Property CSVFullFileName As String
+        Public Property CSVInputLine As String
+        Public Property LineNumberInCSVFile As Integer
+        Public Property ParentCSV_SET As CSV_SET
+        Public Property IsSetMember As Boolean
+        Public Property Layer As String
+        Public Property MissingReferenceFeatures As New MissingReferenceFeatures
+        Public Property WrappedCmd As ClsCommandWrapper
+        Public Property RecentAddedCommandsList As System.Collections.ObjectModel.ObservableCollection(Of ClsCommandWrapper)
+        Public Property PCDFeatureBitmapSourceUri As Uri
+        Public Property PCDFeatureTypePicture As System.Drawing.Bitmap
+
+        ''' <summary>
+        ''' An operation is supported unless sorting its features found its type unknown.
+        ''' </summary>
+        Public ReadOnly Property IsFeatureSupported As Boolean
+            Get
+                Return Not IsUnsupported
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The side of the feature that carries the operation.
+        ''' </summary>
+        Public ReadOnly Property IsLeftSideFeature As Boolean
+            Get
+                Return CSVFeature IsNot Nothing AndAlso CSVFeature.IsLeftSideFeature
+            End Get
+        End Property
+
+        Public ReadOnly Property IsRightSideFeature As Boolean
+            Get
+                Return CSVFeature IsNot Nothing AndAlso CSVFeature.IsRightSideFeature
+            End Get
+        End Property
+
+#Region "ICSVFeature"
+        ' Read/write members are the operation's own; what is computed or written is asked of the
+        ' feature that carries the operation.
+        Public Event EventTrackIsAlreadyPresent As ICSVFeature.EventTrackIsAlreadyPresentEventHandler Implements ICSVFeature.EventTrackIsAlreadyPresent
+        Public Property ID As String Implements ICSVFeature.ID
+        Public Function Write_TGToIPFile(ByRef SW As System.IO.StreamWriter, Defaults As Class_IPExport_Defaults, Ref_ID As String) As Boolean Implements ICSVFeature.Write_TGToIPFile
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.Write_TGToIPFile(SW, Defaults, Ref_ID))
+        End Function
+        Public Function Write_TGToDMISFile(ByRef SW As System.IO.StreamWriter, ByVal _1 As String) As Boolean Implements ICSVFeature.Write_TGToDMISFile
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.Write_TGToDMISFile(SW, _1))
+        End Function
+        Public Function Write_TXTToIPFile(ByRef SW As System.IO.StreamWriter, Defaults As Class_IPExport_Defaults) As Boolean Implements ICSVFeature.Write_TXTToIPFile
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.Write_TXTToIPFile(SW, Defaults))
+        End Function
+        Public Function ConvertToFormattedString(sValue As String, sDecimals As String) As String Implements ICSVFeature.ConvertToFormattedString
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.ConvertToFormattedString(sValue, sDecimals))
+        End Function
+        Public Property IXVIVANAttributes As ClsIXVIVANAttributes Implements ICSVFeature.IXVIVANAttributes
+        Public Property TELRILINAttributes As ClsTELRILINAttributes Implements ICSVFeature.TELRILINAttributes
+        Public Property NorralorAttributes As oNORRALORAttributes Implements ICSVFeature.NorralorAttributes
+        Public Property I2 As String Implements ICSVFeature.I2
+        Public Property J2 As String Implements ICSVFeature.J2
+        Public Property K2 As String Implements ICSVFeature.K2
+        Public Property IUnflipped As String Implements ICSVFeature.IUnflipped
+        Public Property JUnflipped As String Implements ICSVFeature.JUnflipped
+        Public Property KUnflipped As String Implements ICSVFeature.KUnflipped
+        Public Property I1Unflipped As String Implements ICSVFeature.I1Unflipped
+        Public Property J1Unflipped As String Implements ICSVFeature.J1Unflipped
+        Public Property K1Unflipped As String Implements ICSVFeature.K1Unflipped
+        Public Property I2Unflipped As String Implements ICSVFeature.I2Unflipped
+        Public Property J2Unflipped As String Implements ICSVFeature.J2Unflipped
+        Public Property K2Unflipped As String Implements ICSVFeature.K2Unflipped
+        Public ReadOnly Property VectorUnflipped As Common.Math.SOLLETIX.Structures.Vektor3 Implements ICSVFeature.VectorUnflipped
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.VectorUnflipped)
+            End Get
+        End Property
+        Public Property MeasuringTask As String Implements ICSVFeature.MeasuringTask
+        Public Property DirectionOfCheck As String Implements ICSVFeature.DirectionOfCheck
+        Public Property IsSymmetriepunktFeature As Boolean Implements ICSVFeature.IsSymmetriepunktFeature
+        Public Property SymmetriepunktIndex As Integer Implements ICSVFeature.SymmetriepunktIndex
+        Public Property IsWrittenAlready As Boolean Implements ICSVFeature.IsWrittenAlready
+        Public Property IsFeatureWrittenAsPCDAutoFeature As Boolean Implements ICSVFeature.IsFeatureWrittenAsPCDAutoFeature
+        Public Property IsSymmetrical As Boolean Implements ICSVFeature.IsSymmetrical
+        Public Property IsReferencedByZZ As Boolean Implements ICSVFeature.IsReferencedByZZ
+        Public Property ReferencedZZCSVFeatures As List(Of ICSVFeature) Implements ICSVFeature.ReferencedZZCSVFeatures
+        Public Property IsFlipped As Boolean Implements ICSVFeature.IsFlipped
+        Public Property MeasureDepth As Double Implements ICSVFeature.MeasureDepth
+        Public Property MeasureDepth_LageErkennung As Double Implements ICSVFeature.MeasureDepth_LageErkennung
+        Public Property MeasureSpacer As Double Implements ICSVFeature.MeasureSpacer
+        Public Property IsPresentButNotInActivePP As Boolean Implements ICSVFeature.IsPresentButNotInActivePP
+        Public Property IsAlreadyPresentInPP As Boolean Implements ICSVFeature.IsAlreadyPresentInPP
+        Public Property IsAlreadyPresentPartially As Boolean Implements ICSVFeature.IsAlreadyPresentPartially
+        Public Property IsIncompletelyDefined As Boolean Implements ICSVFeature.IsIncompletelyDefined
+        Public Property IsNormteilMissing As Boolean Implements ICSVFeature.IsNormteilMissing
+        Public ReadOnly Property IsMeasureableFromMSTParameters As Boolean Implements ICSVFeature.IsMeasureableFromMSTParameters
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.IsMeasureableFromMSTParameters)
+            End Get
+        End Property
+        Public Property IsDeletionCandidate As Boolean Implements ICSVFeature.IsDeletionCandidate
+        Public Property IsVectorPointAlreadyPresentInPP As Boolean Implements ICSVFeature.IsVectorPointAlreadyPresentInPP
+        Public Property IsPOVectorPointInsideAlignmentLoop As Boolean Implements ICSVFeature.IsPOVectorPointInsideAlignmentLoop
+        Public Property IsNebenRPS As Boolean Implements ICSVFeature.IsNebenRPS
+        Public Property IsRPS As Boolean Implements ICSVFeature.IsRPS
+        Public Property IsMarkedForMirrorButExistsAlreadyInCSVList As Boolean Implements ICSVFeature.IsMarkedForMirrorButExistsAlreadyInCSVList
+        Public Property IsMarkedToReplaceWithATKFeature As Boolean Implements ICSVFeature.IsMarkedToReplaceWithATKFeature
+        Public Property IsMeasuredAsLaserFeature As Boolean Implements ICSVFeature.IsMeasuredAsLaserFeature
+        Public Property IsFoundInPPButNotPresentInCSVList As Boolean Implements ICSVFeature.IsFoundInPPButNotPresentInCSVList
+        Public Property IsPresentInCSVMoreThanOnce As Boolean Implements ICSVFeature.IsPresentInCSVMoreThanOnce
+        Public ReadOnly Property IsVWHoleAsMEASFeatureThatReferencesAPlane As Boolean Implements ICSVFeature.IsVWHoleAsMEASFeatureThatReferencesAPlane
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.IsVWHoleAsMEASFeatureThatReferencesAPlane)
+            End Get
+        End Property
+        Public ReadOnly Property IsHole As Boolean Implements ICSVFeature.IsHole
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.IsHole)
+            End Get
+        End Property
+        Public ReadOnly Property PCDLevelAxis As PCDLRN.ENUM_AXIS_TYPE Implements ICSVFeature.PCDLevelAxis
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.PCDLevelAxis)
+            End Get
+        End Property
+        Public Property TargetPoint As Common.Math.SOLLETIX.Point Implements ICSVFeature.TargetPoint
+        Public Property ReportVectorSoll As Common.Math.SOLLETIX.Structures.Vektor3 Implements ICSVFeature.ReportVectorSoll
+        Public Property UnflippedSurfaceVector As Common.Math.SOLLETIX.Structures.Vektor3 Implements ICSVFeature.UnflippedSurfaceVector
+        Public Property TransOffset_List As List(Of PCDLRN.Command) Implements ICSVFeature.TransOffset_List
+        Public ReadOnly Property ThicknessOffset As String Implements ICSVFeature.ThicknessOffset
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.ThicknessOffset)
+            End Get
+        End Property
+        Public Property ThicknessOffsetWritten As Double Implements ICSVFeature.ThicknessOffsetWritten
+        Public Property PCDDimensionID As String Implements ICSVFeature.PCDDimensionID
+        Public Property RecallAlignmentCommand As PCDLRN.Command Implements ICSVFeature.RecallAlignmentCommand
+        Public Property RecallAlignmentID As String Implements ICSVFeature.RecallAlignmentID
+        Public Property RPSAlignmentFeature As o321AlignmentFeature Implements ICSVFeature.RPSAlignmentFeature
+        Public ReadOnly Property RetractMove(_cmd As PCDLRN.Command) As Common.Math.SOLLETIX.Point Implements ICSVFeature.RetractMove
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.RetractMove(_cmd))
+            End Get
+        End Property
+        Public Property IsWrittenAs As ClsWriteMode Implements ICSVFeature.IsWrittenAs
+        Public Property WritePOPointCase As ClsCSVFeature.ENUM_WRITEPOPOINTCASE Implements ICSVFeature.WritePOPointCase
+        Public Property IDOfOPRForPOPunktInAlignment As String Implements ICSVFeature.IDOfOPRForPOPunktInAlignment
+        Public Property ImportDictionary As Dictionary(Of String, String) Implements ICSVFeature.ImportDictionary
+        Public Property ImportType As ENUM_IMPORT_FROM Implements ICSVFeature.ImportType
+        Public Function GetCommandRange(_Cmds As PCDLRN.Commands) As PCDWrapper.ClsCommandWrapper() Implements ICSVFeature.GetCommandRange
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.GetCommandRange(_Cmds))
+        End Function
+        Public Function GetMaximumPrehitAndRetract(Cmd As PCDLRN.Command) As Double Implements ICSVFeature.GetMaximumPrehitAndRetract
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.GetMaximumPrehitAndRetract(Cmd))
+        End Function
+        Public Function GetCurrentTheoProbeRad(Cmd As PCDLRN.Command) As Double Implements ICSVFeature.GetCurrentTheoProbeRad
+            Return If(CSVFeature Is Nothing, Nothing, CSVFeature.GetCurrentTheoProbeRad(Cmd))
+        End Function
+        Public ReadOnly Property IsMeasuredFeature As Boolean Implements ICSVFeature.IsMeasuredFeature
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.IsMeasuredFeature)
+            End Get
+        End Property
+        Public Property ArmAssignment As PCDLRN.ENUM_ARMASSIGNMENT Implements ICSVFeature.ArmAssignment
+        Public Property LineNumberInPP As Integer Implements ICSVFeature.LineNumberInPP
+        Public Property IsMarkedForWriteIt As Boolean Implements ICSVFeature.IsMarkedForWriteIt
+        Public Property IsMarkedForFlipVector As Boolean Implements ICSVFeature.IsMarkedForFlipVector
+        Public Property AutoMoveDistance As Double Implements ICSVFeature.AutoMoveDistance
+        Public Property IsChangeOn_DimensionID As Boolean Implements ICSVFeature.IsChangeOn_DimensionID
+        Public Property CSVFileName As String Implements ICSVFeature.CSVFileName
+        Public Property TXT As CSV_TXT Implements ICSVFeature.TXT
+        Public Property IsEinstellpunkt As Boolean Implements ICSVFeature.IsEinstellpunkt
+        Public ReadOnly Property VWMP As String Implements ICSVFeature.VWMP
+            Get
+                Return If(CSVFeature Is Nothing, Nothing, CSVFeature.VWMP)
+            End Get
+        End Property
+        Public Property AlnAxis As Common.Math.MELBERENAlnAxis Implements ICSVFeature.AlnAxis
+        Public Property WrappedPOPunkt As Common.PCDWrapper.ClsCommandWrapper Implements ICSVFeature.WrappedPOPunkt
+#End Region
 
         ''' <summary>
         ''' A copy of the operation with its own lists.
         ''' </summary>
-        Public Shadows Function Clone() As Object Implements ICloneable.Clone
+        Public Function Clone() As Object Implements ICloneable.Clone
             Dim c As CSV_OPR = CType(MemberwiseClone(), CSV_OPR)
             c.Features = New List(Of String)(Features)
             c.Pairs = New oPairs
@@ -85,7 +260,7 @@ Namespace ProcessINSFile
         ''' <summary>
         ''' The feature that carries the operation.
         ''' </summary>
-        Public Shadows Function GetCSVFeature() As ClsCSVFeature Implements ICSVFeature.GetCSVFeature
+        Public Function GetCSVFeature() As ClsCSVFeature Implements ICSVFeature.GetCSVFeature
             Return CSVFeature
         End Function
 
@@ -143,7 +318,7 @@ Namespace ProcessINSFile
         ''' </summary>
         Public Overloads Function Mirror(MirroredCSVFeatures As List(Of ClsCSVFeature), AllOPRs As List(Of CSV_OPR), Parent As ClsCSVFeatures) As CSV_OPR
             Dim mirrored As New CSV_OPR With {
-                .Name = Get_MirroredFeatureID(Name),
+                .Name = ClsCSVFeature.Get_MirroredFeatureID(Name),
                 .OperationType = OperationType,
                 .Axis = Axis,
                 .NumberOfFeatures = NumberOfFeatures,
@@ -154,18 +329,18 @@ Namespace ProcessINSFile
                 .ParentCSV_SET = ParentCSV_SET
             }
             For Each f In Features
-                mirrored.Features.Add(Get_MirroredFeatureID(f))
+                mirrored.Features.Add(ClsCSVFeature.Get_MirroredFeatureID(f))
             Next
             For Each p In Pairs
-                Dim m As ClsCSVFeature = If(p.CSVFeature Is Nothing, Nothing, FindByID(Get_MirroredFeatureID(p.CSVFeature.CSVFeatureName), MirroredCSVFeatures))
-                mirrored.Pairs.Add(New oPair With {.RoleName = p.RoleName, .FeatureName = Get_MirroredFeatureID(p.FeatureName), .CSVFeature = If(m, p.CSVFeature)})
+                Dim m As ClsCSVFeature = If(p.CSVFeature Is Nothing, Nothing, ClsCSVFeature.FindByID(ClsCSVFeature.Get_MirroredFeatureID(p.CSVFeature.CSVFeatureName), MirroredCSVFeatures))
+                mirrored.Pairs.Add(New oPair With {.RoleName = p.RoleName, .FeatureName = ClsCSVFeature.Get_MirroredFeatureID(p.FeatureName), .CSVFeature = If(m, p.CSVFeature)})
             Next
             For Each f In FeatureInExecutionOrder
-                Dim m As ClsCSVFeature = FindByID(Get_MirroredFeatureID(f.CSVFeatureName), MirroredCSVFeatures)
+                Dim m As ClsCSVFeature = ClsCSVFeature.FindByID(ClsCSVFeature.Get_MirroredFeatureID(f.CSVFeatureName), MirroredCSVFeatures)
                 mirrored.FeatureInExecutionOrder.Add(If(m, f))
             Next
-            If CSVFeature IsNot Nothing Then mirrored.CSVFeature = If(FindByID(Get_MirroredFeatureID(CSVFeature.CSVFeatureName), MirroredCSVFeatures), CSVFeature)
-            If CONSTorDISTFeature IsNot Nothing Then mirrored.CONSTorDISTFeature = FindByID(Get_MirroredFeatureID(CONSTorDISTFeature.CSVFeatureName), MirroredCSVFeatures)
+            If CSVFeature IsNot Nothing Then mirrored.CSVFeature = If(ClsCSVFeature.FindByID(ClsCSVFeature.Get_MirroredFeatureID(CSVFeature.CSVFeatureName), MirroredCSVFeatures), CSVFeature)
+            If CONSTorDISTFeature IsNot Nothing Then mirrored.CONSTorDISTFeature = ClsCSVFeature.FindByID(ClsCSVFeature.Get_MirroredFeatureID(CONSTorDISTFeature.CSVFeatureName), MirroredCSVFeatures)
             Return mirrored
         End Function
     End Class

@@ -313,7 +313,7 @@ Partial Public Class ClsCSVFeature
     ''' <returns></returns>
     ''' <remarks></remarks>
 
-    Public Property CSVInputLines() As List(Of String)
+    Public Property CSVInputLines() As New List(Of String)
 
     Public ReadOnly Property Alignment_ID() As String
         Get
@@ -795,7 +795,19 @@ Partial Public Class ClsCSVFeature
     Public Overridable Property CSVFeatureType() As String
 
 
+    Private _FeatureData As MathData
+    ''' <summary>
+    ''' Coordinates and vectors as numbers; each feature gets its own on first use.
+    ''' </summary>
     Property FeatureData() As MathData
+        Get
+            If _FeatureData Is Nothing Then _FeatureData = New MathData
+            Return _FeatureData
+        End Get
+        Set(value As MathData)
+            _FeatureData = value
+        End Set
+    End Property
     ''' <summary>
     ''' X-Koordinate, Kreiszentrum
     ''' </summary>
@@ -808,10 +820,9 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _X = value
-            ' The raw text is kept and its parsed value is written into FeatureData as well.
-            ' FeatureData must be assigned before X, Y, Z, Thick, I1, J1 or K1 is set. The same
-            ' holds for the following setters.
-            Me._FeatureData.XYZ.X = ConvertToDouble(value)
+            ' The raw text is kept and its parsed value is written into FeatureData as well. The
+            ' same holds for the following setters.
+            Me.FeatureData.XYZ.X = ConvertToDouble(value)
         End Set
     End Property
     ''' <summary>
@@ -826,7 +837,7 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _Y = value
-            Me._FeatureData.XYZ.Y = ConvertToDouble(value)
+            Me.FeatureData.XYZ.Y = ConvertToDouble(value)
         End Set
     End Property
     ''' <summary>
@@ -841,7 +852,7 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _Z = value
-            Me._FeatureData.XYZ.Z = ConvertToDouble(value)
+            Me.FeatureData.XYZ.Z = ConvertToDouble(value)
         End Set
     End Property
 
@@ -949,7 +960,7 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _I1 = value
-            Me._FeatureData.IJK_1.I = ConvertToDouble(value)
+            Me.FeatureData.IJK_1.I = ConvertToDouble(value)
         End Set
     End Property
     ''' <summary>
@@ -964,7 +975,7 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _J1 = value
-            Me._FeatureData.IJK_1.J = ConvertToDouble(value)
+            Me.FeatureData.IJK_1.J = ConvertToDouble(value)
         End Set
     End Property
     Public Property K1() As String
@@ -973,7 +984,7 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _K1 = value
-            Me._FeatureData.IJK_1.K = ConvertToDouble(value)
+            Me.FeatureData.IJK_1.K = ConvertToDouble(value)
         End Set
     End Property
 
@@ -1052,7 +1063,7 @@ Partial Public Class ClsCSVFeature
         End Get
         Set(ByVal value As String)
             _Thick = value
-            Me._FeatureData.Thick = ConvertToDouble(value)
+            Me.FeatureData.Thick = ConvertToDouble(value)
         End Set
     End Property
     Public Property ZGS As String

@@ -60,7 +60,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 			_I2 = Value
 			' Keeps the second direction vector in FeatureData in step with the string. Whatever
 			' ConvertToDouble returns for empty or unparsable text ends up in IJK_2.
-			_FeatureData.IJK_2.I = ConvertToDouble(Value)
+			FeatureData.IJK_2.I = ConvertToDouble(Value)
 		End Set
 	End Property
 
@@ -70,7 +70,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 		End Get
 		Set
 			_J2 = Value
-			_FeatureData.IJK_2.J = ConvertToDouble(Value)
+			FeatureData.IJK_2.J = ConvertToDouble(Value)
 		End Set
 	End Property
 
@@ -80,7 +80,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 		End Get
 		Set
 			_K2 = Value
-			_FeatureData.IJK_2.K = ConvertToDouble(Value)
+			FeatureData.IJK_2.K = ConvertToDouble(Value)
 		End Set
 	End Property
 
@@ -95,7 +95,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 			_IUnflipped = Value
 			' Besides storing the string, the setter writes the parsed value into the primary
 			' FeatureData vector, so assigning an unflipped value overwrites FeatureData.IJK.I.
-			_FeatureData.IJK.I = ConvertToDouble(Value)
+			FeatureData.IJK.I = ConvertToDouble(Value)
 			' The notification uses the name "DIUnflipped", not the property name, so bindings
 			' must listen for that name.
 			OnPropertyChanged("DIUnflipped")
@@ -111,7 +111,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 		End Get
 		Set
 			_JUnflipped = Value
-			_FeatureData.IJK.J = ConvertToDouble(Value)
+			FeatureData.IJK.J = ConvertToDouble(Value)
 			OnPropertyChanged("DJUnflipped")
 		End Set
 	End Property
@@ -125,7 +125,7 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 		End Get
 		Set
 			_KUnflipped = Value
-			_FeatureData.IJK.K = ConvertToDouble(Value)
+			FeatureData.IJK.K = ConvertToDouble(Value)
 			OnPropertyChanged("DKUnflipped")
 		End Set
 	End Property
