@@ -20,9 +20,10 @@ Namespace Global.AvalonDock.Presentation.ViewModel
     ''' </summary>
     Public MustInherit Class ToolViewModel
         Inherits ObservableObject
+        Implements IAvalonPane
 
         Private _title As String
-        Public Property Title As String
+        Public Property Title As String Implements IAvalonPane.Title
             Get
                 Return _title
             End Get
@@ -32,7 +33,7 @@ Namespace Global.AvalonDock.Presentation.ViewModel
         End Property
 
         Private _iconSource As ImageSource
-        Public Property IconSource As ImageSource
+        Public Property IconSource As ImageSource Implements IAvalonPane.IconSource
             Get
                 Return _iconSource
             End Get
@@ -42,12 +43,54 @@ Namespace Global.AvalonDock.Presentation.ViewModel
         End Property
 
         Private _contentId As String
-        Public Property ContentId As String
+        Public Property ContentId As String Implements IAvalonPane.ContentId
             Get
                 Return _contentId
             End Get
             Set(value As String)
                 SetProperty(_contentId, value)
+            End Set
+        End Property
+
+        Private _isSelected As Boolean
+        Public Property IsSelected As Boolean Implements IAvalonPane.IsSelected
+            Get
+                Return _isSelected
+            End Get
+            Set(value As Boolean)
+                SetProperty(_isSelected, value)
+            End Set
+        End Property
+
+        Private _isActive As Boolean
+        Public Property IsActive As Boolean Implements IAvalonPane.IsActive
+            Get
+                Return _isActive
+            End Get
+            Set(value As Boolean)
+                SetProperty(_isActive, value)
+            End Set
+        End Property
+
+        Private _canClose As Boolean = True
+        ''' <summary>Tool panes can be closed by default.</summary>
+        Public Property CanClose As Boolean Implements IAvalonPane.CanClose
+            Get
+                Return _canClose
+            End Get
+            Set(value As Boolean)
+                SetProperty(_canClose, value)
+            End Set
+        End Property
+
+        Private _isVisible As Boolean = True
+        ''' <summary>Nothing shows a tool pane, so it starts visible.</summary>
+        Public Property IsVisible As Boolean Implements IAvalonPane.IsVisible
+            Get
+                Return _isVisible
+            End Get
+            Set(value As Boolean)
+                SetProperty(_isVisible, value)
             End Set
         End Property
     End Class

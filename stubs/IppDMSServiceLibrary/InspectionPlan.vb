@@ -43,6 +43,65 @@ Namespace IppDMSServiceLibraryNS.IppDmsNS
         Public Property MainAxis As Vector3D
     End Class
 
+    ' The element types of a plan. The reader tells them apart by their type name; each carries
+    ' the members of its base: points, holes, planes and lines a position and a main axis, the
+    ' evaluations (distance, angle, form) the operands they are calculated from.
+    Public Class IPE_SurfacePoint
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_HighestPoint
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_EdgePoint
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_CutPoint
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_SymmetricPoint
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_RoundHole
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_RectangularHole
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_OblongHole
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_Plane
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_Line
+        Inherits IPE_Point
+    End Class
+
+    Public Class IPE_Generic
+        Inherits IPE_Geometric
+    End Class
+
+    Public Class IPE_Distance
+        Inherits IPE_Single
+    End Class
+
+    Public Class IPE_Angle
+        Inherits IPE_Single
+    End Class
+
+    Public Class IPE_Form
+        Inherits IPE_Single
+    End Class
+
     ''' <summary>A calculation of an element from the geometric elements of its operands.</summary>
     Public Class ClsCalculationElement
         Public Property Operand As New List(Of CalculationOperand)

@@ -67,8 +67,10 @@ Public Class Point
 
     ''' <summary>
     ''' Get returns a new Point3d on every call, so changing the returned object never changes this
-    ''' point. Assign the property to write back.
+    ''' point. Assign the property to write back. It only mirrors X, Y and Z, which are saved
+    ''' themselves, so it stays out of the XML.
     ''' </summary>
+    <System.Xml.Serialization.XmlIgnore>
     Public Property Point3D As Point3d
         Get
             Return New Point3d(X, Y, Z)
