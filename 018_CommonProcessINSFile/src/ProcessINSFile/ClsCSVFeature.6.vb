@@ -455,7 +455,7 @@ Partial Public Class ClsCSVFeature
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property OutputFlags() As TG_OutputFlags
+    Public Property OutputFlags() As New TG_OutputFlags
     ''' <summary>
     ''' Toleranz
     ''' </summary>

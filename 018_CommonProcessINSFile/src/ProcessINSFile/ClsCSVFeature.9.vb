@@ -100,7 +100,7 @@ Partial Public Class ClsCSVFeature
 
     Public Shadows Property TargetPoint As Common.Math.SOLLETIX.Point Implements ICSVFeature.TargetPoint
     Public Shadows Property ReportVectorSoll As Common.Math.SOLLETIX.Vektor3 Implements ICSVFeature.ReportVectorSoll
-    Public Shadows Property UnflippedSurfaceVector As Common.Math.SOLLETIX.Vektor3 Implements ICSVFeature.UnflippedSurfaceVector
+    Public Shadows Property UnflippedSurfaceVector As New Common.Math.SOLLETIX.Vektor3 Implements ICSVFeature.UnflippedSurfaceVector
 
     Public Shadows Property TransOffset_List As List(Of PCDLRN.Command) Implements ICSVFeature.TransOffset_List
 
