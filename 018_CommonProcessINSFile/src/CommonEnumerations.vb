@@ -7,7 +7,6 @@ Namespace Global.Common.CommonEnumerations
         UNKOWN
         GENERIC
         IXVIVAN
-        IXVIVAN_Regensburg
         IXVIVAN_IPE
         IXVOVIO
         VW
@@ -48,6 +47,11 @@ Namespace Global.Common.CommonEnumerations
         Selbetia
         Alvolor
         PrileNix
+        ''' <summary>
+        ''' The plant's plans are IXVIVAN plans: the reader started under this name reads their rows
+        ''' as IXVIVAN's.
+        ''' </summary>
+        IXVIVAN_Regensburg = IXVIVAN
     End Enum
     Public Enum ENUM_OPERATION
         [DEFAULT]

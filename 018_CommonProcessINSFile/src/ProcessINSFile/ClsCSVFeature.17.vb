@@ -285,6 +285,7 @@ Namespace ProcessINSFile
                         ' The comment is added only when its key exists. Each call appends, so
                         ' reading the same row twice adds it twice.
                         If ImportDictionary.TryGetValue("IPE.Comment.Text", _Comment) Then
+                            Me.TXT = If(Me.TXT, New CSV_TXT)
                             Me.TXT.Items.Add(_Comment)
                         End If
                 End Select

@@ -196,7 +196,7 @@ Partial Public Class ClsCSVFeature
     Public Shadows Property WritePOPointCase As ClsCSVFeature.ENUM_WRITEPOPOINTCASE Implements ICSVFeature.WritePOPointCase
 
     Public Shadows Property IDOfOPRForPOPunktInAlignment As String Implements ICSVFeature.IDOfOPRForPOPunktInAlignment
-    Public Property ImportDictionary As Dictionary(Of String, String) Implements ICSVFeature.ImportDictionary
+    Public Property ImportDictionary As New Dictionary(Of String, String) Implements ICSVFeature.ImportDictionary
     Public Property ImportType As ENUM_IMPORT_FROM Implements ICSVFeature.ImportType
 
     ''' <summary>
