@@ -1,0 +1,24 @@
+Imports System.IO
+Imports System.Xml.Serialization
+Imports Common.Math
+
+''' <summary>
+''' Part 018, reading side: what the saved converter settings rest on.
+''' </summary>
+Public Class Part018ReadTests
+
+    ''' <summary>
+    ''' The offset points of the settings are SOLLETIX points: their coordinates have to go into
+    ''' the settings file and come back out of it.
+    ''' </summary>
+    <Fact>
+    Public Sub OffsetPointComesBackFromItsXml()
+        Dim serializer As New XmlSerializer(GetType(SOLLETIX.Point))
+        Dim xml As New StringWriter()
+        serializer.Serialize(xml, New SOLLETIX.Point(1.5, -2.25, 300))
+
+        Dim read = CType(serializer.Deserialize(New StringReader(xml.ToString())), SOLLETIX.Point)
+        Assert.Equal({1.5, -2.25, 300.0}, {read.X, read.Y, read.Z})
+        Assert.Equal(300.0, read.Point3D.Z)
+    End Sub
+End Class
