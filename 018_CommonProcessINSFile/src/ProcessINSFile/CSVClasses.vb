@@ -57,7 +57,6 @@ Namespace ProcessINSFile
         Public Property LineNumberInCSVFile As Integer
         Public Property ParentCSV_SET As CSV_SET
         Public Property IsSetMember As Boolean
-        Public Property Layer As String
         Public Property MissingReferenceFeatures As New MissingReferenceFeatures
         Public Property WrappedCmd As ClsCommandWrapper
         Public Property RecentAddedCommandsList As System.Collections.ObjectModel.ObservableCollection(Of ClsCommandWrapper)
@@ -70,6 +69,15 @@ Namespace ProcessINSFile
         Public ReadOnly Property IsFeatureSupported As Boolean
             Get
                 Return Not IsUnsupported
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' An OPR line has no layer: the operation is on the layer of the feature that carries it.
+        ''' </summary>
+        Public ReadOnly Property Layer As String
+            Get
+                Return CSVFeature?.Layer
             End Get
         End Property
 
