@@ -1,7 +1,7 @@
 Namespace ProcessINSFile
     ''' <summary>
     ''' One feature or operation of an inspection plan, as the readers, the linking passes and the
-    ''' writers see it. ClsCSVFeature implements it.
+    ''' writers see it. ClsCSVFeature and CSV_OPR implement it.
     ''' </summary>
     Public Interface ICSVFeature
         Event EventTrackIsAlreadyPresent()
