@@ -55,7 +55,7 @@ Namespace ProcessINSFile
         Public Property CSVFullFileName As String
         Public Property CSVInputLine As String
         Public Property LineNumberInCSVFile As Integer
-        Public Property ParentCSV_SET As CSV_SET
+        Public Property ParentCSV_SET As New CSV_SET
         Public Property IsSetMember As Boolean
         Public Property MissingReferenceFeatures As New MissingReferenceFeatures
         Public Property WrappedCmd As ClsCommandWrapper

@@ -271,7 +271,7 @@ Partial Public Class ClsCSVFeature
     Public Property WinkelToRotateToForStandardParts() As Double
 
 
-    Public Overridable Property ParentCSV_SET() As CSV_SET
+    Public Overridable Property ParentCSV_SET() As New CSV_SET
 
     Public Overridable Property IDInAttachPP() As String
         Get

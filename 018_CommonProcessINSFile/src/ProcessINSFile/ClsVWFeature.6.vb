@@ -19,7 +19,7 @@ Namespace ProcessINSFile
             Dim _cLr As ClsCSVFeature = Nothing
 
             Try
-                Dim _CSV_Elem As New ClsCSVFeature With {.TG = New CSV_TG, .MST = New oCSV_MST, .CSVSettings = CSVSettings}
+                Dim _CSV_Elem As New ClsCSVFeature With {.TG = New CSV_TG, .MST = New oCSV_MST, .TXT = New CSV_TXT, .CSVSettings = CSVSettings}
                 Dim _Firma As String = CSVSettings.Firma
 
                 Dim _VW_CA As VW_CA = TryCast(Parent, VW_CA)

@@ -124,7 +124,7 @@ Namespace ProcessINSFile
         Public Property IsValid As Boolean
         Public Property IsReadFromAutomationReturnsZero As Boolean
         Public Property IsRunoutpointFromAutomationIncorrect As Boolean
-        Public Property Point As Point
+        Public Property Point As New Point
         Public Property EdgeVector As Vektor3
         Public Property SurfaceVector As Vektor3
         Public Property PlaneVector As Vektor3
