@@ -120,9 +120,9 @@ Namespace SOLLETIX
                 Return Cross(V1, V2).Lenght <= 0.000001 * V1.Lenght * V2.Lenght AndAlso Dot(V1, V2) >= 0
             End Function
 
-            ''' <summary>V2 without its part along V1.</summary>
+            ''' <summary>V1 projected orthogonally onto the line of V2: along V2, with the sense V1 has along it.</summary>
             Public Shared Function GetOrthoganalProjectedVector(ByVal V1 As Vektor3, ByVal V2 As Vektor3) As Vektor3
-                Return GetOrthoganalProjectedVectorToPlane(V2, V1)
+                Return V1.ProjectedToVector(V2)
             End Function
 
             ''' <summary>V turned about Axis by Angle degrees (right-hand rule).</summary>
