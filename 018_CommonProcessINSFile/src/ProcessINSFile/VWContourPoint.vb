@@ -537,9 +537,9 @@ Namespace ProcessINSFile
                     Me.SliceCADPlane.X = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Coord.X")))
                     Me.SliceCADPlane.Y = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Coord.Y")))
                     Me.SliceCADPlane.Z = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Coord.Z")))
-                    Me.SliceCADPlane.I = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.I")))
-                    Me.SliceCADPlane.J = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.J")))
-                    Me.SliceCADPlane.K = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.K")))
+                    Me.SliceCADPlane.I = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.X")))
+                    Me.SliceCADPlane.J = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.Y")))
+                    Me.SliceCADPlane.K = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.Z")))
                 End If
 
                 'Commmon

@@ -503,9 +503,9 @@ Namespace ProcessINSFile
                 SliceCADPlane.X = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Coord.X")))
                 SliceCADPlane.Y = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Coord.Y")))
                 SliceCADPlane.Z = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Coord.Z")))
-                SliceCADPlane.I = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.I")))
-                SliceCADPlane.J = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.J")))
-                SliceCADPlane.K = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.K")))
+                SliceCADPlane.I = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.X")))
+                SliceCADPlane.J = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.Y")))
+                SliceCADPlane.K = ClsVWFeature.Read_DoubleValueFromTKCommand(CStr(cmd.GetToolkitData("SliceCAD_Vector.Z")))
 
 
                 ' RMeas is copied into Feature.RMeas so that exports working from Feature see the
