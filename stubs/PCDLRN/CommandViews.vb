@@ -258,6 +258,23 @@ Partial Public Class MoveCmd
         m_Command = cmd
     End Sub
 
-    Public Property XYZ As New PointData
+    ''' <summary>The position, held in the command's FLD_X, FLD_Y and FLD_Z fields (texts in the user's culture).</summary>
+    Public Property XYZ As PointData
+        Get
+            Dim p As New PointData
+            p.XYZ(Coordinate(ENUM_FIELD_TYPES.FLD_X), Coordinate(ENUM_FIELD_TYPES.FLD_Y), Coordinate(ENUM_FIELD_TYPES.FLD_Z))
+            Return p
+        End Get
+        Set(value As PointData)
+            m_Command.PutText(CStr(value.X), ENUM_FIELD_TYPES.FLD_X, 0)
+            m_Command.PutText(CStr(value.Y), ENUM_FIELD_TYPES.FLD_Y, 0)
+            m_Command.PutText(CStr(value.Z), ENUM_FIELD_TYPES.FLD_Z, 0)
+        End Set
+    End Property
+
+    Private Function Coordinate(Field As ENUM_FIELD_TYPES) As Double
+        Dim s As String = m_Command.GetText(Field, 0)
+        Return If(s = "", 0, CDbl(s))
+    End Function
 
 End Class

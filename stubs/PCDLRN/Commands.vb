@@ -63,8 +63,19 @@ Partial Public Class Commands
             m_InsertAfter = d
             m_AtStart = False
         End If
-        Return Cursor(d)
+        Dim c As Command = Cursor(d)
+        Dim letters As String = c.IDLetters
+        If letters <> "" Then
+            Dim n As Integer
+            m_IDNumbers.TryGetValue(letters, n)
+            m_IDNumbers(letters) = n + 1
+            d.ID = letters & (n + 1)
+        End If
+        Return c
     End Function
+
+    ' The running numbers of the default IDs, by their letters.
+    Private ReadOnly m_IDNumbers As New Dictionary(Of String, Integer)
 
     ''' <summary>Adds a toolkit command, made by the add-in that CreationGuid names, as Add does.</summary>
     Public Function AddByCreationGuid(CreationGuid As String, AutoPosition As Boolean) As Command
@@ -469,9 +480,29 @@ Partial Public Class Command
         Get
             Dim n As String = TypeName
             Dim t As Integer = m_Data.Type
-            If n = "" Then Return (t >= 500 AndAlso t < 700) OrElse (t >= 1100 AndAlso t < 1200) OrElse t = 9235
-            Return (n.StartsWith("OB_TYPE_") OrElse n.StartsWith("OBTYPE_")) AndAlso Not IsDimension AndAlso t <> OBTYPE.OB_TYPE_NO_TYPE AndAlso
-                   Not n.Contains("GRP") AndAlso Not n.Contains("EV_RESULTS")
+            ' 104, 202 and 207 are the hits, the measured circle and the measured plane that the
+            ' VW hole measurement writes feature data into; OB_MERS its generic points and lines.
+            If n = "" Then Return (t >= 500 AndAlso t < 700) OrElse (t >= 1100 AndAlso t < 1200) OrElse t = 9235 OrElse t = 104 OrElse t = 202 OrElse t = 207
+            Return t = OBTYPE.OB_MERS OrElse (n.StartsWith("OB_TYPE_") OrElse n.StartsWith("OBTYPE_")) AndAlso Not IsDimension AndAlso
+                   t <> OBTYPE.OB_TYPE_NO_TYPE AndAlso Not n.Contains("GRP") AndAlso Not n.Contains("EV_RESULTS")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The letters of the default ID that a new feature, dimension or alignment gets (a running
+    ''' number follows): LOC for the start of a location dimension, PNT for a point, else the
+    ''' first three letters of its type name without prefix, AUTO_ or CONS_; for types known only
+    ''' by number DIM, ALN or FEAT. Other commands get no ID.
+    ''' </summary>
+    Friend ReadOnly Property IDLetters As String
+        Get
+            If Not (IsFeature OrElse IsDimension OrElse IsAlignment) Then Return ""
+            Dim t As OBTYPE = m_Data.Type
+            If t = 1000 OrElse t = OBTYPE.DIMENSION_START_LOCATION Then Return "LOC"
+            If t = OBTYPE.OBTYPE_POINT OrElse t = OBTYPE.OB_TYPE_PT OrElse t = OBTYPE.OB_TYPE_CONS_POINT OrElse t = OBTYPE.OB_TYPE_VECTOR Then Return "PNT"
+            If TypeName = "" Then Return If(IsDimension, "DIM", If(IsAlignment, "ALN", "FEAT"))
+            Dim n As String = Text.RegularExpressions.Regex.Replace(TypeName.ToUpperInvariant(), "^(OBTYPE_|OB_TYPE_|OB_)?((AUTO|CONS)_)?|[^A-Z]", "")
+            Return n.Substring(0, System.Math.Min(3, n.Length))
         End Get
     End Property
 

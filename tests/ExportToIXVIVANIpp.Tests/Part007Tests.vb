@@ -139,27 +139,55 @@ End Class
 Public Class Part018ChangeManagerTests
 
     <Fact>
-    Public Sub FeatureNominalsThatTheWritersPutAreKeptAndRestored()
+    Public Sub FeatureNominalsAndMovesThatTheWritersPutAreKeptAndRestored()
         Dim cmds = New PCDLRN.Application().PartPrograms.Add("C:\Routines\Part.prg", PCDLRN.UNITTYPE.MM, "", "").Commands
         Dim line = cmds.Add(PCDLRN.OBTYPE.OBTYPE_LINE, True)
-        Dim put = Sub(type As PCDLRN.FDATA_TYPES, x As Double, y As Double, z As Double)
+        Dim vectorPoint = cmds.Add(PCDLRN.OBTYPE.OB_TYPE_VECTOR, True)
+        Dim move = cmds.Add(PCDLRN.OBTYPE.OB_MOVETOPOINT, True)
+        ' Lines as the feature writers put them, vector points as 005's VectorPoint does.
+        Dim put = Sub(cmd As PCDLRN.Command, type As PCDLRN.FDATA_TYPES, x As Double, y As Double, z As Double)
                       Dim p As New PCDLRN.PointData
                       p.XYZ(x, y, z)
-                      line.FeatureCommand.PutData(p, type, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+                      If cmd Is line Then
+                          cmd.FeatureCommand.PutData(p, type, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+                      Else
+                          cmd.FeatureCommand.PutData(p, CType(If(type = PCDLRN.FDATA_TYPES.FDATA_POINT, 0, 1), PCDLRN.FDATA_TYPES), CType(100, PCDLRN.FDATA_DATASET), CType(13, PCDLRN.FDATA_COORDSYS), "A0")
+                      End If
                   End Sub
-        put(PCDLRN.FDATA_TYPES.FDATA_POINT, 10, 20, 30)
-        put(PCDLRN.FDATA_TYPES.FDATA_VECTOR, 0, 0, 1)
-        Dim cm As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_FeatCmd(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {line, cmds.Add(PCDLRN.OBTYPE.COMMENT, True)}, Nothing, Nothing)
+        put(line, PCDLRN.FDATA_TYPES.FDATA_POINT, 10, 20, 30)
+        put(line, PCDLRN.FDATA_TYPES.FDATA_VECTOR, 0, 0, 1)
+        put(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_POINT, 5, 6, 7)
+        put(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_VECTOR, 0, 1, 0)
+        ' As clsSchreibeMove writes a move.
+        move.PutText(CStr(110.5), PCDLRN.ENUM_FIELD_TYPES.FLD_X, 0)
+        move.PutText(CStr(210), PCDLRN.ENUM_FIELD_TYPES.FLD_Y, 0)
+        move.PutText(CStr(330), PCDLRN.ENUM_FIELD_TYPES.FLD_Z, 0)
+        Dim cm As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_FeatCmd(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {line, vectorPoint, cmds.Add(PCDLRN.OBTYPE.COMMENT, True)}, Nothing, Nothing)
+        Dim moves As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_Move(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {move}, Nothing)
 
         cm.ReadNominals()
-        put(PCDLRN.FDATA_TYPES.FDATA_POINT, 0, 0, 0)
-        put(PCDLRN.FDATA_TYPES.FDATA_VECTOR, 1, 0, 0)
+        moves.ReadNominals()
+        put(line, PCDLRN.FDATA_TYPES.FDATA_POINT, 0, 0, 0)
+        put(line, PCDLRN.FDATA_TYPES.FDATA_VECTOR, 1, 0, 0)
+        put(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_POINT, 0, 0, 0)
+        put(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_VECTOR, 1, 0, 0)
+        move.MoveCommand.XYZ = New PCDLRN.PointData
         cm.RestoreNominals()
+        moves.RestoreNominals()
 
-        Dim q As New PCDLRN.PointData, v As New PCDLRN.PointData
-        line.FeatureCommand.GetData(q, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
-        line.FeatureCommand.GetData(v, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
-        Assert.Equal({10.0, 20.0, 30.0, 0.0, 0.0, 1.0}, {q.X, q.Y, q.Z, v.X, v.Y, v.Z})
+        Dim read = Function(cmd As PCDLRN.Command, type As PCDLRN.FDATA_TYPES, dataSet As PCDLRN.FDATA_DATASET) As Double()
+                       Dim q As New PCDLRN.PointData
+                       Assert.True(cmd.FeatureCommand.GetData(q, type, dataSet, PCDLRN.FDATA_COORDSYS.CS_MACHINE, ""))
+                       Return {q.X, q.Y, q.Z}
+                   End Function
+        Assert.Equal({10.0, 20.0, 30.0}, read(line, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED))
+        Assert.Equal({0.0, 0.0, 1.0}, read(line, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED))
+        Assert.Equal({5.0, 6.0, 7.0}, read(vectorPoint, CType(0, PCDLRN.FDATA_TYPES), CType(100, PCDLRN.FDATA_DATASET)))
+        Assert.Equal({0.0, 1.0, 0.0}, read(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_VECTOR, CType(100, PCDLRN.FDATA_DATASET)))
+        ' Only what was there is put back: nothing under the nominal data set of the vector point.
+        Assert.False(vectorPoint.FeatureCommand.GetData(New PCDLRN.PointData, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, ""))
+        Dim m = move.MoveCommand.XYZ
+        Assert.Equal({110.5, 210.0, 330.0}, {m.X, m.Y, m.Z})
     End Sub
 
 End Class

@@ -13,13 +13,22 @@ Namespace ProcessINSFile
 
     ''' <summary>
     ''' The feature commands of a VW feature. ReadNominals keeps their nominal position and
-    ''' vector, RestoreNominals puts them back.
+    ''' vector where their writers put them, RestoreNominals puts back what it found.
     ''' </summary>
     Public Class ChangeManager_FeatCmd
         Inherits PCDCommandClass
         Implements IChangeManagerCommand
 
-        Private ReadOnly _Nominals As New Dictionary(Of PCDLRN.Command, PCDLRN.PointData())
+        ' The feature writers put the nominals under the specified nominal data in machine
+        ' coordinates; vector points and VW hits put point (0) and vector (1) under data set 100 in
+        ' coordinate system 13.
+        Private Shared ReadOnly NominalPlaces As (DataType As PCDLRN.FDATA_TYPES, DataSet As PCDLRN.FDATA_DATASET, CoordSys As PCDLRN.FDATA_COORDSYS)() = {
+            (PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE),
+            (PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE),
+            (CType(0, PCDLRN.FDATA_TYPES), CType(100, PCDLRN.FDATA_DATASET), CType(13, PCDLRN.FDATA_COORDSYS)),
+            (CType(1, PCDLRN.FDATA_TYPES), CType(100, PCDLRN.FDATA_DATASET), CType(13, PCDLRN.FDATA_COORDSYS))}
+
+        Private ReadOnly _Nominals As New Dictionary(Of PCDLRN.Command, List(Of (Place As Integer, Data As PCDLRN.PointData)))
 
         Public Sub New(Cmds As PCDCommandClass, CM_VWFeatureInPCD As ChangeManager_VWFeatureInPCD, CM_FeatCmds As ChangeManager_FeatCmds)
             For Each c As PCDLRN.Command In Cmds
@@ -36,17 +45,24 @@ Namespace ProcessINSFile
             _Nominals.Clear()
             For Each cmd As PCDLRN.Command In Me
                 If Not cmd.IsFeature Then Continue For
-                Dim p As New PCDLRN.PointData, v As New PCDLRN.PointData
-                cmd.FeatureCommand.GetData(p, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
-                cmd.FeatureCommand.GetData(v, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
-                _Nominals(cmd) = {p, v}
+                Dim found As New List(Of (Place As Integer, Data As PCDLRN.PointData))
+                For n = 0 To NominalPlaces.Length - 1
+                    Dim p As New PCDLRN.PointData
+                    With NominalPlaces(n)
+                        If cmd.FeatureCommand.GetData(p, .DataType, .DataSet, .CoordSys, "") Then found.Add((n, p))
+                    End With
+                Next
+                _Nominals(cmd) = found
             Next
         End Sub
 
         Public Sub RestoreNominals()
             For Each kv In _Nominals
-                kv.Key.FeatureCommand.PutData(kv.Value(0), PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
-                kv.Key.FeatureCommand.PutData(kv.Value(1), PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, "")
+                For Each f In kv.Value
+                    With NominalPlaces(f.Place)
+                        kv.Key.FeatureCommand.PutData(f.Data, .DataType, .DataSet, .CoordSys, "")
+                    End With
+                Next
                 kv.Key.ReDraw()
             Next
         End Sub
