@@ -490,17 +490,18 @@ Partial Public Class Command
 
     ''' <summary>
     ''' The letters of the default ID that a new feature, dimension or alignment gets (a running
-    ''' number follows): LOC for the start of a location dimension, PNT for a point, else the
-    ''' first three letters of its type name without prefix, AUTO_ or CONS_; for types known only
-    ''' by number DIM, ALN or FEAT. Other commands get no ID.
+    ''' number follows): LOC for a location dimension, PNT for a point, else the first three
+    ''' letters of its type name without prefix, AUTO_ or CONS_; for features and alignments known
+    ''' only by number FEAT or ALN. The end of an alignment or dimension and the lines of a location
+    ''' dimension (other dimensions known by number) get no ID, nor do other commands.
     ''' </summary>
     Friend ReadOnly Property IDLetters As String
         Get
-            If Not (IsFeature OrElse IsDimension OrElse IsAlignment) Then Return ""
             Dim t As OBTYPE = m_Data.Type
-            If t = 1000 OrElse t = OBTYPE.DIMENSION_START_LOCATION Then Return "LOC"
+            If t = OBTYPE.DIMENSION_START_LOCATION Then Return "LOC"
+            If Not (IsFeature OrElse IsAlignment OrElse IsDimension AndAlso TypeName <> "") OrElse TypeName.Contains("END") Then Return ""
             If t = OBTYPE.OBTYPE_POINT OrElse t = OBTYPE.OB_TYPE_PT OrElse t = OBTYPE.OB_TYPE_CONS_POINT OrElse t = OBTYPE.OB_TYPE_VECTOR Then Return "PNT"
-            If TypeName = "" Then Return If(IsDimension, "DIM", If(IsAlignment, "ALN", "FEAT"))
+            If TypeName = "" Then Return If(IsAlignment, "ALN", "FEAT")
             Dim n As String = Text.RegularExpressions.Regex.Replace(TypeName.ToUpperInvariant(), "^(OBTYPE_|OB_TYPE_|OB_)?((AUTO|CONS)_)?|[^A-Z]", "")
             Return n.Substring(0, System.Math.Min(3, n.Length))
         End Get

@@ -3,8 +3,9 @@
 
 Public Enum OBTYPE
     COMMENT = 170
-    DIMENSION_END_LOCATION = 2000
-    DIMENSION_START_LOCATION = 2001
+    ' 018 writes a location dimension as 1000 ... 1001 and reads it under these names.
+    DIMENSION_END_LOCATION = 1001
+    DIMENSION_START_LOCATION = 1000
     END_ALIGN = 2002
     MOVE_POINT = 150
     OBTYPE_AUTO_PLANE = 2004
