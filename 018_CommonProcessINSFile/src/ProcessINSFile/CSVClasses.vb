@@ -238,14 +238,15 @@ Namespace ProcessINSFile
 #End Region
 
         ''' <summary>
-        ''' A copy of the operation with its own lists.
+        ''' A copy of the operation with its own lists; the features in execution order are copies,
+        ''' in source order.
         ''' </summary>
         Public Function Clone() As Object Implements ICloneable.Clone
             Dim c As CSV_OPR = CType(MemberwiseClone(), CSV_OPR)
             c.Features = New List(Of String)(Features)
             c.Pairs = New oPairs
             c.Pairs.AddRange(Pairs)
-            c.FeatureInExecutionOrder = New List(Of ClsCSVFeature)(FeatureInExecutionOrder)
+            c.FeatureInExecutionOrder = FeatureInExecutionOrder.Select(Function(f) If(f Is Nothing, Nothing, DirectCast(f.Clone(), ClsCSVFeature))).ToList()
             c.Missing_TELRILIN_Rolenames = New List(Of String)(Missing_TELRILIN_Rolenames)
             c.Mandatory_TELRILIN_Rolenames = New List(Of String)(Mandatory_TELRILIN_Rolenames)
             Return c
@@ -389,7 +390,7 @@ Namespace ProcessINSFile
             If f.Length > 2 Then Type = f(2).Trim()
             If f.Length > 3 Then Lower = f(3).Trim()
             If f.Length > 4 Then Upper = f(4).Trim()
-            If f.Length > 7 Then OutputFlag = f(7).Trim()
+            If f.Length > 7 AndAlso f(7).Trim() <> "" Then OutputFlag = f(7).Trim()
         End Sub
 
         Public Property CSVInputLine As String
@@ -404,7 +405,7 @@ Namespace ProcessINSFile
         Public Property Nominal As String
         Public Property AxisLetter As String
         Public Property PossibleAxisLetters As String()
-        Public Property OutputFlag As String
+        Public Property OutputFlag As String = "0"
         Public Property IsUpperFromDefaultTolerance As Boolean
         Public Property IsLowerFromDefaultTolerance As Boolean
         Public Property LanromexKFields As ClsKFieldsPerAxis
