@@ -238,14 +238,14 @@ Namespace ProcessINSFile
 #End Region
 
         ''' <summary>
-        ''' A copy of the operation with its own lists; the features in execution order are copies,
-        ''' in source order.
+        ''' A copy of the operation with its own lists and pairs; the features in execution order are
+        ''' copies, in source order.
         ''' </summary>
         Public Function Clone() As Object Implements ICloneable.Clone
             Dim c As CSV_OPR = CType(MemberwiseClone(), CSV_OPR)
             c.Features = New List(Of String)(Features)
             c.Pairs = New oPairs
-            c.Pairs.AddRange(Pairs)
+            c.Pairs.AddRange(Pairs.Select(Function(p) New oPair With {.RoleName = p.RoleName, .FeatureName = p.FeatureName, .CSVFeature = p.CSVFeature}))
             c.FeatureInExecutionOrder = FeatureInExecutionOrder.Select(Function(f) If(f Is Nothing, Nothing, DirectCast(f.Clone(), ClsCSVFeature))).ToList()
             c.Missing_TELRILIN_Rolenames = New List(Of String)(Missing_TELRILIN_Rolenames)
             c.Mandatory_TELRILIN_Rolenames = New List(Of String)(Mandatory_TELRILIN_Rolenames)
