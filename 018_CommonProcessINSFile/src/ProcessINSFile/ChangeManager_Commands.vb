@@ -101,7 +101,7 @@ Namespace ProcessINSFile
             _Positions.Clear()
             For Each cmd As PCDLRN.Command In Me
                 Dim m As PCDLRN.MoveCmd = cmd.MoveCommand
-                If m IsNot Nothing Then _Positions(cmd) = New PCDLRN.PointData With {.X = m.XYZ.X, .Y = m.XYZ.Y, .Z = m.XYZ.Z}
+                If m IsNot Nothing Then _Positions(cmd) = m.XYZ
             Next
         End Sub
 
