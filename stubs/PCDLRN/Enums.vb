@@ -96,15 +96,15 @@ Public Enum ENUM_FIELD_TYPES
     ENUM_SUB_TYPE = 4
     EXTERNAL_COMMAND_LAUNCH = 5
     FIELD_CAD_PPX = 6
-    FIELD_CAD_PPY = 7
-    FIELD_CAD_PPZ = 8
-    FLDT_MIXED = 9
+    FLD_X = 7
+    FLD_Y = 8
+    FLD_Z = 9
     FLD_CUSTOM_TEXT = 10
     FLD_MOVE_PATH = 11
     FLD_PREHIT_DIST_VALUE = 12
-    FLD_X = 13
-    FLD_Y = 14
-    FLD_Z = 15
+    FIELD_CAD_PPY = 13
+    FIELD_CAD_PPZ = 14
+    FLDT_MIXED = 15
     FT_COMMENT = 16
     FT_MESSAGE = 17
     PCD_FT_NAME = 18
@@ -126,23 +126,26 @@ Public Enum ENUM_FIELD_TYPES
     TYPE_TEXTDOTS = 34
     TYPE_TEXTTEXT = 35
     TYPE_VARIABLEAUSGABE = 36
-    X_VALUE = 37
-    Y_VALUE = 38
-    Z_VALUE = 39
+    ' A move's position has one set of fields, whether written by name or by number (005 Point).
+    X_VALUE = FLD_X
+    Y_VALUE = FLD_Y
+    Z_VALUE = FLD_Z
     efToggleFldState = 40
 End Enum
 
+' The directions keep the numbers that 018 (ClsMP) fixes for them, so that its plane types by
+' number and by name (ClsCSVFeature) name the same axis.
 Public Enum ENUM_PLANE_TYPE
-    DMISNONE = 1
-    ENUM_INVALID_PLANE = 2
-    PLANE_NONE = 0
-    XMINUS = 3
+    XMINUS = 0
+    ZPLUS = 1
+    YPLUS = 2
+    YMINUS = 3
     XPLUS = 4
-    XY = 5
-    YMINUS = 6
-    YPLUS = 7
-    ZMINUS = 8
-    ZPLUS = 9
+    ZMINUS = 5
+    PLANE_NONE = 6
+    DMISNONE = 7
+    ENUM_INVALID_PLANE = 8
+    XY = 9
 End Enum
 
 ' The parts name the same six directions in three ways; the names of one direction share its value.

@@ -159,10 +159,10 @@ Namespace SOLLETIX
                 Return CType(best * 2 + If(minus, 1, 0), ENUM_AXIS_TYPE)
             End Function
 
-            ''' <summary>The nominal vector of the feature Cmd in CAD coordinates.</summary>
+            ''' <summary>The vector of the feature Cmd in CAD coordinates, where 018 writes its plane alignment's vector.</summary>
             Public Shared Function GetVektorInCADCoordinates(ByVal Cmd As PCDLRN.Command) As Vektor3
                 Dim pd As New PCDLRN.PointData
-                Cmd.FeatureCommand.GetData(pd, FDATA_TYPES.FDATA_VECTOR, FDATA_DATASET.FDATA_THEO, FDATA_COORDSYS.FDATA_CAD, "", ENUM_PLANE_TYPE.PLANE_NONE)
+                Cmd.FeatureCommand.GetData(pd, FDATA_TYPES.FDATA_VECTOR, CType(100, FDATA_DATASET), CType(13, FDATA_COORDSYS), "", ENUM_PLANE_TYPE.PLANE_NONE)
                 Return New Vektor3(pd)
             End Function
 
