@@ -162,8 +162,13 @@ Public Class Part018ChangeManagerTests
         move.PutText(CStr(110.5), PCDLRN.ENUM_FIELD_TYPES.FLD_X, 0)
         move.PutText(CStr(210), PCDLRN.ENUM_FIELD_TYPES.FLD_Y, 0)
         move.PutText(CStr(330), PCDLRN.ENUM_FIELD_TYPES.FLD_Z, 0)
+        ' As 005's Point writes the VW hole measurement's approach move: fields 7, 8 and 9 by number.
+        Dim approach = cmds.Add(CType(150, PCDLRN.OBTYPE), True)
+        For Each f In {7, 8, 9}
+            approach.PutText({"250", "80", "22"}(f - 7), CType(f, PCDLRN.ENUM_FIELD_TYPES), 0)
+        Next
         Dim cm As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_FeatCmd(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {line, vectorPoint, cmds.Add(PCDLRN.OBTYPE.COMMENT, True)}, Nothing, Nothing)
-        Dim moves As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_Move(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {move}, Nothing)
+        Dim moves As New Common.ProcessINSFile.ProcessINSFile.ChangeManager_Move(New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass From {move, approach}, Nothing)
 
         cm.ReadNominals()
         moves.ReadNominals()
@@ -172,6 +177,7 @@ Public Class Part018ChangeManagerTests
         put(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_POINT, 0, 0, 0)
         put(vectorPoint, PCDLRN.FDATA_TYPES.FDATA_VECTOR, 1, 0, 0)
         move.MoveCommand.XYZ = New PCDLRN.PointData
+        approach.MoveCommand.XYZ = New PCDLRN.PointData
         cm.RestoreNominals()
         moves.RestoreNominals()
 
@@ -188,6 +194,8 @@ Public Class Part018ChangeManagerTests
         Assert.False(vectorPoint.FeatureCommand.GetData(New PCDLRN.PointData, PCDLRN.FDATA_TYPES.FDATA_POINT, PCDLRN.FDATA_DATASET.DATASET_NOMINAL_SPECIFIED, PCDLRN.FDATA_COORDSYS.CS_MACHINE, ""))
         Dim m = move.MoveCommand.XYZ
         Assert.Equal({110.5, 210.0, 330.0}, {m.X, m.Y, m.Z})
+        m = approach.MoveCommand.XYZ
+        Assert.Equal({250.0, 80.0, 22.0}, {m.X, m.Y, m.Z})
     End Sub
 
 End Class
