@@ -60,9 +60,9 @@ Public Class ClsFeatures
                         Dim _DeltaVektor As Common.Math.SOLLETIX.Point = _NominalFeature.NominalPoint - _ProjectedPoint
 
 
-                        ' The side is decided by IstGegenläufig on the projected point's position
-                        ' vector against NominalVector, not on the deviation vector.
-                        If _ProjectedPoint.ToVector.IstGegenläufig(_NominalFeature.NominalVector) Then
+                        ' The side is decided by IstGegenläufig on the deviation vector from
+                        ' NominalPoint to the projected point against NominalVector.
+                        If (_ProjectedPoint - _NominalFeature.NominalPoint).ToVector.IstGegenläufig(_NominalFeature.NominalVector) Then
                             NegativeDeviationList.Add(_DeltaVektor.Lenght)
 
                         Else
@@ -74,11 +74,11 @@ Public Class ClsFeatures
 
                 Dim MinNegativeDeviationList As Double = CDbl(0), MaxPositivDeviationList As Double = CDbl(0)
                 ' An empty side contributes 0, so a one-sided set yields only that side's extreme.
-                If NegativeDeviationList.Count > 0 Then : MinNegativeDeviationList = NegativeDeviationList.ToArray.Min : End If
+                If NegativeDeviationList.Count > 0 Then : MinNegativeDeviationList = NegativeDeviationList.ToArray.Max : End If
                 If PositivDeviationList.Count > 0 Then : MaxPositivDeviationList = PositivDeviationList.ToArray.Max : End If
 
-                ' Takes the smallest length on the negative side and the largest on the positive
-                ' side, e.g. negative 0.3 and 0.2 with positive 0.1 and 0.4 give 0.2 + 0.4 = 0.6.
+                ' Takes the largest length on the negative side and the largest on the positive
+                ' side, e.g. negative 0.3 and 0.2 with positive 0.1 and 0.4 give 0.3 + 0.4 = 0.7.
                 _minMaxDeltaV = System.Math.Abs(MinNegativeDeviationList) + System.Math.Abs(MaxPositivDeviationList)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "ClsFeatures - RangeV", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -107,7 +107,7 @@ Public Class ClsFeatures
                 Dim _DeltaVektor As Common.Math.SOLLETIX.Point = _NominalFeature.NominalPoint - _ProjectedPoint
 
 
-                If _ProjectedPoint.ToVector.IstGegenläufig(_VectorOfInterest) Then
+                If (_ProjectedPoint - _NominalFeature.NominalPoint).ToVector.IstGegenläufig(_VectorOfInterest) Then
                     NegativeDeviationList.Add(_DeltaVektor.Lenght)
 
                 Else
@@ -118,7 +118,7 @@ Public Class ClsFeatures
         Next
 
         Dim MinNegativeDeviationList As Double = CDbl(0), MaxPositivDeviationList As Double = CDbl(0)
-        If NegativeDeviationList.Count > 0 Then : MinNegativeDeviationList = NegativeDeviationList.ToArray.Min : End If
+        If NegativeDeviationList.Count > 0 Then : MinNegativeDeviationList = NegativeDeviationList.ToArray.Max : End If
         If PositivDeviationList.Count > 0 Then : MaxPositivDeviationList = PositivDeviationList.ToArray.Max : End If
 
         _minMaxDeltaV = System.Math.Abs(MinNegativeDeviationList) + System.Math.Abs(MaxPositivDeviationList)
