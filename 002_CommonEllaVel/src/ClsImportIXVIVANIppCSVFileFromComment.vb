@@ -74,6 +74,8 @@ Public Class ClsImportIXVIVANIppCSVFileFromComment
     Public Sub New(ByVal PP As PCDLRN.PartProgram, ByVal _ReadWhat As ENUM_READ_WHAT, ByVal _BackgroundWorker As System.ComponentModel.BackgroundWorker)
 
         Dim MethodName As String = String.Format("{0} - {1}", ConstClassName, "Sub New()")
+        Dim CmdIXVIVANIppInfoGroup As PCDLRN.Command = Nothing
+        Dim ToggleValue As Integer = 0
 
         Try
 
@@ -108,10 +110,10 @@ Public Class ClsImportIXVIVANIppCSVFileFromComment
             Dim strIntAsync As String = Nothing
 
             ' Get the Group ToggleValue
-            Dim ToggleValue As Integer = 0
+            ToggleValue = 0
 
             ' Set the group off
-            Dim CmdIXVIVANIppInfoGroup As PCDLRN.Command = AllCommands.Item(CmdIXVIVANIppInfo.ID & "_GROUP")
+            CmdIXVIVANIppInfoGroup = AllCommands.Item(CmdIXVIVANIppInfo.ID & "_GROUP")
             If CmdIXVIVANIppInfoGroup IsNot Nothing Then
                 If String.IsNullOrEmpty(strIntAsync) Then
                     strIntAsync = My.Resources.ResourceManager.GetString("ReportProgress_OpenGroup")
@@ -119,8 +121,8 @@ Public Class ClsImportIXVIVANIppCSVFileFromComment
                     AsyncWorker?.ReportProgress(0, oStatusBarInfo)
                 End If
 
-                ' Only a stored state of 1 is restored below. An Exit Sub or exception after
-                ' the switch-off leaves the group switched off.
+                ' Only a stored state of 1 is restored below, also after an Exit Sub or
+                ' exception.
                 ToggleValue = CmdIXVIVANIppInfoGroup.GetToggleValue(PCDLRN.ENUM_FIELD_TYPES.efToggleFldState, 1)
 
                 ' Set the group off
@@ -164,7 +166,7 @@ Public Class ClsImportIXVIVANIppCSVFileFromComment
                         ' set; ?. only covers a missing worker.
                         AsyncWorker?.ReportProgress(1, oStatusBarInfo)
 
-                        CmdInsp.Next()
+                        If Not CmdInsp.Next() Then Exit For
                         If CmdInsp.IsComment = False Then Exit For
                         CommentCMD = CmdInsp.CommentCommand
                         Dim LineComment As String = CommentCMD.GetLine(1)
@@ -188,11 +190,20 @@ Public Class ClsImportIXVIVANIppCSVFileFromComment
                 AsyncWorker?.ReportProgress(0, oStatusBarInfo)
 
                 CmdIXVIVANIppInfoGroup.SetToggleString(1, PCDLRN.ENUM_FIELD_TYPES.efToggleFldState, 0)
+                ToggleValue = 0
             End If
 
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+        Finally
+            If CmdIXVIVANIppInfoGroup IsNot Nothing AndAlso ToggleValue = 1 Then
+                Try
+                    CmdIXVIVANIppInfoGroup.SetToggleString(1, PCDLRN.ENUM_FIELD_TYPES.efToggleFldState, 0)
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                End Try
+            End If
         End Try
 
     End Sub
