@@ -23,7 +23,7 @@ Partial Public Class IXVIVANIppExport
         Dim blnResult As Boolean = False
         Try
             ' Lese Featureswerte ein.
-            If _IXVIVANIppFeature.ID.Equals("74_R3_O") Then
+            If Debugger.IsAttached AndAlso _IXVIVANIppFeature.ID.Equals("74_R3_O") Then
                 Debugger.Break()
             End If
             _IXVIVANIppFeature.ReadMeasuredFeature(item, pointData)
@@ -137,8 +137,8 @@ Partial Public Class IXVIVANIppExport
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Process_IXVIVANIppHeader(cmds As PCDLRN.Commands, ByRef ExportToIXVIVANIppErrorList As List(Of ENUM_ERROR)) As Boolean
-        ' Returns False only when the header label or a mandatory value is missing. An exception
-        ' is shown and still yields True.
+        ' Returns False when the header label or a mandatory value is missing, or when an
+        ' exception is shown.
         Dim blnResult As Boolean = True
         Dim SConstFunctionName As String = String.Format("{0} - {1}", ConstClassName, NameOf(Process_IXVIVANIppHeader))
 
@@ -175,6 +175,8 @@ Partial Public Class IXVIVANIppExport
                 InspectionCategory = Nothing
                 ComponentVariant = Nothing
                 InspectionGroup = Nothing
+                ProductionState = Nothing
+                InspectionOrder = Nothing
                 ProductionDevice = Nothing
                 Trace.WriteLine($"{NameOf(Process_IXVIVANIppHeader)} - {NameOf(IsHeaderLabelPresent)} ({IsHeaderLabelPresent.ToString})")
 
@@ -256,6 +258,8 @@ Partial Public Class IXVIVANIppExport
             End If
 
         Catch ex As Exception
+            IsExportToIXVIVANIppPossible = False
+            blnResult = False
             CustomMessageBox.Show(ex.Message, SConstFunctionName, MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
 
@@ -309,7 +313,7 @@ Partial Public Class IXVIVANIppExport
                     ' From the anchor, cmd advances until its type is 753, and the header is
                     ' inserted after that command.
                     While cmd.Type <> 753
-                        cmd.Next()
+                        If Not cmd.Next() Then Throw New Exception("cmd Is Nothing")
                         If cmd Is Nothing Then Throw New Exception("cmd Is Nothing")
                     End While
                     cmds.InsertionPointAfter(cmd)
@@ -606,9 +610,9 @@ Partial Public Class IXVIVANIppExport
             ' Performance: Measure dictionary access
             swCaseBlock.Restart()
             Dim FeatureDictonary = IXVIVANIppFeature.FeatureDictionary
-            ' IPE.Type selects the branch below. A plan row without it makes this indexer throw,
+            ' IPE.Type (or IPE.TYPE) selects the branch below. A plan row without either throws,
             ' and the feature yields no line.
-            Dim StrFeatureType As String = FeatureDictonary("IPE.Type")
+            Dim StrFeatureType As String = IXVIVANIppFeature.Type
             PerformanceDiagnostic.DictionaryAccessTime += swCaseBlock.Elapsed
             PerformanceDiagnostic.FeatureType = StrFeatureType
 
@@ -794,7 +798,7 @@ Partial Public Class IXVIVANIppExport
                                         CalculationNominalElementFeature2.MeasuredPoint)
 
                                 Case "LLO"
-                                    Debugger.Break()
+                                    If Debugger.IsAttached Then Debugger.Break()
 
                                     ' Hier muss erst noch geprüft werden
                                     Dim VectorAxis As SOLLETIX.Structures.Vektor3 =
@@ -838,7 +842,7 @@ Partial Public Class IXVIVANIppExport
                     swGetMeasuredFeature.Stop()
                     PerformanceDiagnostic.GetMeasuredFeatureTime += swGetMeasuredFeature.Elapsed
 
-                    If IXVIVANIppFeature.MeasuredPoint Is Nothing Then Debugger.Break()
+                    If Debugger.IsAttached AndAlso IXVIVANIppFeature.MeasuredPoint Is Nothing Then Debugger.Break()
                     ' Delta is measured minus nominal, so a measured X of 100.12 against a nominal
                     ' of 100.00 gives +0.12.
                     IXVIVANIppFeature.Delta = IXVIVANIppFeature.MeasuredPoint - IXVIVANIppFeature.NominalPoint
@@ -891,7 +895,7 @@ Partial Public Class IXVIVANIppExport
 
                             IXVIVANIppFeature.FeatureFields(HeaderFieldsList.IndexOf("IPE.Characteristic.2")) = ClsFeature.GetFormattedString(IXVIVANIppFeature.MeasuredLength, IXVIVANIppFeature.CultureInfo)
                             Dim sNumberStringLength As String = ClsFeature.GetFormattedCoordinate(IXVIVANIppFeature.MeasuredLength - IXVIVANIppFeature.NominalLength, IXVIVANIppFeature.CultureInfo)
-                            If IXVIVANIppFeature.Ausgabesteuerung.Is_1 Then IXVIVANIppFeature.FeatureFields(HeaderFieldsList.IndexOf("QC.DeviationCharacteristic.2")) = sNumberStringLength
+                            If IXVIVANIppFeature.Ausgabesteuerung.Is_2 Then IXVIVANIppFeature.FeatureFields(HeaderFieldsList.IndexOf("QC.DeviationCharacteristic.2")) = sNumberStringLength
 
                         Case Else
                             If ImportCSVFileFromComment.ErrorList.IndexOf(ENUM_ERROR.UNSUPPORTED_FEATURETYPES_FOUND) = -1 Then
@@ -972,13 +976,13 @@ Partial Public Class IXVIVANIppExport
             Next
 
 
-            ' F4 in an interpolated string uses the current culture, not the feature's. 0.12345
-            ' becomes 0.1235, or 0,1235 under German settings.
-            Dim Range1 As String = $"{ListOfFeatureOfInterest.GetRangeInDirection(New SOLLETIX.Vektor3(1, 0, 0)):F4}"
-            Dim Range2 As String = $"{ListOfFeatureOfInterest.GetRangeInDirection(New SOLLETIX.Vektor3(0, 1, 0)):F4}"
-            Dim Range3 As String = $"{ListOfFeatureOfInterest.GetRangeInDirection(New SOLLETIX.Vektor3(0, 0, 1)):F4}"
+            ' F4 uses the feature's culture. 0.12345 becomes 0.1235, or 0,1235 under a German
+            ' culture.
+            Dim Range1 As String = String.Format(IXVIVANIppFeature.CultureInfo, "{0:F4}", ListOfFeatureOfInterest.GetRangeInDirection(New SOLLETIX.Vektor3(1, 0, 0)))
+            Dim Range2 As String = String.Format(IXVIVANIppFeature.CultureInfo, "{0:F4}", ListOfFeatureOfInterest.GetRangeInDirection(New SOLLETIX.Vektor3(0, 1, 0)))
+            Dim Range3 As String = String.Format(IXVIVANIppFeature.CultureInfo, "{0:F4}", ListOfFeatureOfInterest.GetRangeInDirection(New SOLLETIX.Vektor3(0, 0, 1)))
 
-            Dim Rangedirect As String = $"{ListOfFeatureOfInterest.RangeV:F4}"
+            Dim Rangedirect As String = String.Format(IXVIVANIppFeature.CultureInfo, "{0:F4}", ListOfFeatureOfInterest.RangeV)
 
             If IXVIVANIppFeature.Ausgabesteuerung.Is_X = True Then
                 ' The origin column and the DeviationPos column receive the same range value for
