@@ -797,6 +797,7 @@ Partial Public Class IXVIVANIppExport
             VerifyAtStartUpThatMRHasMandatroryCommands()
 
             Trace.WriteLine($"{SConstFunctionName} : {TimeStamp}")
+            blnResult = True
 
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, SConstFunctionName, MessageBoxButton.OK, MessageBoxImage.Warning)
