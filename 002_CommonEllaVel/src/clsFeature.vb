@@ -295,10 +295,9 @@ Public Class ClsFeature
     ReadOnly Property Type() As String
         Get
             If _cachedType Is Nothing Then
-                ' Only "IPE.Type" is looked up here, while GetNominalFeature also accepts
-                ' "IPE.TYPE". With the default case-sensitive comparer, a dictionary holding
-                ' only the upper-case key throws here. The caching works as for ID.
-                _cachedType = _FeatureDictionary("IPE.Type")
+                ' "IPE.Type" is looked up first, then "IPE.TYPE", as in GetNominalFeature.
+                ' A dictionary holding neither key throws here. The caching works as for ID.
+                If Not _FeatureDictionary.TryGetValue("IPE.Type", _cachedType) Then _cachedType = _FeatureDictionary("IPE.TYPE")
             End If
             Return _cachedType
         End Get
@@ -922,9 +921,10 @@ Public Class ClsFeature
                         ' reset once more.
                         MeasuredPoint = TransformPointToAlignment(MeasuredPoint.Clone(), wInitIDAlignment, wInitIDAlign)
                         MeasuredVector = TransformVectorToAlignment(MeasuredVector.Clone(), wInitIDAlignment, wInitIDAlign)
+                        If MeasuredPoint Is Nothing OrElse MeasuredVector Is Nothing Then Exit Function
                     Else
 
-                        Debugger.Break()
+                        If Debugger.IsAttached Then Debugger.Break()
 
                     End If
                 End If
