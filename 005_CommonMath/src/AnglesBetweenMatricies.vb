@@ -74,9 +74,10 @@ Public Class AnglesBetweenMatricies
                 '# usual limitations of double numerical accuracy apply to both
                 '# alternative checks I tried.  I think this is good enough.
                 '#gimbal lock
-                '# set tht at 90, then all x are rotated by phi, and all z by psi,
+                '# set tht at +-90 (sign opposite to tertiary X), then all x are rotated by phi, and all z by psi,
                 '# arbitrarily selecting psi = 0 (a.k.a +- 360, etc)
                 l_tht = PI / 2
+                If i_mx.TertiaryAxis.X > 0 Then l_tht = -PI / 2
                 l_psi = 0
                 l_kx = i_mx.SecondaryAxis.Y
                 l_kz1 = -i_mx.SecondaryAxis.Z
