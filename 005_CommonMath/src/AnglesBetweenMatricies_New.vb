@@ -69,9 +69,9 @@ Public Class AnglesBetweenMatricies_New
             '# alternative checks I tried.  I think this is good enough.
 
             '#gimbal lock
-            '# set tht at 90, then all x are rotated by phi, and all z by psi,
+            '# set tht at +-90 (sign from the tertiary x), then all x are rotated by phi, and all z by psi,
             '# arbitrarily selecting psi = 0 (a.k.a +- 360, etc)
-            l_tht = PI / 2
+            l_tht = Atan2(-i_mx.TertiaryAxis.X, 0.0)
             l_psi = 0.0
 
             l_kx = i_mx.SecondaryAxis.Y
@@ -101,7 +101,7 @@ Public Class AnglesBetweenMatricies_New
             '# ltht
             l_tht = Atan2(l_kz1, l_kx)
         End If
-        ' Atan2 limits each angle to -180..180 degrees; in the locked branch theta is exactly 90.
+        ' Atan2 limits each angle to -180..180 degrees; in the locked branch theta is exactly +-90.
         l_angle.X = l_phi * 180 / PI
         l_angle.Y = l_tht * 180 / PI
         l_angle.Z = l_psi * 180 / PI
