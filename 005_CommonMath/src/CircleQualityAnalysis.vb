@@ -80,6 +80,7 @@ Public Class CircleQualityAnalysis
         PointDeviations.Clear()
         AnalyzedPointsCount = analysisPoints.Count
         Max3DError = 0.0
+        IsGoodQuality = False
 
         ' Empty input returns before rating, so EnumSegmentQuality, CoveredSegment and
         ' AnglesOnCircle keep their previous values.
