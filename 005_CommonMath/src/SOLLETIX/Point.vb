@@ -252,6 +252,8 @@ Public Class Point
             pcdOut = Cmd
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
+            Cmd = pcdOut
+            pcdOut = Nothing
         End Try
 
 
@@ -369,8 +371,8 @@ Public Class Point
     End Function
 
     ''' <summary>
-    ''' Points lying opposite to L.Vector as seen from L.Point are rejected. Otherwise the distance
-    ''' from L.Point must not exceed L.Length. A NaN Length gives False.
+    ''' Points lying opposite to L.Vector as seen from L.Point are rejected. Otherwise the point must
+    ''' lie on L and its distance from L.Point must not exceed L.Length. A NaN Length gives False.
     ''' </summary>
     Public Function IsPointLaysOnBoundedLine(L As Line) As Boolean
         Dim IsPointOnLine = False
@@ -393,7 +395,7 @@ Public Class Point
                 ' Test 3
                 ' Punkt befindet sich irgendwo in der Linie
                 Dim Lenght As Double = Vector1.Lenght
-                If Lenght <= L.Length Then
+                If Lenght <= L.Length AndAlso Me.IsPointOnLine(L) Then
                     IsPointOnLine = True
                 End If
             End If
