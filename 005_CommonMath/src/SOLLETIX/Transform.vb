@@ -27,6 +27,7 @@ Public Class Transform
 
         If cmdSeqNumber <> aCmdSeqNumber OrElse cmdPkgNumber <> aCmdPkgNumber Then
             MsgBox("Cmd is not the CurrentCommand", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Vektor3")
+            ReleasePointData(pcdPoint)
             Return Nothing
         End If
 
@@ -37,6 +38,7 @@ pcdPoint, CType(1, PCDLRN.ENUM_TRANSFORMATION_TYPES),
 CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         Dim NewVector As Vektor3 = New Vektor3(pcdPoint.I, pcdPoint.J, pcdPoint.K)
+        ReleasePointData(pcdPoint)
         Return NewVector
     End Function
 
@@ -56,6 +58,7 @@ CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         If cmdSeqNumber <> aCmdSeqNumber OrElse cmdPkgNumber <> aCmdPkgNumber Then
             MsgBox("Cmd is not the CurrentCommand", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Vektor3")
+            ReleasePointData(pcdPoint)
             Return Nothing
         End If
 
@@ -64,6 +67,7 @@ pcdPoint, CType(1, PCDLRN.ENUM_TRANSFORMATION_TYPES),
 CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         Dim NewVector As Vektor3 = New Vektor3(pcdPoint.I, pcdPoint.J, pcdPoint.K)
+        ReleasePointData(pcdPoint)
         Return NewVector
     End Function
 
@@ -87,6 +91,7 @@ CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         If cmdSeqNumber <> aCmdSeqNumber OrElse cmdPkgNumber <> aCmdPkgNumber Then
             MsgBox("Cmd is not the CurrentCommand", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Vektor3")
+            ReleasePointData(pcdPoint)
             Return Nothing
         End If
 
@@ -95,6 +100,7 @@ pcdPoint, CType(1, PCDLRN.ENUM_TRANSFORMATION_TYPES),
 CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         Dim NewVector As Vektor3 = New Vektor3(pcdPoint.I, pcdPoint.J, pcdPoint.K)
+        ReleasePointData(pcdPoint)
         Return NewVector
     End Function
 
@@ -114,6 +120,7 @@ CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         If cmdSeqNumber <> aCmdSeqNumber OrElse cmdPkgNumber <> aCmdPkgNumber Then
             MsgBox("Cmd is not the CurrentCommand", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Vektor3")
+            ReleasePointData(pcdPoint)
             Return Nothing
         End If
 
@@ -122,6 +129,7 @@ pcdPoint, CType(1, PCDLRN.ENUM_TRANSFORMATION_TYPES),
 CType(0, PCDLRN.ENUM_PLANE_TYPE))
 
         Dim NewVector As Vektor3 = New Vektor3(pcdPoint.I, pcdPoint.J, pcdPoint.K)
+        ReleasePointData(pcdPoint)
         Return NewVector
     End Function
 
