@@ -50,10 +50,9 @@ Public Class ClsMessageListener
         End Sub)
         Messenger.Register(Of SentMessagboxMessage)(Me,
         Sub(r, msg)
-            ' Without an Application, the box is shown without an owner and msg.Result is left
-            ' unset.
+            ' Without an Application, the box is shown without an owner.
             If Application.Current Is Nothing Then
-                CustomMessageBox.Show(msg.Message, msg.Caption, msg.MessageBoxButton, msg.MessageBoxImage)
+                msg.Result = CustomMessageBox.Show(msg.Message, msg.Caption, msg.MessageBoxButton, msg.MessageBoxImage)
                 Return
             End If
             Dim MainInst As MainWindow = (From win In Application.Current.Windows.OfType(Of MainWindow)).SingleOrDefault
