@@ -160,12 +160,12 @@ Public Class ClsEdgePoint
     ''' </summary>
     ''' <param name="vector">Kantenvektor</param>
     Private Sub UpdateEdgeVector(cmd As PCDLRN.Command, vector As Vektor3)
-        Dim msgbxtitle As String = String.Format("{0} - {1}", "ConstClassName", "WriteToPCDAsAutoLineFeature")
+        Dim msgbxtitle As String = String.Format("{0} - {1}", ConstClassName, "UpdateEdgeVector")
 
         Try
             ' The same edge vector goes into three I/J/K field triples, which must stay
-            ' identical. Errors here get their own message box, and the caller continues
-            ' afterwards.
+            ' identical. Errors here get their own message box and are then passed on to
+            ' the caller.
             cmd.PutText(CStr(vector.I), 337, 0)
             cmd.PutText(CStr(vector.J), 338, 0)
             cmd.PutText(CStr(vector.K), 339, 0)
@@ -180,6 +180,7 @@ Public Class ClsEdgePoint
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, msgbxtitle, MessageBoxButton.OK, MessageBoxImage.Warning)
+            Throw
         End Try
 
     End Sub
@@ -188,8 +189,8 @@ Public Class ClsEdgePoint
     ''' Schreibt den Kantenpunkt als Feature-Command (ID 614) in die PCD.LRN
     ''' </summary>
     Public Function SchreibeKantenpunkt(ByRef Cmd As PCDLRN.Command, sID As String) As PCDLRN.Command
-        ' This is the preset result. If an exception is caught, the function returns the
-        ' command passed in, while the ByRef Cmd may already refer to the new feature.
+        ' This is the preset result. If an exception is caught, the function returns
+        ' Nothing, while the ByRef Cmd may already refer to the new feature.
         SchreibeKantenpunkt = Cmd
         Dim msgbxtitle As String = String.Format(CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "SchreibeKantenpunkt")
 
@@ -249,6 +250,7 @@ Public Class ClsEdgePoint
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, msgbxtitle, MessageBoxButton.OK, MessageBoxImage.Warning)
+            Return Nothing
         End Try
 
     End Function
