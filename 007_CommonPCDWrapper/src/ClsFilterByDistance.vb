@@ -39,7 +39,7 @@ Public Class ClsFilterByDistance
     ''' <summary>
     ''' This index is independent of SelectedDistanceFilter; neither setter updates the other.
     ''' </summary>
-    Public Property SelectedDistanceFilterIndex As Integer = Array.IndexOf(System.Enum.GetNames(GetType(ENUM_DISTANCE_FILTER)), "ENUM_DISTANCE_FILTER")
+    Public Property SelectedDistanceFilterIndex As Integer = Array.IndexOf(System.Enum.GetNames(GetType(ENUM_DISTANCE_FILTER)), ENUM_DISTANCE_FILTER.OFF.ToString())
 
     Protected _SelectedDistanceFilter As ENUM_DISTANCE_FILTER = ENUM_DISTANCE_FILTER.OFF
 
