@@ -394,6 +394,11 @@ Public Class ClsWrapperCADPolyLineOnSurface
                             _I,
                             cancellationToken)
 
+            ' Items direkt füllen, wie im Konstruktor; die Instanz ist hier noch nicht herausgegeben.
+            For Each pt In wp.WCadPoints
+                wp.Items.Add(pt)
+            Next
+
 
             ' Localize setzen
             wp.Localize = TryCast(System.Windows.Application.Current.TryFindResource("AppLocalize"), LocalizeCSV)
