@@ -500,8 +500,12 @@ Public Class ClsWrapperCADPolyLinesOnSurface
                 ' same circle in CheckIfPointsFormCircle.
                 Dim Radius As Double = System.Math.Round(Group.First.D2, 3)
                 Trace.WriteLine($"  - CadSequence {Group.Key}: {Group.Count} Punkte, Radius={Radius} mm")
-                ' Jede Gruppe als eigenes Segment hinzufügen
-                Me.DictionaryOfCircles.Add(Radius, Group.ToList)
+                ' Jede Gruppe dem Segment ihres Radius hinzufügen
+                If Me.DictionaryOfCircles.ContainsKey(Radius) Then
+                    Me.DictionaryOfCircles(Radius).AddRange(Group)
+                Else
+                    Me.DictionaryOfCircles.Add(Radius, Group.ToList)
+                End If
             Next
 
             ' Alle Punkte die Kreispunkte sind zu den Punkten hinzufügen
