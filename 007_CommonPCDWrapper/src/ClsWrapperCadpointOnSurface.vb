@@ -253,7 +253,7 @@ Public Class ClsWrapperCadPointOnSurface
         End Get
         Set(value As ENUM_CADPOINT_ATTRIBUTE)
             _CADPointAttribute = value
-            OnPropertyChanged("Attribute")
+            OnPropertyChanged("CADPointAttribute")
         End Set
     End Property
 
