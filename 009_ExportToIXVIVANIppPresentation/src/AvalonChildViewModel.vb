@@ -19,8 +19,8 @@ Public Class AvalonChildViewModel
 
       _files.Add(New ViewModel_Test)
 
+      SettingsView = New ViewModel_Settings
       _Anchorables.Add(SettingsView)
-      _Anchorables.Add(New ViewModel_Settings)
 
     Catch ex As Exception
       CustomMessageBox.Show(ex.Message, "AvalonChildViewModel - Sub New()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
