@@ -31,9 +31,9 @@ Public Class Converter_CultureToBoolean
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
-        ' The exception object is returned as the value; it is not thrown.
+        ' The exception object is thrown; no value is returned.
         Dim ret = New NotImplementedException("Converter_CultureToBoolean - ConvertBack()")
-        Return ret
+        Throw ret
     End Function
 
 End Class
