@@ -11,7 +11,7 @@ Public Class Converter_InvertBoolean
     ''' Visibility; any other or missing parameter returns an inverted Boolean.
     ''' </summary>
     Public Function Convert(value As Object, targetType As System.Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
-        ' Collapsed is returned when the value is Nothing or a cast throws, even in Boolean mode.
+        ' Collapsed is returned when the value is Nothing or a cast throws in a Visibility mode.
         Dim ret As Object = Visibility.Collapsed
 
         Try
@@ -43,9 +43,10 @@ Public Class Converter_InvertBoolean
             End If
 
             ' this conversion indirect changes the client side control - client side bound property triggers converter change
+            ret = DependencyProperty.UnsetValue
             If value IsNot Nothing Then
                 ' For example True gives False. A value that cannot be cast shows a message box
-                ' and yields Collapsed.
+                ' and yields UnsetValue.
                 Return Not CType(value, Boolean)
             End If
         Catch ex As Exception
