@@ -400,6 +400,7 @@ Public Class MainViewModel
             If _Command_WriteIXVIVANIppHeader Is Nothing Then
                 _Command_WriteIXVIVANIppHeader = New RelayCommand(Sub(p)
                                                                   Trace.WriteLine($"Command_WriteIXVIVANIppHeader")
+                                                                  Try
                                                                   Dim _ENUM_ERROR_List As List(Of IXVIVANIppExport.ENUM_ERROR) = New List(Of IXVIVANIppExport.ENUM_ERROR)
                                                                   ' Writes through Cmds, which holds the routine that
                                                                   ' was active at start-up.
@@ -416,6 +417,10 @@ Public Class MainViewModel
                                                                   Else
                                                                       Throw New Exception("Exception found when writing the header information")
                                                                   End If
+                                                                  Catch ex As Exception
+                                                                      Dim _ErrorMessage As SentMessagboxMessage = New SentMessagboxMessage(ex.Message, $"{ConstClassName} - {NameOf(Command_WriteIXVIVANIppHeader)}", MessageBoxButton.OK, MessageBoxImage.Warning)
+                                                                      WeakReferenceMessenger.Default.Send(_ErrorMessage)
+                                                                  End Try
                                                               End Sub, Function(p)
                                                                            ' Runs on every WPF requery. If the header label is
                                                                            ' missing from the routine, it resets
