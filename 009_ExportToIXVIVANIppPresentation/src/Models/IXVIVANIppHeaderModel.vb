@@ -30,6 +30,7 @@ Inherits BaseModelTwo
       Me.InspectionGroup = _IXVIVANIppExport.InspectionGroup
       Me.ProductionState = _IXVIVANIppExport.ProductionState
       Me.InspectionOrder = _IXVIVANIppExport.InspectionOrder
+      Me.ProductionDevice = _IXVIVANIppExport.ProductionDevice
     Catch ex As Exception
       CustomMessageBox.Show(ex.Message, "IXVIVANIppHeaderModel - Sub New()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
     End Try
