@@ -42,12 +42,13 @@ Public Class Settings
 
     Dim aXmlSerializer As XmlSerializer = New XmlSerializer(GetType(Settings))
     ' Overwrites any existing file; exceptions are not caught here and reach the caller.
-    Dim oStreamWriter As StreamWriter = New StreamWriter(Dateiname)
+    Using oStreamWriter As StreamWriter = New StreamWriter(Dateiname)
 
     aXmlSerializer.Serialize(oStreamWriter, Me)
 
     oStreamWriter.Flush()
     oStreamWriter.Close()
+    End Using
 
   End Sub
 
