@@ -25,7 +25,7 @@ Namespace ViewModel
         Public Sub New()
             Try
 
-                Yes = My.Resources.Resources.ResourceManager.GetString("Message_ExportToIXVIVANIppNotPossible")
+                Yes = My.Resources.Resources.ResourceManager.GetString("Content_Yes")
                 Silent = My.Resources.Resources.ResourceManager.GetString("Content_Silent")
 
             Catch ex As Exception
