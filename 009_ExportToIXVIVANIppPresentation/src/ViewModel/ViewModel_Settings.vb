@@ -306,6 +306,7 @@ Public Class ViewModel_Settings
                     FISettings.Directory.Create()
                 End If
                 _Settings.XMLSerialize(FISettings.FullName)
+                FISettings.Refresh()
             Else
                 ' If this throws, the catch below runs and the theme and culture steps are
                 ' skipped, leaving the default settings object.
