@@ -12,7 +12,7 @@ Public Class ViewModel_Test
 		' whatever was set before it.
 		Try
 			Me.Title = "My Avalon Child Pane"
-			Me.IconSource = TryCast(ISC.ConvertFromInvariantString("pack://application:,,/Images/add.png"), ImageSource)
+			Me.IconSource = TryCast(ISC.ConvertFromInvariantString("pack://application:,,,/ExportToIXVIVANIpp.Presentation;component/Images/add.png"), ImageSource)
 			Me.CanClose = False
 
 		Catch ex As Exception
