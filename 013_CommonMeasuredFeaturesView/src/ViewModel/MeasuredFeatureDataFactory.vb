@@ -119,7 +119,7 @@ Public NotInheritable Class MeasuredFeatureDataFactory
                                                                                   Nothing)
 
             'Define PROPERTY's GET method (getProperty)
-            Dim getPropertyBuilder As MethodBuilder = myTypeBuilder.DefineMethod("Get",
+            Dim getPropertyBuilder As MethodBuilder = myTypeBuilder.DefineMethod("get_" & sReplace,
                                                                                  getSetAttributes,
                                                                                  t,
                                                                                  Type.EmptyTypes)
@@ -131,7 +131,7 @@ Public NotInheritable Class MeasuredFeatureDataFactory
             getIL.Emit(OpCodes.Ret)
 
             'Define PROPERTY's SET method (setProperty)
-            Dim setPropertyBuilder As MethodBuilder = myTypeBuilder.DefineMethod("Set",
+            Dim setPropertyBuilder As MethodBuilder = myTypeBuilder.DefineMethod("set_" & sReplace,
                                                                                  getSetAttributes, Nothing,
                                                                                  New Type() {t})
 
