@@ -426,7 +426,7 @@ Public Class AvalonDockLayoutViewModel
                                 ' creates one.
                                 SaveDockingManagerLayout(msg.LayoutXmlString, fd.FileName)
 
-                                Debugger.Break()
+                                If Debugger.IsAttached Then Debugger.Break()
 
                             End If ' fd.ShowDialog
 
@@ -590,7 +590,7 @@ Public Class AvalonDockLayoutViewModel
 
                              WeakReferenceMessenger.Default.Send(msgLoad)
 
-                             Debugger.Break()
+                             If Debugger.IsAttached Then Debugger.Break()
                          Catch ex As Exception
 
                              Throw
@@ -679,10 +679,8 @@ Public Class AvalonDockLayoutViewModel
                             LoadDockingManagerLayout(fiLayoutFile.FullName)
 
                         Catch ex As Exception
-                            System.Windows.MessageBox.Show(ex.Message, sMessageHeader, MessageBoxButton.OK, MessageBoxImage.Warning)
-
-                        Finally
                             mParent.IsBusy = False
+                            System.Windows.MessageBox.Show(ex.Message, sMessageHeader, MessageBoxButton.OK, MessageBoxImage.Warning)
                         End Try
 
                     End Sub)
@@ -846,9 +844,10 @@ Public Class AvalonDockLayoutViewModel
                         ' Layout messages reach UI components, so delivery is marshalled to
                         ' the dispatcher. Background priority lets pending input and rendering
                         ' run first.
+                        Dim sLoadedXml As String = ant.Result
                         System.Windows.Application.Current.Dispatcher.BeginInvoke(
                             New Action(Sub()
-                                           Me.SendLayoutLoadMessage(ant.Result, _layoutFileName)
+                                           Me.SendLayoutLoadMessage(sLoadedXml, _layoutFileName)
                                        End Sub),
                             System.Windows.Threading.DispatcherPriority.Background)
 
