@@ -138,8 +138,8 @@ Namespace StatusBarViewModel
                 _CancellationTokenSource = value
                 _Cts = value
                 OnPropertyChanged("CancellationTokenSource")
-                ' Bindings to Cts and CanCancelOperation are only refreshed here, when a new
-                ' source is assigned. Calling Cancel() on the current source raises nothing.
+                ' Bindings to Cts are only refreshed here, when a new source is assigned.
+                ' The cancel command also refreshes CanCancelOperation after Cancel().
                 OnPropertyChanged("Cts")
                 OnPropertyChanged("CanCancelOperation")
             End Set
@@ -413,6 +413,7 @@ Namespace StatusBarViewModel
                 ' With no source this does nothing, but the UI below is still reset. Callbacks
                 ' registered on the token run synchronously inside Cancel().
                 CancellationTokenSource?.Cancel()
+                OnPropertyChanged("CanCancelOperation")
                 ' Recorded after all synchronously registered callbacks have returned.
                 ClsCancelDiagnostics.Mark($"CancellationTokenSource.Cancel() returned")
                 Trace.WriteLine("User requested cancellation via StatusBar")
