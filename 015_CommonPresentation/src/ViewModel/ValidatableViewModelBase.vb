@@ -67,10 +67,10 @@ Namespace ViewModel
 
             context.MemberName = propertyName
 
-            ' value must not be Nothing, since ToString is called on it. An empty value is checked
+            ' A Nothing or empty value is checked
             ' only against data annotation attributes. A non-empty value is checked only for
             ' existence, and attributes are skipped.
-            If String.IsNullOrEmpty(value.ToString) Then
+            If value Is Nothing OrElse String.IsNullOrEmpty(value.ToString) Then
                 ' Dieser Teil war schlicht FALSCH! 'TryValidateProperty' prüft auf Attribute, aber 'FileInfo.Exists' kümmert die gar nicht.
                 ' TryValidateProperty prüft, ob eine Eigenschaft bestimmte Kriterien erfüllt, die zuvor mit Datenkommentaren definiert wurden. 
                 ' Wenn du eine Eigenschaft im Modell mit Datenkommentaren wie [Required](https://msdn.microsoft.com/de-de/library/system.componentmodel.dataannotations.requiredattribute.aspx) dekorierst, prüft TryValidateProperty, ob dieses Kriterium erfüllt ist. 
