@@ -326,6 +326,7 @@ Public NotInheritable Class PropertyEntryCollection
         Next
         ' Display names and categories drive both search and grouping, so the list is rebuilt
         ' after relocalizing.
+        Sort()
         Refilter()
     End Sub
 
