@@ -120,9 +120,9 @@ Public Class ClsEinlesenBMWCSV
                                 AllCSVFeatures.allOPRCommands.Add(opr)
                                 AllCSVFeatures.AllCSVFeaturesAndOperations.Add(opr)
                                 NewEntry = opr
-                                ' An operation that needs two operands but got one is still added.
+                                ' An operation that needs two operands but got fewer is still added.
                                 ' It is marked incomplete, and an error status is raised for it.
-                                If opr.RequiresTwoOperands AndAlso opr.Features.Count = 1 Then
+                                If opr.RequiresTwoOperands AndAlso opr.Features.Count < 2 Then
                                     opr.IsIncompletelyDefined = True
                                     Dim aStatusFeature As New ClsStatusFeature(aCSVFeature,
                                                                                ENUM_STATUS.STATUS_ERROR, ENUM_STATUS_TYPE.STATUS_REFERENCEFEATURE_MISSING,
@@ -146,6 +146,7 @@ Public Class ClsEinlesenBMWCSV
                     End If
                 End If
             Next
+            CSVRet = True
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, proc, MessageBoxButton.OK, MessageBoxImage.Exclamation)
