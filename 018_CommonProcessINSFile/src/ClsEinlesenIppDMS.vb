@@ -108,6 +108,10 @@ Class ClsEinlesenIppDMS
                 Next
 
                 For i = 0 To (IPEList.Length - 1) Step 1
+                    If _cancellationToken.IsCancellationRequested Then
+                        Exit Function
+                    End If
+
                     Dim xIPE As IppDMSServiceLibraryNS.IppDmsNS.IPE = IPEList(i)
 
                     ' Geometric IPEs are stored as they are, while groups are wrapped in IPEGroup
