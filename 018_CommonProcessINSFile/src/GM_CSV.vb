@@ -74,6 +74,7 @@ Module GM_CSV
                     End If
                 End If
             Next
+            Einlesen = True
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Module GM_CSV - Einlesen()", MessageBoxButton.OK, MessageBoxImage.Warning)
