@@ -82,7 +82,7 @@ Module Generic_CSV
                     ' Blank or whitespace-only lines are skipped without any status entry.
                     If Not String.IsNullOrWhiteSpace(al.Item(i)) Then
                         With AllCSVFeatures
-                            Feature_Fields = al.Item(i).Split(","c)
+                            Feature_Fields = al.Item(i).Split(ChrSeparator)
                             CSVFeature = Fill_Dictionary(Header_Fields, Feature_Fields, AllCSVFeatures)
 
                             If CSVFeature IsNot Nothing Then
@@ -97,6 +97,8 @@ Module Generic_CSV
 
                 End If
             Next
+
+            Einlesen = True
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Module Generic_CSV - Einlesen()", MessageBoxButton.OK, MessageBoxImage.Warning)
