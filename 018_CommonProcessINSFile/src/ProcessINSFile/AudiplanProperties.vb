@@ -18,7 +18,7 @@ Namespace ProcessINSFile
         Protected _bAusrichtung As Boolean = False
         Protected _sNameAusrichtung As String = "PCS"
         Protected _sRPSKennung As String = "RPS"
-        Protected _iIterationen As Integer
+        Protected _iIterationen As Integer = 5
         Protected _dToleranz As Double = 0.02
         Protected _dZielradius As Double = 2.5
         Protected _dSuchabstand As Double = 1.0
@@ -276,7 +276,7 @@ Namespace ProcessINSFile
 
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-        <DisplayName("Displayname_ElementtypErkennung_Kreis")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_Kreis")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_Kreis")> _
         Public Property KreisErkennung() As String
@@ -289,7 +289,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-        <DisplayName("Displayname_ElementtypErkennung_Langloch")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_Langloch")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_Langloch")> _
         Public Property LanglochErkennung() As String
@@ -302,7 +302,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-       <DisplayName("Displayname_ElementtypErkennung_Rechteckloch")> _
+       <LocDisplayname("Displayname_ElementtypErkennung_Rechteckloch")> _
        <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
        <LocDescription("Description_ElementtypErkennung_Rechteckloch")> _
         Public Property RechtecklochErkennung() As String
@@ -316,7 +316,7 @@ Namespace ProcessINSFile
 
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-        <DisplayName("Displayname_ElementtypErkennung_NEck")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_NEck")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_NEck")> _
         Public Property NEckErkennung() As String
@@ -329,7 +329,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-        <DisplayName("Displayname_ElementtypErkennung_Kugel")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_Kugel")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_Kugel")> _
         Public Property KugelErkennung() As String
@@ -342,7 +342,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-       <DisplayName("Displayname_ElementtypErkennung_Beschnitt")> _
+       <LocDisplayname("Displayname_ElementtypErkennung_Beschnitt")> _
        <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
        <LocDescription("Description_ElementtypErkennung_Beschnitt")> _
         Public Property BeschnittErkennung() As String
@@ -355,7 +355,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("CategoryAttribute_ElementtypErkennung")> _
-        <DisplayName("Displayname_ElementtypErkennung_ElementName")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_ElementName")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_ElementName")> _
         Public Property ElementName() As String
@@ -427,7 +427,7 @@ Namespace ProcessINSFile
 
         'Punkterkennung von R-Messungen
         <LocCategory("Category_RMeas")> _
-          <DisplayName("Displayname_ElementtypErkennung_FPunkt")> _
+          <LocDisplayname("Displayname_ElementtypErkennung_FPunkt")> _
           <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
           <LocDescription("Description_ElementtypErkennung_FPunkt")> _
           Public Property FPunktErkennung() As String
@@ -440,7 +440,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("Category_RMeas")> _
-          <DisplayName("Displayname_ElementtypErkennung_GPunkt")> _
+          <LocDisplayname("Displayname_ElementtypErkennung_GPunkt")> _
           <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
           <LocDescription("Description_ElementtypErkennung_GPunkt")> _
           Public Property GPunktErkennung() As String
@@ -454,7 +454,7 @@ Namespace ProcessINSFile
 
 
         <LocCategory("Category_RMeas")> _
-        <DisplayName("Displayname_ElementtypErkennung_VPunkt")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_VPunkt")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_VPunkt")> _
         Public Property VPunktErkennung() As String
@@ -467,7 +467,7 @@ Namespace ProcessINSFile
         End Property
 
         <LocCategory("Category_RMeas")> _
-          <DisplayName("Displayname_ElementtypErkennung_CornerPunkt")> _
+          <LocDisplayname("Displayname_ElementtypErkennung_CornerPunkt")> _
           <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
           <LocDescription("Description_ElementtypErkennung_CornerPunkt")> _
           Public Property CornerPunktErkennung() As String
@@ -481,7 +481,7 @@ Namespace ProcessINSFile
 
 
         <LocCategory("Category_RMeas")> _
-        <DisplayName("Displayname_ElementtypErkennung_BA-Punkt")> _
+        <LocDisplayname("Displayname_ElementtypErkennung_BA-Punkt")> _
         <Browsable(True), [ReadOnly](False), Bindable(False), DesignOnly(False)> _
         <LocDescription("Description_ElementtypErkennung_BA-Punkt")> _
         Public Property BAPunktErkennung() As String
@@ -595,9 +595,10 @@ Namespace ProcessINSFile
         Public Shared Function XMLDeserializeFromFile(Dateiname As String) As AudiplanProperties
 
             Dim locSerclass As New System.Xml.Serialization.XmlSerializer(GetType(AudiplanProperties))
-            Dim locStreamReader As StreamReader = New StreamReader(Dateiname)
+            Using locStreamReader As StreamReader = New StreamReader(Dateiname)
 
-            Return DirectCast(locSerclass.Deserialize(locStreamReader), AudiplanProperties)
+                Return DirectCast(locSerclass.Deserialize(locStreamReader), AudiplanProperties)
+            End Using
 
         End Function
 
