@@ -292,10 +292,9 @@ Namespace ProcessINSFile
                         CM_VWFeatureInPCD.CM_TransOffset_AlignCmds.Add(_TransOffset_AlignCmd)
 
 
-                    ElseIf NumberOfRotTrans = 0 AndAlso NumberOfTrans = 3 AndAlso NumberOfOrigin >= 0 AndAlso NumberOfRotate = 0 AndAlso NumberOfLevel = 0 Then
-                        ' Three translations match whatever the origin count is. If the first
-                        ' command is then not a nominal shift, the type stays NONE, because the
-                        ' later branches are not tried.
+                    ElseIf NumberOfRotTrans = 0 AndAlso NumberOfTrans = 3 AndAlso NumberOfOrigin >= 0 AndAlso NumberOfRotate = 0 AndAlso NumberOfLevel = 0 AndAlso VerifyAlignment.IsNominalShiftAlignment(Me.Item(0)) Then
+                        ' Three translations match whatever the origin count is, but only when the
+                        ' first command is a nominal shift; otherwise the later branches are tried.
                         If VerifyAlignment.IsNominalShiftAlignment(Me.Item(0)) Then
                             _AlignmentType = ENUM_ALGN_TYPE.IS_NOMINAL_SHIFT
                             ' Only one nominal shift is kept, so a later block replaces an earlier
