@@ -461,10 +461,10 @@ Namespace ProcessINSFile
                 ' End - 07.09.2015
 
             Catch ex As Exception
-                ' A failure anywhere above is reported only as a warning. The caller still
-                ' receives an object, possibly without END_ALIGN, without reference IDs, or not
-                ' inserted into the lists.
+                ' A failure anywhere above is reported as a warning and then passed on to the
+                ' caller, which does not receive a half-built object.
                 MessageBox.Show(ex.Message, "ChangeManager_RotateOffset_AlignCmd - Sub New()", MessageBoxButton.OK, MessageBoxImage.Warning)
+                Throw
             End Try
         End Sub
 
