@@ -87,6 +87,7 @@ Namespace ProcessINSFile
                         sCSVInputLine = sAsciiString.Substring(6, sAsciiString.Length - 6).Trim()
 
                         If sCSVInputLine.Contains("OPR") Then
+                            sCSVInputLine = String.Empty
                             Continue For
                         End If
 
@@ -151,8 +152,9 @@ Namespace ProcessINSFile
                 Dim Comments As PCDLRN.Comment = PCDCmd.CommentCommand
 
 
+                Dim iLine As Integer = 0
                 For Each CSVInputLine As String In _CSVInputLines
-                    Dim iLine As Integer = _CSVInputLines.IndexOf(CSVInputLine) + 1
+                    iLine += 1
 
                     Comments.SetLine(iLine, SharedStrings.CSVFidesLineIndicator & " " & CSVInputLine)
 
@@ -161,6 +163,7 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "ChangeManager_CommentCmdClass  - UpdateFidesComment()", MessageBoxButton.OK, MessageBoxImage.Warning)
+                UpdateFidesComment = False
             End Try
         End Function
 
