@@ -303,7 +303,7 @@ Namespace ProcessINSFile
 
           ' The first step whose header ID matches is returned, so a later step with the same ID
           ' is never found. Nothing is returned when no step matches.
-          If String.Equals(sAlignmentID, _DimCmd.PCDCmd.ID) Then
+          If _DimCmd.PCDCmd IsNot Nothing AndAlso String.Equals(sAlignmentID, _DimCmd.PCDCmd.ID) Then
             _AlignCmd = _DimCmd
             Exit For
           End If
