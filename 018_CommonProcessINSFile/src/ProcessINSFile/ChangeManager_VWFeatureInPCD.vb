@@ -518,15 +518,15 @@ Namespace ProcessINSFile
         ''' <remarks></remarks>
         Public Function RefreshVWFeature() As Boolean
             Dim bIsOK As Boolean = False
-            ' Declared outside the loop and never reset. An alignment that has no predecessor, or
-            ' whose type is not handled, is still checked below against the predecessor found for
-            ' an earlier alignment.
+            ' Reset for every command, so the chain check below only runs for an alignment whose
+            ' own predecessor was found in this pass.
             Dim FirstOffAlgnCmd As ChangeManager_AlignCmd = Nothing
             Try
 
                 For Each cmd As IChangeManagerCommand In Me
 
                     Dim AlignCmd As ChangeManager_AlignCmd = TryCast(cmd, ChangeManager_AlignCmd)
+                    FirstOffAlgnCmd = Nothing
                     Dim FeatCmd As ChangeManager_FeatCmd = TryCast(cmd, ChangeManager_FeatCmd)
                     Dim MoveCmd As ChangeManager_Move = TryCast(cmd, ChangeManager_Move)
                     If AlignCmd IsNot Nothing Then
@@ -588,14 +588,14 @@ Namespace ProcessINSFile
 
                                 End If
                                 Exit Select
-                            ' Nominal shift alignments are neither compared nor repaired, but the
-                            ' chain check below still runs for them.
+                            ' Nominal shift alignments are neither compared nor repaired, and the
+                            ' chain check below does not run for them.
                             Case ENUM_ALGN_TYPE.IS_NOMINAL_SHIFT
                                 Exit Select
 
                             Case Else
-                                ' Unhandled types are only reported. The chain check and the
-                                ' redraw below still run.
+                                ' Unhandled types are only reported. The redraw below still
+                                ' runs.
                                 MessageBox.Show("Not yet supported AlignmentType: " & AlignCmd.AlignmentType.ToString, "ChangeManager_AlignCmds - RefreshVWFeature()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                         End Select
 
@@ -636,6 +636,7 @@ Namespace ProcessINSFile
                         MoveCmd.RestoreNominals()
                     End If
                 Next
+                bIsOK = True
             Catch ex As Exception
                 ' An exception stops the pass, and all remaining commands keep their state.
                 MessageBox.Show(ex.Message, "ChangeManager_VWFeatureCommands - RefreshVWFeature()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
