@@ -200,6 +200,7 @@ Namespace ProcessINSFile
                 End If
 
                 If Not String.IsNullOrEmpty(strStatus) Then
+                    returnValue = True
 
                     ' The axis is read only for secondary reference points and symmetry points.
                     If IsNebenRPS OrElse
