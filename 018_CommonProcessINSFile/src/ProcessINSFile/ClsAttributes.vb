@@ -156,10 +156,10 @@ Namespace ProcessINSFile
 
             Catch ex As Exception
 
-                ' Any exception ends the constructor here after the message box, and the object is
-                ' still returned. Every attribute the failing step had not reached keeps its
-                ' default of Nothing or False.
+                ' Any exception ends the constructor here after the message box and is passed on
+                ' to the caller, so no half-filled object is returned.
                 MessageBox.Show(ex.Message, METHODNAME, MessageBoxButton.OK, MessageBoxImage.Information)
+                Throw
 
             End Try
 
@@ -220,10 +220,10 @@ Namespace ProcessINSFile
         Public ReadOnly Property FunctionalMeasureDescription() As String
             Get
 
-                ' Unlike the constructor, this reads without a ContainsKey check, so it depends on
-                ' the row having the key. It also needs CSVFeature, which the parameterless
-                ' constructor leaves as Nothing.
-                Return CSVFeature.ImportDictionary.Item("IPEGroup.Function.FunctionalMeasure.Description")
+                ' Returns Nothing when the row lacks the key or when CSVFeature is Nothing, as the
+                ' parameterless constructor leaves it.
+                If CSVFeature Is Nothing Then Return Nothing
+                Return CSVFeature.Get_ValueFromDictionaryIfKeyExist("IPEGroup.Function.FunctionalMeasure.Description")
 
             End Get
         End Property
@@ -359,9 +359,9 @@ Namespace ProcessINSFile
 
             Get
 
-                ' Same as FunctionalMeasureDescription: no key check, and no CSVFeature on an
-                ' instance made with the parameterless constructor.
-                Return CSVFeature.ImportDictionary.Item("IPEGroup.Function.Bereich")
+                ' Returns Nothing when the row lacks the key. It still needs CSVFeature, which the
+                ' parameterless constructor leaves as Nothing.
+                Return CSVFeature.Get_ValueFromDictionaryIfKeyExist("IPEGroup.Function.Bereich")
 
             End Get
         End Property
@@ -543,6 +543,7 @@ Namespace ProcessINSFile
             Catch ex As Exception
 
                 MessageBox.Show(ex.Message, METHODNAME, MessageBoxButton.OK, MessageBoxImage.Information)
+                Throw
 
             End Try
 
