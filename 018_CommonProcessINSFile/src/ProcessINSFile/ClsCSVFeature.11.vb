@@ -63,8 +63,7 @@ Partial Public Class ClsCSVFeature
                         Is_TOLItem_3 = True
                         Is_TOLItem_5 = True
 
-                    ' 650 appears only in this list. On the defaults path below it is not listed
-                    ' and gets no entries.
+                    ' 650 is listed here and on the defaults path below.
                     Case CType(618, PCDLRN.OBTYPE), CType(619, PCDLRN.OBTYPE), CType(650, PCDLRN.OBTYPE), CType(651, PCDLRN.OBTYPE)
 
                         Is_TOLItem_1 = True
@@ -255,7 +254,7 @@ Partial Public Class ClsCSVFeature
                             Is_TOLItem_3 = True
                             Is_TOLItem_5 = True
 
-                        Case CType(618, PCDLRN.OBTYPE), CType(619, PCDLRN.OBTYPE), CType(651, PCDLRN.OBTYPE)
+                        Case CType(618, PCDLRN.OBTYPE), CType(619, PCDLRN.OBTYPE), CType(650, PCDLRN.OBTYPE), CType(651, PCDLRN.OBTYPE)
 
                             Is_TOLItem_1 = True
                             Is_TOLItem_2 = True
