@@ -198,6 +198,8 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
                     End If
             End Select
 
+            bRet = True
+
         Catch ex As Exception
             ' Errors are shown and not rethrown, so callers go on with whatever was already
             ' assigned.
@@ -243,6 +245,8 @@ Partial Public Class ClsCSVFeature : Implements ICloneable
 
             End If
 
+
+            bRet = True
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "ClsCSVFeature - Compute_TARGForTELRILIN_CUT_PT()", MessageBoxButton.OK, MessageBoxImage.Warning)
