@@ -37,7 +37,7 @@ Partial Public Class ClsCSVFeature
             If IsMarkedForFlipVector Then
                 ' The flip is done as text, by putting a minus sign in front of each unflipped
                 ' component.
-                IJK = $"-{IUnflipped},-{JUnflipped},-{KUnflipped}"
+                IJK = $"{FlipSign($"{IUnflipped}")},{FlipSign($"{JUnflipped}")},{FlipSign($"{KUnflipped}")}"
             End If
 
             Dim sKOMMON As String = $",{CSVFeatureName},{X},{Y},{Z},{IJK}"
@@ -66,8 +66,8 @@ Partial Public Class ClsCSVFeature
                         Next
                         ' Uses the moved point and form vector, then the feature's own I,J,K,
                         ' which the flip above never changes.
-                        sIPFeature = sIPFeature & $"EDGEPOINT,{CSVFeatureName},{P1.X.ToString("F3")},{P1.Y.ToString("F3")},{P1.Z.ToString("F3")}"
-                        sIPFeature = sIPFeature & $",{V1.I.ToString("F5")},{V1.J.ToString("F5")},{V1.K.ToString("F5")},{Me.I},{Me.J},{Me.K}{tmp};"
+                        sIPFeature = sIPFeature & $"EDGEPOINT,{CSVFeatureName},{P1.X.ToString("F3", System.Globalization.CultureInfo.InvariantCulture)},{P1.Y.ToString("F3", System.Globalization.CultureInfo.InvariantCulture)},{P1.Z.ToString("F3", System.Globalization.CultureInfo.InvariantCulture)}"
+                        sIPFeature = sIPFeature & $",{V1.I.ToString("F5", System.Globalization.CultureInfo.InvariantCulture)},{V1.J.ToString("F5", System.Globalization.CultureInfo.InvariantCulture)},{V1.K.ToString("F5", System.Globalization.CultureInfo.InvariantCulture)},{Me.I},{Me.J},{Me.K}{tmp};"
                     Case "TELRILIN_CORNER_PLN"
                         '//Alle Ebenen (z.B. Corner Plane gedreht) werden als generisches Feature geprüft
                         sIPFeature = $"GENCFEAT/PLANE{sKOMMON},1.00000,0.00000,0.00000,0.00000,0.00000,0.00000;"
@@ -122,7 +122,7 @@ Partial Public Class ClsCSVFeature
                         Case "TELRILIN_GA", "TELRILIN_GB", "TELRILIN_GD"
                             Dim tmpVec As PCDLRN.PointData = GetRotatedVectorForHexagon(Me, 30)
                             sIPFeature = $"{sIPFeature}POLYGON{sKOMMON},"
-                            sIPFeature = $"{sIPFeature}{tmpVec.I.ToString("F5")},{tmpVec.J.ToString("F5")},{tmpVec.K.ToString("F5")}"
+                            sIPFeature = $"{sIPFeature}{tmpVec.I.ToString("F5", System.Globalization.CultureInfo.InvariantCulture)},{tmpVec.J.ToString("F5", System.Globalization.CultureInfo.InvariantCulture)},{tmpVec.K.ToString("F5", System.Globalization.CultureInfo.InvariantCulture)}"
                             sIPFeature = $"{sIPFeature},{Var1},6{tmp};"
                         Case Else
                             ' Unlisted strategies return False without writing anything and
@@ -179,6 +179,11 @@ Partial Public Class ClsCSVFeature
         End Try
 
         Return Success
+    End Function
+
+    Private Shared Function FlipSign(value As String) As String
+        If value.StartsWith("-") Then Return value.Substring(1)
+        Return "-" & value
     End Function
 
 #End Region
