@@ -121,7 +121,7 @@ Partial Public Class ClsCSVFeature
                                     'Darf man die Extrapunkte auch erstellen mit "RMEAS / POINT, FA=F, 1, FA(RMEAS_ID)"
                                     After.Add("RMEAS / POINT, F(" & Me.CSVFeatureName & "), 1" & sRMEAS_ID)
                                 End If
-                                After.Add("   PTMEAS / (" & sTemp)
+                                After.Add("   PTMEAS / " & sTemp)
 
                                 After.Add("ENDMES")
 
@@ -411,9 +411,9 @@ Partial Public Class ClsCSVFeature
         Dim MethodeName As String = String.Format(CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, NameOf(GetEinstellpunktAchsenFromAlignmentCommand))
         Try
             ' The list is cleared first so that repeated calls do not accumulate axes.
-            RPSAlignmentFeature.AdjustAxisList.Clear()
+            RPSAlignmentFeature?.AdjustAxisList.Clear()
             Dim LevelAxis = Structures.Vektor3.GetPCDLevelAxisForVW(New Vektor3(I, J, K), False)
-            If AlnAxis.fx OrElse AlnAxis.fy OrElse AlnAxis.fz Then
+            If RPSAlignmentFeature IsNot Nothing AndAlso (AlnAxis.fx OrElse AlnAxis.fy OrElse AlnAxis.fz) Then
                 If AlnAxis.fx Then
                     RPSAlignmentFeature.AdjustAxisList.Add("X")
                 End If
