@@ -49,7 +49,7 @@ Namespace ProcessINSFile
 
                         If VerifyIf.IsFeatureWithTorlaRiaName(CSVFeatureName) Then
                             TorlaRiaIDAttributes = New oTorlaRiaIDAttributes(Me)
-                        Else
+                        ElseIf Debugger.IsAttached Then
                             Debugger.Break()
                         End If
 
@@ -312,7 +312,9 @@ Namespace ProcessINSFile
                 enc.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(bitmapImage))
                 enc.Save(outStream)
 
-                Return New System.Drawing.Bitmap(outStream)
+                Using streamBitmap = New System.Drawing.Bitmap(outStream)
+                    Return New System.Drawing.Bitmap(streamBitmap)
+                End Using
             End Using
         End Function
 
