@@ -88,7 +88,7 @@ Partial Public Class ClsCSVFeature
                         _csvfeature.PCDFeatureFeatureType = CType(540, PCDLRN.OBTYPE)
                         _csvfeature.PCDFeatureBitmapSourceUri = GlobalImageSourceUriClass.Const_Line
                     End If
-                    retSource = New System.Windows.Media.Imaging.BitmapImage(GlobalImageSourceUriClass.auto_line_feature)
+                    retSource = New System.Windows.Media.Imaging.BitmapImage(GlobalImageSourceUriClass.Const_Line)
                 Case "IPE_Angle"
                     If _csvfeature IsNot Nothing Then
                         _csvfeature.CSVFeatureType = _name
@@ -102,7 +102,7 @@ Partial Public Class ClsCSVFeature
                         _csvfeature.PCDFeatureFeatureType = CType(597, PCDLRN.OBTYPE)
                         _csvfeature.PCDFeatureBitmapSourceUri = GlobalImageSourceUriClass.const_set
                     End If
-                    retSource = New System.Windows.Media.Imaging.BitmapImage(GlobalImageSourceUriClass.auto_circle_feature)
+                    retSource = New System.Windows.Media.Imaging.BitmapImage(GlobalImageSourceUriClass.const_set)
                 Case "IPE_Form"
                     If _csvfeature IsNot Nothing Then
                         _csvfeature.CSVFeatureType = _name
@@ -317,11 +317,6 @@ Partial Public Class ClsCSVFeature
                     ' uses when the settings don't force XYZ. If no item passes, strWriteLine
                     ' stays empty and only blank lines are written.
                     If Not String.Equals(tolItem.OutputFlag, "0") Then
-                        ' The OUTPUT header is started by the first written item, so every TA(...)
-                        ' reference that follows belongs to this feature.
-                        If String.IsNullOrEmpty(strWriteLine) Then
-                            strWriteLine = "OUTPUT / FA(" & Me.CSVFeatureName & ")"
-                        End If
                         tolNumber = String.Empty
                         tolLine = String.Empty  'New Tolerance-Line.  --> PSP#1086
                         Select Case tolItem.Type
@@ -359,7 +354,14 @@ Partial Public Class ClsCSVFeature
                             Case "2"
                                 tolLine = "TOL_T_" & Me.CSVFeatureName
                                 tolNumber = tolNumber & "T(" & tolLine & ") = TOL / PROFP, " & tolItem.Lower & ", " & tolItem.Upper
+                            Case Else
+                                Continue For
                         End Select
+                        ' The OUTPUT header is started by the first written item, so every TA(...)
+                        ' reference that follows belongs to this feature.
+                        If String.IsNullOrEmpty(strWriteLine) Then
+                            strWriteLine = "OUTPUT / FA(" & Me.CSVFeatureName & ")"
+                        End If
                         SW.WriteLine(tolNumber)
                         ' Each tolerance is declared on its own line first and then referenced
                         ' here, so the OUTPUT line comes after all of its T(...) definitions.
