@@ -302,7 +302,7 @@ Namespace ProcessINSFile
                 End If
                 ' The sign is flipped and the result is written with seven decimals; "-0.1212121"
                 ' becomes "0.1212121" and "0.5" becomes "-0.5000000".
-                sStr = String.Format("{0:0.0000000}", -CDbl(sIJK))
+                sStr = String.Format(CultureInfo.InvariantCulture, "{0:0.0000000}", -Double.Parse(sIJK.Replace(",", "."), CultureInfo.InvariantCulture))
 
             Catch ex As Exception
 
