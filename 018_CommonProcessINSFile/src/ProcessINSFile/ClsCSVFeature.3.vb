@@ -51,7 +51,7 @@ Namespace ProcessINSFile
                 Dim VWMP As Common.ProcessINSFile.VWLochmessung.ClsVWLochMessung = mHitPattern.VWLochMessung
 
                 If VWMP.MP Is Nothing OrElse VWMP.MP.IsDoneLayoutMesspunkte = True Then
-                    If VWMP.MP.IsDoneGetHitsFromCAD = True Then
+                    If VWMP.MP IsNot Nothing AndAlso VWMP.MP.IsDoneGetHitsFromCAD = True Then
 
                     End If
                 End If
@@ -215,7 +215,7 @@ Namespace ProcessINSFile
                                     If CSVFeature.IsMarkedForFlipVector = False Then
                                         CSVFeature.MeasureDepth_LageErkennung = CSVFeature.MeasureDepth
                                     Else
-                                        CSVFeature.MeasureDepth = CSVFeature.MeasureDepth * -1
+                                        CSVFeature.MeasureDepth = -System.Math.Abs(CSVFeature.MeasureDepth)
                                         CSVFeature.MeasureDepth_LageErkennung = CSVFeature.MeasureDepth
                                     End If
                                 Else
