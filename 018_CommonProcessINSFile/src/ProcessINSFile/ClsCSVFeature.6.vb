@@ -729,8 +729,7 @@ Partial Public Class ClsCSVFeature
                 ' For an ESF, the item is addressed inside its container. The container is the OPR
                 ' name when the feature lies inside a contour point, otherwise the feature itself.
                 ' Name "P1" with OPR "K1" gives "K1.ITEM[P1]"; otherwise it gives "P1.ITEM[P1]".
-                ' Any exception is shown in a message box and whatever l_ID held is returned,
-                ' possibly an empty string.
+                ' Any exception is shown in a message box and then passed on to the caller.
                 If Me.IsWrittenAs IsNot Nothing AndAlso Me.IsWrittenAs.IsESF Then
                     If Me.IsMeasuredAsFeatureInsideAContourPoint Then
                         l_ID = Me.OPR.Name & ".ITEM[" & Me.CSVFeatureName & "]"
@@ -742,6 +741,7 @@ Partial Public Class ClsCSVFeature
                 End If
             Catch ex As Exception
                 System.Windows.MessageBox.Show(ex.Message, "ClsCSVFeature - IDFullNameInPP()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+                Throw
             End Try
             Return l_ID
         End Get
@@ -786,6 +786,7 @@ Partial Public Class ClsCSVFeature
 
             Catch ex As Exception
                 System.Windows.MessageBox.Show(ex.Message, "ClsCSVFeature - IDFullNameInPP()", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+                Throw
             End Try
             Return l_ID
         End Get
