@@ -195,7 +195,8 @@ Namespace ProcessINSFile
                                                 curCsvOPR.ParentCSV_SET = curSet
                                                 alreadyAdded = True
                                             Else
-                                                Sub_SaveSetAndCreateNewSetIfNotYetPresent(curCsvOPROrFeature, id, curSet, newListOfCsvFeatures)
+                                                curCsvOPR.ParentCSV_SET = curCsvOPROrFeature.ParentCSV_SET
+                                                Sub_SaveSetAndCreateNewSetIfNotYetPresent(curCsvOPR, id, curSet, newListOfCsvFeatures)
                                                 ' curSet is given to the OPR straight after the call
                                                 ' returns.
                                                 curCsvOPR.ParentCSV_SET = curSet
@@ -230,6 +231,13 @@ Namespace ProcessINSFile
                                     End Select
                                 End If
                             Next
+                            If Not alreadyAdded Then
+                                If curSet IsNot Nothing AndAlso curSet.OperationsOrFeatures.Count > 0 Then
+                                    newListOfCsvFeatures.Add(curSet)
+                                    curSet = New CSV_SET
+                                End If
+                                newListOfCsvFeatures.Add(curCsvOPR)
+                            End If
                         ' This list differs from the one in AssignFeaturesToOPRStatements. Types
                         ' missing here, such as the geometry types, DIST-C or TELRILIN_DIST-PT-PLN,
                         ' show the warning for every OPR of that type.

@@ -490,7 +490,7 @@ Partial Public Class ClsCSVFeatures
     ''' Stores the previous set once it has entries, then adds the feature to its own set. A set
     ''' already in the list is reused. The feature's ParentCSV_SET must not be Nothing.
     ''' </summary>
-    Private Sub Sub_SaveSetAndCreateNewSetIfNotYetPresent(curCSVFeature As ClsCSVFeature,
+    Private Sub Sub_SaveSetAndCreateNewSetIfNotYetPresent(curCSVFeature As Object,
                                                           ByRef PrevSetID As String,
                                                           ByRef Loc_Set As CSV_SET,
                                                           ArrayListBySets As ICSVFeatures)
