@@ -128,7 +128,7 @@ Namespace ProcessINSFile
                 Case 8
                     strategy016 = True
                 Case Else
-                    Stop
+                    Trace.WriteLine($"Unexpected number of pairs in TELRILIN_HOLE: {curOPR.NumberOfPairs}, OPR: {curOPR.Name}")
             End Select
 
             ' Starts empty so the sort and verify calls below always receive an array, even when
@@ -174,7 +174,13 @@ Namespace ProcessINSFile
 
             ' The strategy comes from the feature behind the TELRILIN_FORM_PT1 role, not from a feature
             ' named like the OPR as for holes.
-            Dim locFeature As ClsCSVFeature = FindCSVFeatureByName(curOPR.Pairs.FindPairByRoleName("TELRILIN_FORM_PT1").FeatureName)
+            Dim formPair = curOPR.Pairs.FindPairByRoleName("TELRILIN_FORM_PT1")
+
+            If formPair Is Nothing Then
+                Exit Sub
+            End If
+
+            Dim locFeature As ClsCSVFeature = FindCSVFeatureByName(formPair.FeatureName)
 
             If locFeature Is Nothing Then
                 Exit Sub
@@ -524,7 +530,7 @@ Namespace ProcessINSFile
                         locOPR.FeatureInExecutionOrder.RemoveAt(indexToRemove)
                     Next
 
-                Case "TELRILIN_HOLE", "TELRILIN_EDGE"
+                Case "TELRILIN_HOLE", "TELRILIN_EDGE", "TELRILIN_ZZ"
                     ' Nothing to do
 
                 Case Else
