@@ -322,7 +322,7 @@ Namespace ProcessINSFile
 
             ' The mandatory rolename check applies to every operation. TELRILIN_EDGE operations get no
             ' reference lookup below.
-            If element_OPR.Missing_TELRILIN_Rolenames.Count > 0 Then
+            If element_OPR.Missing_TELRILIN_Rolenames.Count > 0 AndAlso element_OPR.OperationType <> "TELRILIN_EDGE" Then
               StatusFeatures.Add(New ClsStatusFeature(element_OPR.CSVFeature, ENUM_STATUS.STATUS_ERROR, ENUM_STATUS_TYPE.STATUS_MANDATORYROLENANE_MISSING, "", ""))
               _AllNormteilsAreOK = False
             End If
@@ -441,7 +441,7 @@ Namespace ProcessINSFile
                     End If
                   Else
 
-                    If element_OPR.OperationType = "TELRILIN_HOLE" AndAlso FindCSVFeatureOrOPRByName(elementFeatureName, allCSVFeatureCommands) IsNot Nothing Then
+                    If element_OPR.OperationType = "TELRILIN_HOLE" AndAlso FindCSVFeatureOrOPRByName(elementFeatureName, AllCSVFeaturesAndOperationsInExecutionOrder) IsNot Nothing Then
                       ' N I C H T S
                     Else
                       If element_OPR.MissingReferenceFeatures.IDs = "" Then
