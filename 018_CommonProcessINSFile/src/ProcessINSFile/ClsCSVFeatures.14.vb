@@ -54,6 +54,7 @@ Namespace ProcessINSFile
                     pgb_Status.Value = i_Count
                     pgb_Status.ID_FeatOrPR = CurrentCSVFeatureOrOperation.ID
                     progress?.Report(pgb_Status)
+                    If cancellationToken.IsCancellationRequested Then Return False
 
                     ' Dispatch is by exact runtime type name. A type derived from CSV_OPR or
                     ' ClsCSVFeature matches neither case and is skipped.
@@ -122,6 +123,7 @@ Namespace ProcessINSFile
                     pgb_Status.ID_FeatOrPR = CurrentCSVFeatureOrOperation.ID
                     pgb_Status.Value = Index
                     progress?.Report(pgb_Status)
+                    If cancellationToken.IsCancellationRequested Then Return False
 
                     Select Case CurrentCSVFeatureOrOperation.GetType.Name
                         Case NameOf(CSV_OPR)
@@ -255,6 +257,7 @@ Namespace ProcessINSFile
                         }
 
                     For Each _CSVFeature As ICSVFeature In _ICSVFeatureToExamine
+                        If cancellationToken.IsCancellationRequested Then Return False
                         pgb_Status.ID_FeatOrPR = _CSVFeature.ID
 
                         Select Case _CSVFeature.GetType.Name
@@ -420,6 +423,7 @@ Namespace ProcessINSFile
                     Return False
                 End If
             Catch ex As Exception
+                Verify_ThatAllNormteileArePresentNew = False
                 MessageBox.Show(ex.Message, METHODE_NAME, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
         End Function
@@ -451,6 +455,7 @@ Namespace ProcessINSFile
                     pgb_Status.Value = i_Count
                     pgb_Status.ID_FeatOrPR = CurrentCSVFeatureOrOperation.ID
                     progress?.Report(pgb_Status)
+                    If cancellationToken.IsCancellationRequested Then Return False
 
                     Select Case CurrentCSVFeatureOrOperation.GetType.Name
                         Case NameOf(CSV_OPR)
@@ -467,8 +472,8 @@ Namespace ProcessINSFile
 
                 Return Verify_ThatAllDimensionOperationsHaveSupportedERule
             Catch ex As Exception
-                ' After an exception the function returns the value reached so far, which is True
-                ' if no match was found before it.
+                ' After an exception the function returns False.
+                Verify_ThatAllDimensionOperationsHaveSupportedERule = False
                 MessageBox.Show(ex.Message, METHODE_NAME, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
         End Function
@@ -602,8 +607,7 @@ Namespace ProcessINSFile
                 Dim ve_i As New Vektor3(ToDouble(Plane.I), ToDouble(Plane.J), ToDouble(Plane.K))
                 Dim pl_Section As New Global.Common.Math.SOLLETIX.Plane(po_1, ve_i, "")
                 ' The result is True as soon as the plane is built. Points outside the tolerance
-                ' are only traced and never make it False; only an exception before this line
-                ' leaves the result False.
+                ' are only traced and never make it False; an exception leaves the result False.
                 Verify_ThatAllPointsLayInSectionCutPlane = True
 
                 For Each CSVF As ClsCSVFeature In FeaturesInExecutionOrder
@@ -630,6 +634,7 @@ Namespace ProcessINSFile
                 Next
 
             Catch ex As Exception
+                Verify_ThatAllPointsLayInSectionCutPlane = False
                 MessageBox.Show(ex.Message, "ClsCSVFeatures - Verify_ThatAllPointsLayInSectionCutPlane", MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
         End Function
