@@ -861,7 +861,7 @@ Namespace ProcessINSFile
 
 
                         xx = 0
-                        locStatusBarObject.PGBMaximum = allesCSVTG.Count
+                        locStatusBarObject.PGBMaximum = LokaleListe.Count
                         locStatusBarObject.Message = "Assigning MST items"
 
                         For Each tmpcsvFeature As ClsCSVFeature In LokaleListe
@@ -990,12 +990,12 @@ Namespace ProcessINSFile
 
                             If foundTXT.Items.Count > 0 AndAlso CSVSettings.Firma = ENUM_COMPANIES.Valvivia_Ingolstadt Then
 
-                                ' The feature name is used as a regex pattern as it stands, so
-                                ' characters such as '.' keep their pattern meaning. If no item
+                                ' The feature name is escaped, so characters such as '.' are
+                                ' matched literally. If no item
                                 ' matches, the name is prefixed to the first item of the shared
                                 ' TXT object, and every later feature linked to that TXT sees the
                                 ' changed item.
-                                Dim mpPattern = "MP " & tmpcsvFeature.CSVFeatureName
+                                Dim mpPattern = "MP " & System.Text.RegularExpressions.Regex.Escape(tmpcsvFeature.CSVFeatureName)
                                 Dim regex = New Regex(mpPattern)
                                 Dim _foundPat = False
 
