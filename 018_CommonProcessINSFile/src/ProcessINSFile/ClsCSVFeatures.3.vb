@@ -438,12 +438,12 @@ Partial Public Class ClsCSVFeatures
                 ' Negated values are written with invariant formatting and padded to the original
                 ' column width, so the columns stay aligned. For example, "  123.45" in an
                 ' 8-character column becomes " -123.45". PadLeft never shortens a longer value.
-                curMirroredFeature.Y = (-1.0 * CDbl(locCSVFeature.Y)).ToString("0.00", CultureInfo.InvariantCulture).PadLeft(sCSVRowOUT(3).Length)
-                curMirroredFeature.J = (-1.0 * CDbl(locCSVFeature.J)).ToString("0.000", CultureInfo.InvariantCulture).PadLeft(sCSVRowOUT(6).Length)
+                curMirroredFeature.Y = (-1.0 * Double.Parse(locCSVFeature.Y, CultureInfo.InvariantCulture)).ToString("0.00", CultureInfo.InvariantCulture).PadLeft(sCSVRowOUT(3).Length)
+                curMirroredFeature.J = (-1.0 * Double.Parse(locCSVFeature.J, CultureInfo.InvariantCulture)).ToString("0.000", CultureInfo.InvariantCulture).PadLeft(sCSVRowOUT(6).Length)
                 ' Only J1 is read from the output row itself, and it is negated only when that
                 ' column is not empty.
                 If Not String.IsNullOrEmpty(sCSVRowOUT(12)) Then
-                    curMirroredFeature.J1 = (-1.0 * CDbl(sCSVRowOUT(12))).ToString("0.000", CultureInfo.InvariantCulture).PadLeft(sCSVRowOUT(12).Length)
+                    curMirroredFeature.J1 = (-1.0 * Double.Parse(sCSVRowOUT(12), CultureInfo.InvariantCulture)).ToString("0.000", CultureInfo.InvariantCulture).PadLeft(sCSVRowOUT(12).Length)
                 End If
                 'construct the mirrored row 
                 sCSVRowOUT(1) = curMirroredFeature.CSVFeatureName
@@ -668,12 +668,12 @@ Partial Public Class ClsCSVFeatures
 
                                 Dim DependentFeature As ClsCSVFeature = Nothing
                                 If DictionaryCSVFeatures.TryGetValue(IPEid, DependentFeature) Then
+                                    'Check if the dependent feature has also a dependent feature and add it then to the list
+                                    CreateFeatureListInExecutionOrderRecursive(MainIppDmsFeature, DependentFeature, _IppDmsPlan, DictionaryCSVFeatures, ListOfFeaturesAndOPRinPPOrder)
+
                                     If ListOfFeaturesAndOPRinPPOrder.IndexOf(DependentFeature) = -1 Then
                                         ListOfFeaturesAndOPRinPPOrder.Add(DependentFeature)
                                     End If
-
-                                    'Check if the dependent feature has also a dependent feature and add it then to the list
-                                    CreateFeatureListInExecutionOrderRecursive(MainIppDmsFeature, DependentFeature, _IppDmsPlan, DictionaryCSVFeatures, ListOfFeaturesAndOPRinPPOrder)
 
                                     'Also the dependent list of this feature has to be added here. At first copy the dependent features of the new feature,
                                     'then add the new feature to this list
