@@ -43,11 +43,11 @@ Namespace ProcessINSFile
                         ' Operations are ICSVFeature but not ClsCSVFeature, so TryCast returns
                         ' Nothing for them and they are added directly.
                         Dim oCSVFeature As ClsCSVFeature = TryCast(oFeature, ClsCSVFeature)
+                        locListOfFeaturesAndOPRinPPOrder.Add(oFeature)
+                        oFeature.IsWrittenAlready = True
                         If oCSVFeature IsNot Nothing AndAlso oCSVFeature.IsSymmetriepunktFeature Then
                             Add_SYMFeatureToSortedListRecursive(locListOfFeaturesAndOPRinPPOrder, locAllCSVFeaturesAndOperationsInExecutionOrder, CType(oFeature, ClsCSVFeature))
                         End If
-                        locListOfFeaturesAndOPRinPPOrder.Add(oFeature)
-                        oFeature.IsWrittenAlready = True
                     End If
                 End If
             Catch ex As Exception
@@ -262,7 +262,7 @@ Namespace ProcessINSFile
         Private Function FindCSVByRegex(locCSV As ClsCSVFeature) As Boolean
             Dim oRegex As New Regex(i_IDToFind)
             Dim bFound As Boolean
-            If locCSV.CSVFeatureName = i_IDToFind Then
+            If oRegex.IsMatch(If(locCSV.CSVFeatureName, String.Empty)) Then
                 bFound = True
             Else
                 bFound = False
