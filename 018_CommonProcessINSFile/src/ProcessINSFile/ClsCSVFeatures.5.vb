@@ -135,7 +135,7 @@ Namespace ProcessINSFile
                                 Case "SET"
                                     'Settings of File
                                     'Fehlermeldung
-                                    MyNotSupportedCommands.Add(New oNotSupportedCommand(i, "WIN", tZeilenString))
+                                    MyNotSupportedCommands.Add(New oNotSupportedCommand(i, tTerms(0).Trim, tZeilenString))
                                 ' Tolerances and group names are copied unchanged, with no
                                 ' mirrored line.
                                 Case "TOL"
@@ -145,7 +145,7 @@ Namespace ProcessINSFile
                                     ' GruppenName
                                     List_WithAlsoTheLeftFeatures.Add(tZeilenString)
                                 Case "TXT"
-                                    MyNotSupportedCommands.Add(New oNotSupportedCommand(i, "WIN", tZeilenString))
+                                    MyNotSupportedCommands.Add(New oNotSupportedCommand(i, tTerms(0).Trim, tZeilenString))
                                 Case "WIN"
                                     MyNotSupportedCommands.Add(New oNotSupportedCommand(i, "WIN", tZeilenString))
                                 Case "OPR"
@@ -197,7 +197,7 @@ Namespace ProcessINSFile
                                                     Continue For
                                                 End If
 
-                                                If tTerm_4.StartsWith("R") AndAlso String.Equals(tTerm_4, tTerm_4) Then
+                                                If tTerm_4.StartsWith("R") AndAlso String.Equals(tTerm_4, tTerm_5) Then
                                                     Dim tTerm_5_Neu As String
                                                     Dim tPitchNewLine As String
 
