@@ -426,6 +426,9 @@ Namespace ProcessINSFile
                 ' Timing is logged only when all steps completed, never after a cancel.
                 Trace.WriteLine($"Time for Function {NameOf(Create_TheExecutionOrderedLists)}: {sw.Elapsed:mm\:ss\.fff}")
 
+            Catch ex As OperationCanceledException
+                ' A cancel in the final ordering ends the build like a cancelled step, without a warning.
+                Trace.WriteLine($"{curMethod} - Cancellation requested")
             Catch ex As Exception
                 ' Any exception from a step ends the build with a warning and leaves the list as
                 ' far as it got.

@@ -51,8 +51,10 @@ Partial Public Class ClsCSVFeatures
 			' itself, and a TELRILIN_ZZ feature's reference point goes in before the ZZ feature.
 			For Each oICSVFeature As ICSVFeature In AllCSVFeaturesAndOperationsInExecutionOrder
 
-				If progress IsNot Nothing Then progress.Report(ProgressInfo)
+				token.ThrowIfCancellationRequested()
 				myCurrentFeatureIndex += 1
+				ProgressInfo.Value = myCurrentFeatureIndex
+				If progress IsNot Nothing Then progress.Report(ProgressInfo)
 
 				CurFeatureID = oICSVFeature.ID
 
@@ -247,7 +249,7 @@ Partial Public Class ClsCSVFeatures
 												' whose name equals the uid is also marked and
 												' linked to this ZZ feature.
 												For Each oCSVFeat As ClsCSVFeature In oCSVOPR.FeatureInExecutionOrder
-													If String.Equals(uid, oCSVFeat.CSVFeatureName) Then
+													If oCSVFeat IsNot Nothing AndAlso String.Equals(uid, oCSVFeat.CSVFeatureName) Then
 														oCSVFeat.IsReferencedByZZ = True
 														oCSVFeat.ReferencedZZCSVFeatures.Add(oCSVFeature)
 													End If
@@ -274,6 +276,8 @@ Partial Public Class ClsCSVFeatures
 
 			Next
 
+		Catch ex As OperationCanceledException
+			Throw
 		Catch ex As Exception
 			Dim strMsg As String = $"{ex.Message}{NewLine}{NewLine}Feature ID = {CurFeatureID}"
 			Dim oMessage As New SentMessagboxMessage With {
@@ -337,6 +341,7 @@ Partial Public Class ClsCSVFeatures
 
 				CurFeatureID = oICSVFeature.ID
 
+				ProgressInfo.Value = myCurrentFeatureIndex
 				If progress IsNot Nothing Then progress.Report(ProgressInfo)
 
 
