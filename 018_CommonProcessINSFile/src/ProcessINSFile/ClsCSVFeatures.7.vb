@@ -289,7 +289,7 @@ processTheDIST:
                 ' A count of 0, or an empty count field, skips the loop but still returns True.
                 ' For a count of 3, the names come from fields 4, 5 and 6.
                 For rr As Integer = 1 To CInt(curOPR.NumberOfFeatures)
-                    If CSVFields.Length >= 4 + rr Then
+                    If CSVFields.Length >= 4 + rr + If(curOPR.OperationType = "TELRILIN_PROFILE" OrElse curOPR.OperationType = "TELRILIN_POS_SQUARE", 1, 0) Then
                         Dim sFeatureName As String = CSVFields(4 + rr - 1)
                         Select Case curOPR.OperationType
                             Case "TELRILIN_PROFILE", "TELRILIN_POS_SQUARE"
