@@ -260,42 +260,49 @@ Namespace ProcessINSFile
         ''' Rewrites the file in place with every control character removed from each line. Line
         ''' breaks survive because ReadLine strips them and WriteLine adds new ones. Tabs are
         ''' control characters and are dropped, so "A&lt;tab&gt;B" becomes "AB" and tab-separated
-        ''' columns run together. Both streams use the default UTF-8 encoding, unlike the code page
-        ''' 1252 read in Einlesen_DerStringListAusDatei.
+        ''' columns run together. Both streams use code page 1252, like the read in
+        ''' Einlesen_DerStringListAusDatei.
         ''' </summary>
         Public Shared Sub SubCleanCSVDatei(sFile As String)
-            ' stream file
-            Dim fs As New FileStream(sFile, FileMode.Open, FileAccess.Read)
-            ' reader text
-            Dim sr As New StreamReader(fs)
+            ' Code page 1252 needs the CodePagesEncodingProvider, as in Einlesen_DerStringListAusDatei.
+            Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
+            Dim codePageEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
             ' temp file
             Dim sFile2 As String = sFile & "_tmp"
-            ' A leftover temp file is removed so that FileMode.CreateNew below does not fail.
-            ' Errors here are ignored; if the file still exists, CreateNew then throws.
-            Try
-                File.Delete(sFile2)
-            Catch
-            End Try
-            ' writer text
-            Dim fs2 As New FileStream(sFile2, FileMode.CreateNew, FileAccess.Write)
-            ' writer stream
-            Dim sw As New StreamWriter(fs2)
-            Do Until (sr.EndOfStream)
-                Dim sLine As String = sr.ReadLine
-                Dim sNewLine As String = ""
-                ' find sonder charactere
-                For Each iChar As Char In sLine
-                    If Not Char.IsControl(iChar) Then sNewLine &= CStr(iChar)
-                Next
-                ' write newline
-                sw.WriteLine(sNewLine)
-            Loop
-            ' The readers and writers must be closed before the delete and move, because those
-            ' need the file handles released.
-            sr.Close()
-            fs.Close()
-            sw.Close()
-            fs2.Close()
+            ' stream file
+            Using fs As New FileStream(sFile, FileMode.Open, FileAccess.Read)
+                ' reader text
+                Using sr As New StreamReader(fs, codePageEncoding, True)
+                    ' A leftover temp file is removed so that FileMode.CreateNew below does not fail.
+                    ' Errors here are ignored; if the file still exists, CreateNew then throws.
+                    Try
+                        File.Delete(sFile2)
+                    Catch
+                    End Try
+                    ' writer text
+                    Using fs2 As New FileStream(sFile2, FileMode.CreateNew, FileAccess.Write)
+                        ' writer stream
+                        Using sw As New StreamWriter(fs2, codePageEncoding)
+                            Do Until (sr.EndOfStream)
+                                Dim sLine As String = sr.ReadLine
+                                Dim sNewLine As String = ""
+                                ' find sonder charactere
+                                For Each iChar As Char In sLine
+                                    If Not Char.IsControl(iChar) Then sNewLine &= CStr(iChar)
+                                Next
+                                ' write newline
+                                sw.WriteLine(sNewLine)
+                            Loop
+                            ' The readers and writers must be closed before the delete and move, because those
+                            ' need the file handles released.
+                            sr.Close()
+                            fs.Close()
+                            sw.Close()
+                            fs2.Close()
+                        End Using
+                    End Using
+                End Using
+            End Using
             ' The original is deleted only after the temp file is fully written; File.Move then
             ' gives the temp file the original name.
             File.Delete(sFile)
@@ -464,7 +471,7 @@ Namespace ProcessINSFile
 
                 Select Case CSVSettings.Firma
                     Case ENUM_COMPANIES.VALVIVIA
-                        For Each curFeature In AllCSVFeaturesAndOperations
+                        For Each curFeature In csvFeaturesAndOperations
                             If curFeature.IsMeasuredFeature Then
                                 AllMeasuredFeatures.Add(curFeature)
                             Else
