@@ -79,7 +79,7 @@ Partial Public Class ClsCSVFeatures
         Try
             ' Returns NOTDEFINED for a Nothing feature or when arm assignment during import is
             ' switched off.
-            If Not locCSVFeature Is Nothing AndAlso Not locCSVFeature.Y Is String.Empty Then
+            If Not locCSVFeature Is Nothing AndAlso Not String.Equals(locCSVFeature.Y, String.Empty) Then
                 If locCSVFeature.CSVSettings.IsAssignArmEnvironmentDuringImport Then
                     ' Y of exactly 0 goes to ARM1; only positive Y goes to ARM2. CDbl parses with
                     ' the current culture, and a Y that cannot be converted ends in the catch with
