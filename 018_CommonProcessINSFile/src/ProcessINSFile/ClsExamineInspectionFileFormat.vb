@@ -24,7 +24,7 @@ Namespace ProcessINSFile
         ''' an unknown file it is left unchanged.
         ''' </summary>
         Public Sub New(_CSVFileLineList As List(Of String), ByRef _HeaderLinesCount As Integer)
-            Const NameOfSub As String = "ConstClassName Sub New()"
+            Const NameOfSub As String = ConstClassName & " Sub New()"
             Try
 
                 CSVFileLineList = _CSVFileLineList
