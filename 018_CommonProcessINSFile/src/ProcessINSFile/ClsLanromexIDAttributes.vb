@@ -7,7 +7,7 @@ Imports Common.SerializableCommentClasses
 Namespace ProcessINSFile
     ''' <summary>
     ''' Attributes derived from one CSV feature's name and level columns. It is serializable, but
-    ''' _KFieldsPerFeature is excluded from XML by XmlIgnore.
+    ''' KFieldsPerFeature is excluded from XML by XmlIgnore.
     ''' </summary>
     <Serializable()>
     <DisplayName("")>
@@ -312,6 +312,7 @@ Namespace ProcessINSFile
 
 #Region "Property KFieldsPerFeature"
         <Browsable(False)>
+        <XmlIgnore()>
         Public Property KFieldsPerFeature As ClsKFieldsPerFeature
             Get
                 Return _KFieldsPerFeature
@@ -321,7 +322,6 @@ Namespace ProcessINSFile
             End Set
         End Property
 
-        <XmlIgnore()>
         Protected _KFieldsPerFeature As New ClsKFieldsPerFeature
 #End Region
 
@@ -336,7 +336,7 @@ Namespace ProcessINSFile
         ''' </summary>
         Public Sub New(ByVal _locCSVFeature As ClsCSVFeature)
 
-            Const ConstProcName As String = "ConstClassName Sub New()"
+            Const ConstProcName As String = ConstClassName & " Sub New()"
 
             Try
                 _CSVFeature = _locCSVFeature
