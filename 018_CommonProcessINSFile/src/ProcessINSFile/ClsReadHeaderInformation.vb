@@ -192,6 +192,7 @@ Namespace ProcessINSFile
                 Next
 
             Catch ex As Exception
+                ReadCSVFeatureLine = False
                 MessageBox.Show(ex.Message, NameOfSub, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
 
