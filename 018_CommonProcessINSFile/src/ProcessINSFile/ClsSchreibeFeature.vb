@@ -649,9 +649,9 @@ Namespace ProcessINSFile
                 Dim cmds As Commands = cmd.Parent
 
 
-                ' The duplicate check uses CSVFeature.ID, while the new plane takes _ID. With _ID
+                ' The duplicate check uses _ID when given, else CSVFeature.ID. With _ID
                 ' Nothing, no ID is set here.
-                Dim cmdOld As Command = cmds.Item(CSVFeature.ID)
+                Dim cmdOld As Command = cmds.Item(If(_ID, CSVFeature.ID))
                 If Not cmdOld Is Nothing Then
                     If cmdOld.Type = OBTYPE.OBTYPE_MEAS_PLANE Then
                         Return cmd
