@@ -92,6 +92,7 @@ Namespace ProcessINSFile
 
                 ' continue behind the end of the group
                 CmdToInsertAt = wEndGroup.Uid.FindCommandAndPositionCursorBehindIt()
+                _ResultofOp = True
 
             Catch ex As Exception
                 Dim _Err As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsSchreibeStruktur", "SchreibeGruppe")
