@@ -251,6 +251,8 @@ Namespace ProcessINSFile
                         End If
                         If LocTELRILIN_DefaultParams.IsT1WrittenToTheCSVFile Then
                             SW.WriteLine(strT3Comment)
+                        Else
+                            SW.WriteLine("")
                         End If
 
                     Else
@@ -285,6 +287,8 @@ Namespace ProcessINSFile
                         End If
                         If LocTELRILIN_DefaultParams.IsT1WrittenToTheCSVFile Then
                             SW.WriteLine(strT1Comment)
+                        Else
+                            SW.WriteLine("")
                         End If
                     Else
                         SW.WriteLine("")
@@ -390,7 +394,7 @@ Namespace ProcessINSFile
                         TGLine &= "," & TOLName & "_P"
                         LstTolSWLineStr.Add("TOL,TOL" & iTG & "_P,2," & LocVWFeature.DimAxis_RT.LoTol.ToString("F3") & "," & LocVWFeature.DimAxis_RT.UpTol.ToString("F3") & ",,," & OutFlagsForOutFileGeneration(3))
 
-                    ElseIf VerifyIf.IsVA(LocVWFeature.MP) Then
+                    ElseIf VerifyIf.IsVA(LocVWFeature.ID) Then
                         TGLine &= "," & TOLName & "_E"
                         LstTolSWLineStr.Add("TOL,TOL" & iTG & "_E,4," & LocVWFeature.DimAxis_D.LoTol.ToString("F3") & "," & LocVWFeature.DimAxis_D.UpTol.ToString("F3") & ",,," & OutFlagsForOutFileGeneration(3))
                     End If
@@ -416,6 +420,7 @@ Namespace ProcessINSFile
 
                 ' The blank line separates this feature's block from the next one in the file.
                 SW.WriteLine(String.Empty)
+                bRet = True
 
             Catch ex As Exception
                 ' Errors are not rethrown. Lines already written stay in the file, and the export
