@@ -229,6 +229,7 @@ Namespace ProcessINSFile
                 _DimAxis_D = New oTol
                 _DimAxis_L = New oTol
                 _UID = New ClsUID
+                _RV = True
 
             Catch ex As Exception
 
