@@ -257,8 +257,7 @@ Namespace ProcessINSFile
             Dim bRet As Boolean
 
             Try
-                Write_VWStandardPartFeature(cmd, New ClsCSVFeature())
-                bRet = True
+                bRet = Write_VWStandardPartFeature(cmd, New ClsCSVFeature())
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Write_VWStandardPartFeature()", MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -407,9 +406,7 @@ Namespace ProcessINSFile
                 Dim TELRILIN_DefaultParams As New oAllDefaults_TELRILIN()
                 ' The short overload always uses fresh defaults with T1 marked as written.
                 TELRILIN_DefaultParams.IsT1WrittenToTheCSVFile = True
-                Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWStandardPart, iTG, iMST, CSVSettings)
-
-                bRet = True
+                bRet = Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWStandardPart, iTG, iMST, CSVSettings)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Write_ToCSVFile", MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
