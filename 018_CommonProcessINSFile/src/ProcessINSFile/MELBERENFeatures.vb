@@ -399,7 +399,7 @@ Public Class MELBERENFeatures
                         'Vorantast hat als RmeasID .Distanz,.Droehbewgrun,.Drehwinkel,.Holwert,.MesshoeheRMess
 
                         'Den Vorantastpunkt finden
-                        For Each Feature As MELBERENFeature In ThreeBAPunkte
+                        For Each Feature As MELBERENFeature In New ArrayList(ThreeBAPunkte)
                             Dim vorID As String
 
                             ' The pre-probe point is written first, then the points it does not
@@ -412,9 +412,9 @@ Public Class MELBERENFeatures
                                 vorID = Feature.RMEASFeatureIDs(0).Substring(0, 10)
                                 'Die Punkte suchen, die nicht Vorantast sind, und deren ersten 10 Zeichen anders sind, als vorID
                                 ' und auch die Punkte in die Liste eintragen, die innerhalb der 3er oder wenigere 
-                                For Each feature1 As MELBERENFeature In ThreeBAPunkte
+                                For Each feature1 As MELBERENFeature In New ArrayList(ThreeBAPunkte)
                                     Dim Cadid As String = feature1.ID.Substring(0, 10)
-                                    If vorID <> Cadid And Not feature1.T3.Contains("Vorantast") Then
+                                    If ThreeBAPunkte.Index(feature1) >= 0 AndAlso vorID <> Cadid And Not feature1.T3.Contains("Vorantast") Then
                                         'Den Punkt in die Liste eintragen
                                         SortedList.Add(feature1)
                                         ThreeBAPunkte.Remove(feature1)
@@ -424,7 +424,7 @@ Public Class MELBERENFeatures
                                         'Jetzt die Punkte suchen, die auch innerhalb der 3-er oder wenigere sind, übereinstimmendes CadIdRems haben
                                         ' und auch in Liste eintragen
                                         For Each feature2 As MELBERENFeature In ThreeBAPunkte
-                                            Dim tmpCadidRems As String = feature1.RMEASFeatureIDs(0).Substring(0, 10)
+                                            Dim tmpCadidRems As String = feature2.RMEASFeatureIDs(0).Substring(0, 10)
                                             If CadIdRmes = tmpCadidRems And Not feature2.T3.Contains("Vorantast") Then
                                                 'Den Punkt eintragen
                                                 SortedList.Add(feature2)
