@@ -208,7 +208,7 @@ Namespace ProcessINSFile
 						' then get all the Features containing that same PointName
 						If sPointOrder.StartsWith("B") Then
 							' CHeck if the feature farther back until previous defined operation is readable by PCD
-							Dim DCFeatureCollection As List(Of ICSVFeature) = (From x In ICSVFeatureList Where x.ID.Substring(12, 2) = sPointOrder).ToList
+							Dim DCFeatureCollection As List(Of ICSVFeature) = (From x In ICSVFeatureList Where x.ID.Length >= 14 AndAlso x.ID.Substring(12, 2) = sPointOrder).ToList
 							' This position is within the list filtered to the same point order,
 							' not within ICSVFeatureList; both scans walk the filtered list.
 							Dim oFeaturePos As Integer = DCFeatureCollection.IndexOf(sFeature)
@@ -231,13 +231,11 @@ Namespace ProcessINSFile
 								Dim wdfFeature = New ClsCommandWrapper(WrappedCommands.Cmds.Item(dfName.ID))
 								wdfFeature.WFeature.ReadRmeasFeature()
 								' A predecessor whose RMEAS reference starts with "<" ends the
-								' walk and is still included. Only this exit reverses collecteBPs
-								' into forward order. A walk ended by the count or by the start of
-								' the list leaves it nearest-first.
+								' walk and is still included. After the walk, however it ends,
+								' collecteBPs is reversed into forward order.
 								If wdfFeature.WFeature.RMeasFeature IsNot Nothing AndAlso wdfFeature.WFeature.RMeasFeature.StartsWith("<") Then
 									collecteBPs.Add(dfName)
 
-									collecteBPs.Reverse()
 									Exit For
 
 								End If
@@ -245,6 +243,8 @@ Namespace ProcessINSFile
 								collecteBPs.Add(dfName)
 
 							Next
+
+							collecteBPs.Reverse()
 
 							' now collecteBPs correspond to directly connected Features. B010 - B100. Create an Operation of Colletion
 							coll = New CollectionOfCSVFeature(collecteBPs.ToArray)
@@ -297,7 +297,7 @@ Namespace ProcessINSFile
 
 						ElseIf sPointOrder.EndsWith("K") Then
 							' arbeiten mit VWFeatureCandidates
-							Dim kCandidates As List(Of ICSVFeature) = (From x In ICSVFeatureList Where x.ID.Substring(12, 2) = sPointOrder).ToList
+							Dim kCandidates As List(Of ICSVFeature) = (From x In ICSVFeatureList Where x.ID.Length >= 14 AndAlso x.ID.Substring(12, 2) = sPointOrder).ToList
 							Dim oFeaturePos As Integer = kCandidates.IndexOf(sFeature)
 							Dim collectedKs As New List(Of ICSVFeature)
 
@@ -310,7 +310,7 @@ Namespace ProcessINSFile
 							If startDCPoint Is Nothing Then
 								' Punkt als DeleteCandidate von PointOrder verstehen.
 								' Wenn auch die nächste OP auch vom gleichen PointOrder ist, kann hier nichts gemacht werden
-								Exit For
+								Continue For
 							End If
 
 							' These indices are in the full list, so every feature between the
@@ -528,7 +528,7 @@ Namespace ProcessINSFile
 			Try
 				Me._CSVFeature = _locCSVFeature
 
-				If Me.CSVFeature.CSVFeatureName.Length <> 7 Then System.Diagnostics.Debugger.Break()
+				If Me.CSVFeature.CSVFeatureName.Length <> 7 AndAlso System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
 
 				' get LRC Depedency and Analyze C, L, R
 				Me.FeatureLRCLetter = Me.CSVFeature.CSVFeatureName.Substring(5, 1)
@@ -621,6 +621,8 @@ Namespace ProcessINSFile
 				' Do not clone m_CSVFeature
 				Dim curClone As New oTorlaRiaIDAttributes With {
 				.FeatureLRCLetter = Me.FeatureLRCLetter,
+				.TypeOfCheck = Me.TypeOfCheck,
+				.DirectionOfCheck = Me.DirectionOfCheck,
 				.FeatureStatus = Me.FeatureStatus
 			}
 
