@@ -600,8 +600,6 @@ Namespace ProcessINSFile
                     ' Name is the file part of the path only, for example "part.prg" from a full
                     ' path ending in it.
                     Me.Name = Me.FI.Name
-                Else
-                    Stop
                 End If
 
             Catch ex As Exception
@@ -621,8 +619,6 @@ Namespace ProcessINSFile
                 If Not String.IsNullOrEmpty(Me.FileName) Then
                     Me._FI = New IO.FileInfo(Me.FileName)
                     Me.Name = Me.FI.Name
-                Else
-                    Stop
                 End If
 
             Catch ex As Exception
