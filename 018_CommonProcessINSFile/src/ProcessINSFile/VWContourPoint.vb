@@ -1136,7 +1136,7 @@ Namespace ProcessINSFile
                             newCSVFeature.RoleName = "TELRILIN_MID_TNG_PT"
 
                         Case ClsVWFeature.ENUM_ROLE.TELRILIN_MID_PT
-                            newCSVFeature.RoleName = "TELRILIN_MID_TNG_PT"
+                            newCSVFeature.RoleName = "TELRILIN_MID_PT"
 
                         Case ClsVWFeature.ENUM_ROLE.TELRILIN_CORNER_TNG_PT
                             newCSVFeature.RoleName = "TELRILIN_CORNER_TNG_PT"
@@ -2162,7 +2162,7 @@ Namespace ProcessINSFile
                             & ",TELRILIN_DIST_FORM_PT2," & VWBD.TELRILIN_DIST_FORM_PT2 _
                             & ",TELRILIN_DIST_PRE_PROBING_PT2," & VWBD.TELRILIN_DIST_PRE_PROBING_PT2 & sRMEAS
 
-                        Dim sOPR_String As String = "OPR," & VWCP.ID & ",TELRILIN_EDGE,6" _
+                        Dim sOPR_String As String = "OPR," & VWCP.ID & ",TELRILIN_EDGE,5" _
                             & ",TELRILIN_FORM_PT1," & VWCP.DP1.ID _
                             & ",TELRILIN_FORM_PT2," & VWCP.DP2.ID _
                             & ",TELRILIN_PRE_PROBING_PT1," & VWCP.PPP1.ID _
@@ -2190,8 +2190,7 @@ Namespace ProcessINSFile
                 ' Overload that supplies default parameters with T1 written to the CSV file.
                 Dim TELRILIN_DefaultParams As New oAllDefaults_TELRILIN With {.IsT1WrittenToTheCSVFile = True}
 
-                Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWCP, iTG, iMST, CSVSettings)
-                bRet = True
+                bRet = Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWCP, iTG, iMST, CSVSettings)
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "VWContourPoint - Write_ToCSVFile()", MessageBoxButton.OK, MessageBoxImage.Warning)
