@@ -299,9 +299,7 @@ Namespace ProcessINSFile
             Dim bReturnValue = False
 
             Try
-                Write_VWCAFeature(cmd, New ClsCSVFeature)
-
-                bReturnValue = True
+                bReturnValue = Write_VWCAFeature(cmd, New ClsCSVFeature)
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Write_VWCAFeature", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -365,7 +363,7 @@ Namespace ProcessINSFile
                     bReturnValue = True
                 End If
 
-                Return True
+                Return bReturnValue
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Write_VWCAFeature", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -508,6 +506,7 @@ Namespace ProcessINSFile
                 ' built here.
                 iMST += 1
                 ClsVWFeature.Write_ToCSVFile(locCSVWriter, VWCA.Feature, TELRILIN_DefaultParams, iTG, CSVSettings, sLine, Nothing)
+                bReturnValue = True
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "VW_CA Write_ToCSVFile(1)", MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -522,7 +521,7 @@ Namespace ProcessINSFile
                 Dim TELRILIN_DefaultParams As New oAllDefaults_TELRILIN With {
                     .IsT1WrittenToTheCSVFile = True
                 }
-                VW_CA.Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWCA, iTG, iMST, CSVSettings)
+                bReturnValue = VW_CA.Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWCA, iTG, iMST, CSVSettings)
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "VW_CA - Write_ToCSVFile()", MessageBoxButton.OK, MessageBoxImage.Warning)
