@@ -35,8 +35,8 @@ Public Class VW_CB
         End Get
         Set(ByVal value As String)
             Me._CreationGUID = value
-            ' The list is Shared, so every set from any instance appends another entry, and
-            ' nothing here removes entries.
+            ' The list is Shared, so it is cleared before each set and holds only the latest entry.
+            _PropertiesStringList.Clear()
             _PropertiesStringList.Add("CreationGUID = " & value)
         End Set
     End Property
@@ -168,8 +168,7 @@ Public Class VW_CB
     Public Overloads Function Write_VWCBFeature(ByRef cmd As PCDLRN.Command) As Boolean
         Dim bReturn As Boolean = False
         Try
-            Write_VWCBFeature(cmd, New ClsCSVFeature)
-            bReturn = True
+            bReturn = Write_VWCBFeature(cmd, New ClsCSVFeature)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Write_VWCBFeature", MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
@@ -188,9 +187,9 @@ Public Class VW_CB
             ' adding new vw command uniquely
             Dim this_cmds As PCDLRN.Commands = cmd.Parent
             Dim dtStartTime As DateTime = Date.Now
-            ' cmd is ByRef, so the caller receives the newly added command.
-            cmd = this_cmds.AddByCreationGuid(m_sCreationGUID, True)
             Dim Meastype As String = CSVFeature.GetMessStrategyName()
+            ' cmd is ByRef, so the caller receives the newly added command.
+            If Meastype = "TELRILIN_CB" OrElse Meastype = "TELRILIN_HB" Then cmd = this_cmds.AddByCreationGuid(m_sCreationGUID, True)
             Select Case Meastype
                 Case "TELRILIN_CB"
                     cmd.PutToolkitData("VWCB" & CSVFeature.XMLPostFix, "VWMP") ' <<< Name could be set freely by user
@@ -283,7 +282,7 @@ label:  Return bReturn
         Try
             ' the recursion is denfined in ClsVWFeature.Write_ToCSVFile()
             Dim TELRILIN_DefaultParams As New oAllDefaults_TELRILIN With {.IsT1WrittenToTheCSVFile = True}
-            Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWCB, iTG, iMST, CSVSettings)
+            bSuccess = Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWCB, iTG, iMST, CSVSettings)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "VW_CB - Write_ToCSVFile()", MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
