@@ -234,10 +234,8 @@ Public Class VW_DG
         Dim bRetVal = False
         Try
 
-            ' The inner result is not passed on. This returns True whenever the call comes back
-            ' without throwing.
-            Write_VWDGFeature(cmd, New ClsCSVFeature)
-            bRetVal = True
+            ' The inner result is passed on to the caller.
+            bRetVal = Write_VWDGFeature(cmd, New ClsCSVFeature)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "WriteACompleteVWCAFeature", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -314,11 +312,10 @@ Public Class VW_DG
             If Update_VWHoleFeature(cmd, CSVFeature) Then
 
                 Dim dtEnd = Date.Now()
-                ' Only the seconds component of the span is shown, so minutes are dropped.
-                ' Milliseconds are padded to two digits: 1.5 s prints "01.500", and 5 ms prints
-                ' "00.05".
+                ' The whole span is shown in seconds, with milliseconds padded to three digits:
+                ' 1.5 s prints "01.500", and 5 ms prints "00.005".
                 Dim Dur As TimeSpan = New TimeSpan(dtEnd.Ticks - dtStart.Ticks)
-                Trace.WriteLine("Write_VWDGFeature - VWDG " & cmd.ID & ": " & Dur.Seconds.ToString.PadLeft(2, "0"c) & "." & Dur.Milliseconds.ToString.PadLeft(2, "0"c))
+                Trace.WriteLine("Write_VWDGFeature - VWDG " & cmd.ID & ": " & CLng(System.Math.Floor(Dur.TotalSeconds)).ToString.PadLeft(2, "0"c) & "." & Dur.Milliseconds.ToString.PadLeft(3, "0"c))
                 bRetVal = True
             End If
 
@@ -356,9 +353,8 @@ Public Class VW_DG
     ''' </summary>
     ''' <returns>bFeatureWasMade</returns>
     Public Function Create_FromCSVFeature(CSVFeature As ClsCSVFeature) As IVWFeature
-        ' The CSV values go into this instance. The object returned is a new VW_DG that holds only
-        ' CSVSettings.
-        Dim retVal As IVWFeature = New VW_DG(Me.CSVSettings)
+        ' The CSV values go into this instance, and this instance is returned.
+        Dim retVal As IVWFeature = Me
 
         Try
             MyBase.Create_FromCSVFeature(CSVFeature)
