@@ -226,8 +226,7 @@ Public Class VW_GA
 
         Dim bReturn As Boolean = False
         Try
-            Write_VWGAFeature(cmd, New ClsCSVFeature)
-            bReturn = True
+            bReturn = Write_VWGAFeature(cmd, New ClsCSVFeature)
 
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message,
@@ -305,7 +304,7 @@ Public Class VW_GA
                     Dim ProcessingTime As TimeSpan = (New TimeSpan(EndTime.Ticks - StartTime.Ticks))
 
                     ' For example, 1 s 250 ms prints as "01.250".
-                    System.Diagnostics.Trace.WriteLine("Write_VWGAFeature - VWGA " & .ID & ": " & ProcessingTime.Seconds.ToString.PadLeft(2, "0"c) & "." & ProcessingTime.Milliseconds.ToString.PadLeft(2, "0"c))
+                    System.Diagnostics.Trace.WriteLine("Write_VWGAFeature - VWGA " & .ID & ": " & ProcessingTime.Seconds.ToString.PadLeft(2, "0"c) & "." & ProcessingTime.Milliseconds.ToString.PadLeft(3, "0"c))
 
                     bReturn = True
 
@@ -361,8 +360,6 @@ Public Class VW_GA
 
     Public Overloads Function Create_FromCSVFeature(CSVFeature As ClsCSVFeature) As IVWFeature
 
-        Dim VW_DG As IVWFeature = New VW_DG(Me.CSVSettings)
-
         Try
 
             MyBase.Create_FromCSVFeature(CSVFeature)
@@ -409,7 +406,7 @@ Public Class VW_GA
                           MessageBoxImage.Exclamation)
         End Try
 
-        Return VW_DG
+        Return Me
 
     End Function
 
