@@ -24,7 +24,7 @@ Namespace ProcessINSFile
         ''' refreshed afterwards. It keeps pointing at the part program that was active at the first
         ''' successful lookup, and the execute handlers use it as is.
         ''' </summary>
-        Private Cmds As PCDLRN.Commands = Nothing
+        <NonSerialized()> Private Cmds As PCDLRN.Commands = Nothing
         Private _Opr As CSV_OPR
         Private _CSVFeature As ClsCSVFeature
 
@@ -281,9 +281,9 @@ Namespace ProcessINSFile
                 ' is written there.
                 Struktur.TmpStrukturLabel(Cmds.CurrentCommand)
 
-                Struktur.CSVFeature.Schreibe.Feature.WriteNominalFeatureWithLineInFeatureDirection(Cmds.CurrentCommand, CSVFeature.MathAttibutesMTA.LineInSolllochRichtungCAD)
+                Struktur.CSVFeature.Schreibe.Feature.WriteNominalFeatureWithLineInFeatureDirection(Cmds.CurrentCommand, Struktur.CSVFeature.MathAttibutesMTA.LineInSolllochRichtungCAD)
 
-                Stop
+                If System.Diagnostics.Debugger.IsAttached Then Stop
 
 
             Catch ex As Exception
