@@ -104,6 +104,7 @@ Public Class ClsCA
             If DEBUG Then Me.SchreibeCAFeature()
             ' Each writer has its own Try, so a failure in one does not stop the other.
             If DEBUG Then Me.SchreibeCAFeatureFlipped()
+            blnResult = True
 
         Catch ex As Exception
             ' Any failure is shown in a modal box and swallowed; the caller sees only the return
