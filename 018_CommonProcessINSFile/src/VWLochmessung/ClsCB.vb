@@ -111,6 +111,7 @@ Public Class ClsCB
             If DEBUG Then Me.SchreibeCBFeature()
             ' Each writer has its own Try, so a failure in one does not stop the other.
             If DEBUG Then Me.SchreibeCBFeatureFlipped()
+            blnResult = True
 
         Catch ex As Exception
             ' Any failure is shown in a modal box and swallowed; the caller sees only the return
@@ -170,7 +171,7 @@ Public Class ClsCB
         Dim blnResult As Boolean = False
         Dim strMethodeName As String = $"{NameOf(ClsCB)} - {NameOf(SchreibeCBFeatureFlipped)}"
         Try
-            Me.VWLochmessung.SurfPlaneFlipped.InsMessprogrammSchreiben(Cmd, NameOf(Me.VWLochmessung.SurfPlane))
+            Me.VWLochmessung.SurfPlaneFlipped.InsMessprogrammSchreiben(Cmd, NameOf(Me.VWLochmessung.SurfPlaneFlipped))
             ' Element names carry the Flipped suffix so they stay apart from the unflipped set.
             Me.VWLochmessung.VapHitsFlipped.SchreibeHitsAlsVektorpunkt(Cmd)
             Me.VWLochmessung.IstEbene1HitsFlipped.SchreibeMeasPlane("IstEbene1Flipped")
