@@ -304,6 +304,7 @@ Namespace VWLochmessung
                 If WriteFlippedMPsCAFeature Then
                     SchreibeCAFeatureFlipped()
                 End If
+                ret = True
             Catch ex As Exception
                 MessageBox.Show(ex.Message, Proc, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -468,6 +469,7 @@ Namespace VWLochmessung
                 If WriteFlippedMPsCAFeature Then
                     SchreibeCAFeatureFlipped()
                 End If
+                ret = True
             Catch ex As Exception
                 MessageBox.Show(ex.Message, Proc, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
