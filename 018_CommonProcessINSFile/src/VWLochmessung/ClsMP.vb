@@ -154,7 +154,7 @@ Namespace VWLochmessung
         Public Property Cmd As PCDLRN.Command
         Public Function Clone() As Object Implements System.ICloneable.Clone
 
-            Return CType(Me.MemberwiseClone(), ClsVWHit)
+            Return Me.MemberwiseClone()
 
         End Function
 
@@ -360,9 +360,7 @@ Namespace VWLochmessung
                 ' 3. Find MP for which the the distance between the pierced MP and the pierced MP on the oposite side is maximum.
                 ' 4. Determine if penetration point in Plane1 is greater than penetration point in Plane2
 
-                IsPlungedHoleDefinedInDurchzugsrichtungFromBP(VWLochmessung.FeatHitsBP)
-
-                IsTauchen = True
+                IsTauchen = IsPlungedHoleDefinedInDurchzugsrichtungFromBP(VWLochmessung.FeatHitsBP)
             Catch ex As Exception
                 System.Windows.MessageBox.Show(ex.Message, ClassName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
@@ -2135,7 +2133,7 @@ Namespace VWLochmessung
                 ' Die Funktion SectionCutVector dreht den Kartesischen Schnittvektor in die PCD-Ebene der Mess-Feature-surface und in das DWH.
                 If VWLochmessung.CSVFeature.TELRILINAttributes IsNot Nothing AndAlso VWLochmessung.CSVFeature.TELRILINAttributes.AutoDirect Then
                     ' 20220509 für die Testdaten der Codiermaschine da
-                    Debugger.Break()
+                    If Debugger.IsAttached Then Debugger.Break()
                     AntastPlanePCD = SectionCutPlane.CADSliceEx(CSVFeature, 0)
                 Else
                     AntastPlanePCD = SectionCutPlane.CADSliceEx(CSVFeature, 1)
@@ -2160,7 +2158,7 @@ Namespace VWLochmessung
                 BiggerCircle = AntastPlanePCD.CADCirclesDictionary.Last.Value
 
                 If Not CSVFeature.MathAttibutesMTA.IsDefiniertInDurchzugsrichtung.HasValue Then
-                    Debugger.Break()
+                    If Debugger.IsAttached Then Debugger.Break()
                 End If
 
                 Return True
