@@ -141,7 +141,7 @@ Namespace VWLochmessung
                     Me.VapHitsInDistance = MP.GetHitsInPlane(VWLochMessung.SurfPlaneInPierceDistance, VWLochMessung.VapHits, "VapHitsInDistance")
                     Me.VapHitsInDistanceFlipped = MP.GetHitsInPlane(VWLochMessung.SurfPlaneInPierceDistanceFlipped, VWLochMessung.VapHitsFlipped, "VapHitsInDistanceFlipped")
                     Me.VapHits = MP.PierceHitsByLine(VWLochMessung.SurfPlane, Me.VapHitsInDistance, "VapHits")
-                    Me.VapHitsFlipped = MP.PierceHitsByLine(VWLochMessung.SurfPlane, Me.VapHitsInDistanceFlipped, "VapHitsFlipped")
+                    Me.VapHitsFlipped = MP.PierceHitsByLine(VWLochMessung.SurfPlaneFlipped, Me.VapHitsInDistanceFlipped, "VapHitsFlipped")
                 Else
                     Me.VapHits = VWLochMessung.VapHits
                     Me.VapHitsFlipped = VWLochMessung.VapHitsFlipped
@@ -1008,8 +1008,8 @@ Namespace VWLochmessung
         End Function
 
         ''' <summary>
-        ''' Surface and hole points are picked by the role name prefix. Unequal counts return False.
-        ''' No CSV points at all fall back to the VWLochMessung hits and also return False.
+        ''' Surface and hole points are picked by the role name prefix. Unequal counts, or no CSV
+        ''' points at all, fall back to the VWLochMessung hits and return False.
         ''' </summary>
         Public Function CreateEdgePointHitsFromCSVFeature() As Boolean
             Dim result As Boolean = False
@@ -1032,9 +1032,9 @@ Namespace VWLochmessung
                 Next
                 If FeatHits.Count <> SurHits.Count Then
                     result = False
-                    Exit Try
-                End If
-                If SurHits.Count = 0 Then
+                    SurHits = VWLochMessung.SurfHits
+                    FeatHits = VWLochMessung.FeatHits
+                ElseIf SurHits.Count = 0 Then
                     SurHits = VWLochMessung.SurfHits
                     FeatHits = VWLochMessung.FeatHits
                 Else
@@ -1064,7 +1064,9 @@ Namespace VWLochmessung
                 If Me.CSVFeature.IsMarkedForFlipVector = True Then
                     For Each _VWHit As ClsVWHit In SurfaceHits.Hits
                         Dim _HitFlipped As ClsVWHit = Me.GetFlippeHitFromCAD(_VWHit, Nothing)
-                        SurfaceHits.HitsFlipped.Add(_HitFlipped)
+                        If _HitFlipped.ID IsNot Nothing AndAlso _HitFlipped.ID = _VWHit.ID Then
+                            SurfaceHits.HitsFlipped.Add(_HitFlipped)
+                        End If
                     Next
                 End If
 
