@@ -722,6 +722,7 @@ Public Class ClsVWHits : Inherits List(Of ClsVWHit)
             Cmd.SetToggleString(1, CType(136, ENUM_FIELD_TYPES), 0)
 
             Cmd = uidHitEndG.FindCommandAndPositionCursorBehindIt
+            Ergebnis = Cmd
         Catch ex As Exception
             MessageBox.Show(ex.Message, ConstFunktionsName, MessageBoxButton.OK, MessageBoxImage.Exclamation)
         End Try
