@@ -431,6 +431,7 @@ Namespace VWLochmessung
 
                 Dim IsDoneGA_GA_Fliped As Boolean = False
                 If IsDoneGA_GA_Fliped Then SchreibeGAFeatureFlipped()
+                Stat = True
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, CButtonContent, MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -565,6 +566,7 @@ Namespace VWLochmessung
 
                 Dim IsDoneGB_GB_Fliped As Boolean = False
                 If IsDoneGB_GB_Fliped Then SchreibeGAFeatureFlipped()
+                Stat = True
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, CButtonContent, MessageBoxButton.OK, MessageBoxImage.Warning)
