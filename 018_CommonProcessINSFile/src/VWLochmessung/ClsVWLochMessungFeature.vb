@@ -305,6 +305,7 @@ Namespace VWLochmessung
         ' The flipped surface hits are built from the flipped lists and plane, in parallel with
         ' the line above.
         Me.VWLochmessung.IstEbene1HitsFlipped = New ClsVWSurfaceHits(VWLochmessung.SurfHitsFlipped, VWLochmessung.SurfPlaneInPrehitDistanceFlipped)
+        MyReturn = True
 
       Catch ex As Exception
         System.Windows.MessageBox.Show(ex.Message, ContextInfo, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
