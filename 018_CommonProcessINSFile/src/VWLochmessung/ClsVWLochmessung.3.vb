@@ -353,6 +353,7 @@ Public Class Cls_EG_EH
             GetLageBestHits()
             ' The plane hit directions are checked last, after every hit list is filled.
             VWLochmessung.SurfHits.VerifyPlaneHitsDirection()
+            bOK = True
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, sErrorDescription, MessageBoxButton.OK, MessageBoxImage.Exclamation)
