@@ -111,7 +111,8 @@ Public Class ClsVWSurfaceHits
                         ' current command.
                         HitAntaste.SchreibeVectorpunkt(CSVFeature.Cmds.CurrentCommand)
                     Else
-                        Stop
+                        If Debugger.IsAttached Then Stop
+                        Exit Do
                     End If
                     ' Each hit is projected into the section plane so the walk stays in one
                     ' profile. The next step then starts from this hit and its normal.
@@ -137,11 +138,13 @@ Public Class ClsVWSurfaceHits
                     ' centre. The mean distance of the radius points to that point is the radius,
                     ' rounded to 5 decimals. Example: distances 2.98 and 3.02 give 3.0.
                     Dim Schnittpunkt As Point = Structures.Point3.IntersectLineLine(LineStartPoint, LineEndPoint)
-                    If Schnittpunkt Is Nothing Then Stop
+                    If Schnittpunkt Is Nothing AndAlso Debugger.IsAttached Then Stop
                     Dim ListDIstanzPoints As New List(Of Double)
-                    For Each TmpARPoint In FeatureProfile
-                        ListDIstanzPoints.Add((Schnittpunkt - TmpARPoint.Point).Lenght)
-                    Next
+                    If Schnittpunkt IsNot Nothing Then
+                        For Each TmpARPoint In FeatureProfile
+                            ListDIstanzPoints.Add((Schnittpunkt - TmpARPoint.Point).Lenght)
+                        Next
+                    End If
                     Dim RadiusFromArc As Double = System.Math.Round(ListDIstanzPoints.Sum / ListDIstanzPoints.Count, 5)
                     ' The first radius point projected onto the boundary marks the feature-side
                     ' end of the radius. The first point of the third surface marks the
@@ -282,8 +285,8 @@ Public Class ClsVWSurfaceHits
                                 retHitsPierced.Add(HitBehindRadienauslauf)
                                 HitBehindRadienauslauf.PointOnRadienauslaufForFeatureHit = HitRadiusNullSechs
                                 HitBehindRadienauslauf.PointOnRadienauslaufForSurfaceHit = HitRadiusBehindNullEins
+                                HitBehindRadienauslauf.SchreibeVectorpunkt(CSVFeature.Cmds.CurrentCommand)
                             End If
-                            HitBehindRadienauslauf.SchreibeVectorpunkt(CSVFeature.Cmds.CurrentCommand)
                         End If
 
                     Case Else
@@ -314,7 +317,7 @@ Public Class ClsVWSurfaceHits
                             Else
                                 ' A missed probe writes its start point into the command.
                                 HitNextPoint.SchreibeVectorpunkt(CSVFeature.Cmds.CurrentCommand)
-                                Stop
+                                If Debugger.IsAttached Then Stop
                             End If
                             If Index1 = 15 Then Exit Do
                         Loop Until retHitsMoveProfile.GroupBy(Function(x) x.WCadHandle.CadSequence).ToList.Count = 3
@@ -331,11 +334,13 @@ Public Class ClsVWSurfaceHits
                     Dim LineStartPoint As Line = StartPoint.VP.ToLine
                     Dim LineEndPoint As Line = EndPoint.VP.ToLine
                     Dim Schnittpunkt As Point = Structures.Point3.IntersectLineLine(LineStartPoint, LineEndPoint)
-                    If Schnittpunkt Is Nothing Then Stop
+                    If Schnittpunkt Is Nothing AndAlso Debugger.IsAttached Then Stop
                     Dim ListDIstanzPoints As New List(Of Double)
-                    For Each TmpARPoint In FeatureProfile
-                        ListDIstanzPoints.Add((Schnittpunkt - TmpARPoint.Point).Lenght)
-                    Next
+                    If Schnittpunkt IsNot Nothing Then
+                        For Each TmpARPoint In FeatureProfile
+                            ListDIstanzPoints.Add((Schnittpunkt - TmpARPoint.Point).Lenght)
+                        Next
+                    End If
                     Dim RadiusFromArc As Double = System.Math.Round(ListDIstanzPoints.Sum / ListDIstanzPoints.Count, 5)
                     Dim HitRadiusNullSechs As ClsVWHit = lstGroupProfile.ElementAt(1).First.CADProjectPointOnBoundary(CSVFeature.Cmds.Parent.CadModel, "PointOnRadienauslaufForFeatureHit")
                     Dim HitRadiusBehindNullEins As ClsVWHit = lstGroupProfile.ElementAt(2).First.CADProjectPointOnBoundary(CSVFeature.Cmds.Parent.CadModel, "PointOnRadienauslaufForSurfaceHit")
