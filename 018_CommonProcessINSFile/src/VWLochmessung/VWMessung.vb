@@ -307,11 +307,11 @@ Namespace VWLochmessung
             ' to False, but the remaining sets are still written and the group is closed.
             For Each hits In GetAllHits()
                 cmd = hits.SchreibeHitsAlsVektorpunkt(cmd)
-                Me.cmd = Me.cmds.CurrentCommand
-                Me.cmds.InsertionPointAfter(cmd)
                 If cmd Is Nothing Then
                     IsDone = False
                 End If
+                Me.cmd = Me.cmds.CurrentCommand
+                Me.cmds.InsertionPointAfter(cmd)
             Next
             WStartGroup.Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand()
             Return IsDone
@@ -381,11 +381,11 @@ Namespace VWLochmessung
             Me.cmd = Me.cmds.CurrentCommand
             For Each hits In GetAllHits()
                 cmd = hits.SchreibeHitsAlsVektorpunkt(cmd)
-                Me.cmd = Me.cmds.CurrentCommand
-                Me.cmds.InsertionPointAfter(cmd)
                 If cmd Is Nothing Then
                     IsDone = False
                 End If
+                Me.cmd = Me.cmds.CurrentCommand
+                Me.cmds.InsertionPointAfter(cmd)
             Next
             WStartGroup.Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand()
             Return IsDone
@@ -448,11 +448,11 @@ Namespace VWLochmessung
             ' IsDone handling are the same as for the hit groups.
             For Each hits In GetAllHits()
                 cmd = hits.SchreibeSchnittebenenAlsPCDAutoLines(cmd)
-                Me.cmd = Me.cmds.CurrentCommand
-                Me.cmds.InsertionPointAfter(cmd)
                 If cmd Is Nothing Then
                     IsDone = False
                 End If
+                Me.cmd = Me.cmds.CurrentCommand
+                Me.cmds.InsertionPointAfter(cmd)
             Next
             WStartGroup.Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand()
             Return IsDone
@@ -576,11 +576,11 @@ Namespace VWLochmessung
             Me.cmd = Me.cmds.CurrentCommand           'hier eingefügtes Kommando
             For Each hits In GetAllHits()
                 cmd = hits.SchreibeHitsAlsVektorpunkt(cmd)
-                Me.cmd = Me.cmds.CurrentCommand
-                Me.cmds.InsertionPointAfter(cmd)
                 If cmd Is Nothing Then
                     IsDone = False
                 End If
+                Me.cmd = Me.cmds.CurrentCommand
+                Me.cmds.InsertionPointAfter(cmd)
             Next
             WStartGroup.Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand()
             Return IsDone
