@@ -365,8 +365,8 @@ Public Class ClsVWHit
     ''' <remarks></remarks>
     Public Function SchreibeGenericPunkt(ByRef cmd As PCDLRN.Command) As PCDLRN.Command
 
-        ' If a later step fails, the function still returns this original command, even though the
-        ' ByRef cmd may already refer to the new feature.
+        ' If a later step fails, the function returns Nothing and the ByRef cmd is set to Nothing,
+        ' so no caller keeps writing behind a half-built feature.
         SchreibeGenericPunkt = cmd
 
         Dim _CURRENT_METHOD_ As String = String.Format(CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "SchreibeGenericPunkt")
@@ -404,6 +404,8 @@ Public Class ClsVWHit
             SchreibeGenericPunkt = cmd
 
         Catch ex As Exception
+            SchreibeGenericPunkt = Nothing
+            cmd = Nothing
             MessageBox.Show(ex.Message, _CURRENT_METHOD_, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Function
