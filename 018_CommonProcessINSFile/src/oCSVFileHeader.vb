@@ -44,9 +44,11 @@
     ''' </summary>
     Public Overloads Shared Function XmlDeserialize(Dateiname As String) As oCSVFileHeader
         Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(oCSVFileHeader))
-        Dim reader As New System.IO.StreamReader(Dateiname)
-        Dim Kopfdaten As oCSVFileHeader = CType(serializer.Deserialize(reader), oCSVFileHeader)
-        reader.Close()
+        Dim Kopfdaten As oCSVFileHeader
+        Using reader As New System.IO.StreamReader(Dateiname)
+            Kopfdaten = CType(serializer.Deserialize(reader), oCSVFileHeader)
+            reader.Close()
+        End Using
         Return Kopfdaten
     End Function
 
