@@ -187,7 +187,7 @@ Public Class Application
 
     Catch ex As Exception
       CustomMessageBox.Show(ex.Message, MessageTitle, MessageBoxButton.OK, MessageBoxImage.Warning)
-      Environment.Exit(0)
+      Environment.Exit(-1)
     End Try
   End Sub
 
