@@ -23,6 +23,19 @@ Public Class Part002Tests
         Assert.Equal(0.5, group.GetRangeInDirection(New Vektor3(1, 0, 0)), 9)
     End Sub
 
+    ' Nominals away from the origin: each side is taken from the nominal, and the largest
+    ' deviation on each side counts.
+    <Fact>
+    Public Sub FrmRangeMeasuresBothSidesFromTheNominal()
+        Dim group As New ClsFeatures From {
+            Measured(New Point(10, 0, 0), New Point(10.2, 0, 0)),
+            Measured(New Point(10, 0, 0), New Point(9.7, 0, 0)),
+            Measured(New Point(10, 0, 0), New Point(9.9, 0, 0))
+        }
+
+        Assert.Equal(0.5, group.GetRangeInDirection(New Vektor3(1, 0, 0)), 9)
+    End Sub
+
     ' A plan feature matched to no command, or to a command that is no feature, cannot be read.
     <Fact>
     Public Sub ReadingAMeasuredFeatureNeedsAFeatureCommand()
