@@ -106,9 +106,12 @@ Imports System.Windows
         Dim objXmlSerializer As XmlSerializer = New XmlSerializer(GetType(DatagridSettings))
         Dim objStreamWriter As StreamWriter = New StreamWriter(Dateiname)
 
-        objXmlSerializer.Serialize(objStreamWriter, Me)
-        objStreamWriter.Flush()
-        objStreamWriter.Close()
+        Try
+            objXmlSerializer.Serialize(objStreamWriter, Me)
+            objStreamWriter.Flush()
+        Finally
+            objStreamWriter.Close()
+        End Try
 
     End Sub
 
