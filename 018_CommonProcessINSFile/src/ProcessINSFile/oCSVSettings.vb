@@ -1360,11 +1360,12 @@ Namespace ProcessINSFile
 			' The serializer is built for exactly oCSVSettings. If Me is an instance of a derived
 			' type, Serialize throws unless that type is declared to the serializer.
 			Dim mySerializer As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(oCSVSettings))
-			Dim myWriter As New StreamWriter(Dateiname)
+			Using myWriter As New StreamWriter(Dateiname)
 
-			mySerializer.Serialize(myWriter, Me)
-			myWriter.Flush()
-			myWriter.Close()
+				mySerializer.Serialize(myWriter, Me)
+				myWriter.Flush()
+				myWriter.Close()
+			End Using
 
 		End Sub
 
