@@ -35,10 +35,11 @@ Public Class IXVIVANIppSettings
 
 	Sub XMLSerialize(Dateiname As String)
 		Dim Ser As New XmlSerializer(GetType(IXVIVANIppSettings))
-		Dim stW As New StreamWriter(Dateiname)
-		Ser.Serialize(stW, Me)
-		stW.Flush()
-		stW.Close()
+		Using stW As New StreamWriter(Dateiname)
+			Ser.Serialize(stW, Me)
+			stW.Flush()
+			stW.Close()
+		End Using
 	End Sub
 
 	Shared Function XmlDeserialize(Dateiname As String) As IXVIVANIppSettings
