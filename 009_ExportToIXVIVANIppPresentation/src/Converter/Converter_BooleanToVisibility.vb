@@ -67,7 +67,7 @@ Public Class Converter_BooleanToVisibility
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
         Dim ret = New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
-        Return ret
+        Throw ret
     End Function
 End Class
 End Namespace
