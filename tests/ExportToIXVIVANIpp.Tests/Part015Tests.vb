@@ -50,6 +50,9 @@ Public Class Part015Tests
         Finally
             File.Delete(existing)
         End Try
+        ' A cleared file name is checked against the annotations only.
+        m.FileName = Nothing
+        Assert.False(m.HasErrors)
     End Sub
 
     <Fact>
