@@ -496,15 +496,15 @@ Public Class AvalonDockLayoutViewModel
 
                                 Me.LoadDockingManagerLayout(fd.FileName)
 
+                            Else
+                                mParent.IsBusy = False
                             End If ' fd.ShowDialog
 
                             fd = Nothing
 
                         Catch ex As Exception
-                            System.Windows.MessageBox.Show(ex.Message, sMessageHeader, MessageBoxButton.OK, MessageBoxImage.Warning)
-
-                        Finally
                             mParent.IsBusy = False
+                            System.Windows.MessageBox.Show(ex.Message, sMessageHeader, MessageBoxButton.OK, MessageBoxImage.Warning)
                         End Try
 
                     End Sub,
