@@ -43,6 +43,8 @@ Namespace ProcessINSFile
                          "TELRILIN_PROFILE", "TELRILIN_DIST_PT_2PT", "TELRILIN_DIST_PT_3PT", "TELRILIN_POS_SQUARE",
                          "CUT", "PROJ", "SPT", "FRM"
                         AssignDistOrSymOPR(curOPR)
+                    Case "TELRILIN_ZZ"
+                        ' Nothing to do
                     Case Else
                         Dim msg As String = $"Not yet supported Operation Type: {curOPR.OperationType}{vbNewLine}{vbNewLine}{curOPR.Name}"
 
@@ -169,7 +171,7 @@ Namespace ProcessINSFile
                     Select Case curCsvOPR.OperationType
                         Case "TELRILIN_EDGE", "DIST", "SYM", "PLN", "PITCH3", "PITCH4",
                              "TELRILIN_DIST_PT_PLN", "ABS", "TELRILIN_REF", "TELRILIN_HOLE", "TELRILIN_PROFILE", "TELRILIN_DIST_PT_2PT", "TELRILIN_DIST_PT_3PT", "TELRILIN_POS_SQUARE",
-                             "CUT", "PROJ", "SPT", "FRM"
+                             "CUT", "PROJ", "SPT", "FRM", "TELRILIN_ZZ"
                             Dim alreadyAdded As Boolean = False
 
                             'The first Feature is the connection point to the OPR
