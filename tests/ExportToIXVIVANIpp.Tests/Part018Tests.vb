@@ -63,6 +63,13 @@ Public Class Part018Tests
             ClsCSVFeatures.SubCleanCSVDatei(file)
             Assert.Equal({"TOL,T1,10", "TXT,MP"}, IO.File.ReadAllLines(file))
             Assert.False(IO.File.Exists(file & "_tmp"))
+
+            ' A code page 1252 plan keeps its umlauts.
+            Text.Encoding.RegisterProvider(Text.CodePagesEncodingProvider.Instance)
+            Dim cp1252 = Text.Encoding.GetEncoding(1252)
+            IO.File.WriteAllText(file, "TXT,Gehäuse" & vbCrLf, cp1252)
+            ClsCSVFeatures.SubCleanCSVDatei(file)
+            Assert.Equal({"TXT,Gehäuse"}, IO.File.ReadAllLines(file, cp1252))
         Finally
             IO.File.Delete(file)
         End Try
