@@ -360,9 +360,7 @@ Namespace ProcessINSFile
         End Function
 
         Public Function Create_FromCSVFeature(CSVFeature As ClsCSVFeature) As IVWFeature
-            ' The returned object is a new VW_DG. The values parsed below go into this instance,
-            ' not into the returned one.
-            Dim ivwFeature As IVWFeature = New VW_DG(CSVSettings)
+            Dim ivwFeature As IVWFeature = Me
             Try
                 MyBase.Create_FromCSVFeature(CSVFeature)
 
