@@ -304,7 +304,7 @@ Public Class VW_GA
                     Dim ProcessingTime As TimeSpan = (New TimeSpan(EndTime.Ticks - StartTime.Ticks))
 
                     ' For example, 1 s 250 ms prints as "01.250".
-                    System.Diagnostics.Trace.WriteLine("Write_VWGAFeature - VWGA " & .ID & ": " & ProcessingTime.Seconds.ToString.PadLeft(2, "0"c) & "." & ProcessingTime.Milliseconds.ToString.PadLeft(3, "0"c))
+                    System.Diagnostics.Trace.WriteLine("Write_VWGAFeature - VWGA " & .ID & ": " & CLng(System.Math.Floor(ProcessingTime.TotalSeconds)).ToString.PadLeft(2, "0"c) & "." & ProcessingTime.Milliseconds.ToString.PadLeft(3, "0"c))
 
                     bReturn = True
 
@@ -472,8 +472,7 @@ Public Class VW_GA
             ' A fresh default set is marked as having written T1.
             TELRILIN_DefaultParams.IsT1WrittenToTheCSVFile = True
 
-            Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWGA, iTG, iMST, CSVSettings)
-            bReturn = True
+            bReturn = Write_ToCSVFile(locCSVWriter, TELRILIN_DefaultParams, VWGA, iTG, iMST, CSVSettings)
 
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message,
