@@ -141,8 +141,8 @@ Namespace ProcessINSFile
             End Get
             Set(ByVal Value As String)
                 _CreationGUID = Value
-                ' The list is Shared, so every assignment on any instance, including
-                ' deserialization, appends another entry to one list common to all VW_CA objects.
+                ' The list is Shared, so it is cleared before each set and holds only the latest entry.
+                _PropertiesStringList.Clear()
                 _PropertiesStringList.Add("CreationGUID = " & Value)
             End Set
         End Property
@@ -356,9 +356,9 @@ Namespace ProcessINSFile
                     Dim TimeAfter As DateTime = DateTime.Now
                     Dim deltaTime As New TimeSpan(TimeAfter.Ticks - TimeBefore.Ticks)
 
-                    ' The log shows only the seconds and milliseconds parts in the form ss.mmm, so
-                    ' 2.5 s appears as "02.500" and whole minutes are dropped.
-                    Trace.WriteLine("Write_VWCAFeature - " & MessStrategyName & " " & cmd.ID & ": " & deltaTime.Seconds.ToString.PadLeft(2, "0"c) & "." & deltaTime.Milliseconds.ToString.PadLeft(3, "0"c))
+                    ' The log shows the whole span in seconds in the form ss.mmm, so 2.5 s appears
+                    ' as "02.500".
+                    Trace.WriteLine("Write_VWCAFeature - " & MessStrategyName & " " & cmd.ID & ": " & CLng(System.Math.Floor(deltaTime.TotalSeconds)).ToString.PadLeft(2, "0"c) & "." & deltaTime.Milliseconds.ToString.PadLeft(3, "0"c))
 
                     bReturnValue = True
                 End If
