@@ -219,7 +219,7 @@ Public Class VW_CB
                     Dim dtEndTime As DateTime = Date.Now
                     Dim tsCyc As TimeSpan = New TimeSpan(dtEndTime.Ticks - dtStartTime.Ticks)
                     ' Logged as seconds.milliseconds, so 1 s 234 ms is shown as "01.234".
-                    System.Diagnostics.Trace.WriteLine("Write_VWCBFeature - VWCB " & cmd.ID & ": " & tsCyc.Seconds.ToString.PadLeft(2, "0"c) & "." & tsCyc.Milliseconds.ToString.PadLeft(3, "0"c))
+                    System.Diagnostics.Trace.WriteLine("Write_VWCBFeature - VWCB " & cmd.ID & ": " & CLng(System.Math.Floor(tsCyc.TotalSeconds)).ToString.PadLeft(2, "0"c) & "." & tsCyc.Milliseconds.ToString.PadLeft(3, "0"c))
                     bReturn = True
                 End If
             Else
