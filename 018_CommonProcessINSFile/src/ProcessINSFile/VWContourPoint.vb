@@ -843,7 +843,7 @@ Namespace ProcessINSFile
                     cmd.GetToolkitData("PPP2TheoCenter.X")
                     Dim dtEnd As DateTime = DateTime.Now
                     Dim tsDuration As New TimeSpan(dtEnd.Ticks - dtStart.Ticks)
-                    Trace.WriteLine("Write_VWContourPoint - " & sType & " " & cmd.ID & sSeperator & tsDuration.Seconds.ToString.PadLeft(2, "0"c) & "." & tsDuration.Milliseconds.ToString.PadLeft(2, "0"c))
+                    Trace.WriteLine("Write_VWContourPoint - " & sType & " " & cmd.ID & sSeperator & CLng(System.Math.Floor(tsDuration.TotalSeconds)).ToString.PadLeft(2, "0"c) & "." & tsDuration.Milliseconds.ToString.PadLeft(3, "0"c))
                     bRet = True
                 End If
             Catch ex As Exception
@@ -1054,7 +1054,7 @@ Namespace ProcessINSFile
                 bRet = True
                 Dim dtEnd As DateTime = DateTime.Now
                 Dim tsDuration As New TimeSpan(dtEnd.Ticks - dtStart.Ticks)
-                Trace.WriteLine("Update_VWContourPoint - " & cmd.GetToolkitData("VWMP").ToString & " " & cmd.ID & sSeperator & tsDuration.Seconds.ToString.PadLeft(2, "0"c) & "." & tsDuration.Milliseconds.ToString.PadLeft(2, "0"c))
+                Trace.WriteLine("Update_VWContourPoint - " & cmd.GetToolkitData("VWMP").ToString & " " & cmd.ID & sSeperator & CLng(System.Math.Floor(tsDuration.TotalSeconds)).ToString.PadLeft(2, "0"c) & "." & tsDuration.Milliseconds.ToString.PadLeft(3, "0"c))
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Update_VWContourPoint", MessageBoxButton.OK, MessageBoxImage.Error)
             End Try
