@@ -1361,7 +1361,7 @@ Namespace VWLochmessung
                 ' Moves the insertion point behind the given command so that the written hits
                 ' follow it in the part program.
                 Cmd.Parent.InsertionPointAfter(Cmd)
-                Cmd = VWHits.SchreibeAlleHits(Cmd)
+                Result = VWHits.SchreibeAlleHits(Cmd)
             Catch ex As Exception
                 System.Windows.MessageBox.Show(ex.Message, MethodeloggingName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
