@@ -78,6 +78,7 @@ Namespace VWLochmessung
                 VWLochmessung.SurfHits.VerifyPlaneHitsDirection()
 #End Region
                 Dim TmpCMD As PCDLRN.Command = CSVFeature.Cmds.CurrentCommand
+                IsDone = True
             Catch ex As Exception
                 ' Errors are shown to the user and are not passed on, so callers can only see the
                 ' failure through the False return value.
@@ -210,6 +211,7 @@ Namespace VWLochmessung
                 VWLochmessung.SurfHits.VerifyPlaneHitsDirection()
 #End Region
                 Dim TmpCMD As PCDLRN.Command = CSVFeature.Cmds.CurrentCommand
+                IsDone = True
             Catch ex As Exception
                 System.Windows.MessageBox.Show(ex.Message, MethodeName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
