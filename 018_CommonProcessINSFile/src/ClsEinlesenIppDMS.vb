@@ -44,7 +44,7 @@ Class ClsEinlesenIppDMS
             _progress = progress
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "ConstClassName - Sub New(1)", MessageBoxButton.OK, MessageBoxImage.Warning)
+            MessageBox.Show(ex.Message, ConstClassName & " - Sub New(1)", MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
     End Sub
 
