@@ -25,7 +25,7 @@ Namespace ProcessINSFile
 
         Sub New(ByRef _CSVFeatures As ClsCSVFeatures, _CSVFileLineList As List(Of String))
 
-            Const NameOfSub As String = "ConstClassName Sub New()"
+            Const NameOfSub As String = ConstClassName & " Sub New()"
 
             Try
                 CSVFeatures = _CSVFeatures
