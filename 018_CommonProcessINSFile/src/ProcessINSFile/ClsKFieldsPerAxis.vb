@@ -19,7 +19,7 @@ Namespace ProcessINSFile
         End Sub
 
         Public Sub New(ByVal _KFieldsItem As String, ByVal _CSVFeature As ClsCSVFeature, iCntIndex As Integer)
-            Const ConstProcName As String = "ConstClassName Sub New()"
+            Const ConstProcName As String = ConstClassName & " Sub New()"
 
             Try
                 If Not String.IsNullOrEmpty(_KFieldsItem) Then
