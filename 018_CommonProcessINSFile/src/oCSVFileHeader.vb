@@ -32,10 +32,11 @@
     ''' </summary>
     Public Sub XMLSerialize(Dateiname As String)
         Dim writer As New System.Xml.Serialization.XmlSerializer(GetType(oCSVFileHeader))
-        Dim file As New System.IO.StreamWriter(Dateiname)
+        Using file As New System.IO.StreamWriter(Dateiname)
         writer.Serialize(file, Me)
         file.Flush()
         file.Close()
+        End Using
     End Sub
 
     ''' <summary>

@@ -606,12 +606,12 @@ Namespace ProcessINSFile
         Public Shared Sub XMLSerializeToFile(Dateiname As String, locVALVIVIAPlanProperties As AudiplanProperties)
 
             Dim locSerclass As New System.Xml.Serialization.XmlSerializer(GetType(AudiplanProperties))
-            Dim locStreamWriter As StreamWriter = New StreamWriter(Dateiname)
+            Using locStreamWriter As StreamWriter = New StreamWriter(Dateiname)
 
             locSerclass.Serialize(locStreamWriter, locVALVIVIAPlanProperties)
             locStreamWriter.Flush()
             locStreamWriter.Close()
-            locStreamWriter = Nothing
+            End Using
 
 
         End Sub
