@@ -70,7 +70,7 @@ Public Class ClsSchnittebene
     ''' a message box.
     ''' </summary>
     Public Sub WriteToPCDAsAutoLineFeature(ByRef cmd As Command, Optional ID As String = Nothing)
-        Dim sErrorDescription As String = $"{NameOf(ConstClassName)} - {NameOf(WriteToPCDAsAutoLineFeature)}"
+        Dim sErrorDescription As String = $"{ConstClassName} - {NameOf(WriteToPCDAsAutoLineFeature)}"
         Try
             If cmd Is Nothing Then Return
             ' This reference point is fixed and does not depend on this section plane.
@@ -119,7 +119,7 @@ Public Class ClsSchnittebene
     ''' The same vector goes into three field triplets: the plain one, "last" and "first".
     ''' </summary>
     Private Sub UpdateEdgeVector(cmd As Command, vector As Math.SOLLETIX.Vektor3)
-        Dim sErrorDescription As String = $"{NameOf(ConstClassName)} - {NameOf(WriteToPCDAsAutoLineFeature)}"
+        Dim sErrorDescription As String = $"{ConstClassName} - {NameOf(UpdateEdgeVector)}"
         Try
             'i
             cmd.PutText(CStr(vector.I), CType(337, ENUM_FIELD_TYPES), 0)
@@ -135,6 +135,7 @@ Public Class ClsSchnittebene
             cmd.PutText(CStr(vector.K), CType(335, ENUM_FIELD_TYPES), 0)
         Catch ex As Exception
             MessageBox.Show(ex.Message, sErrorDescription, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            Throw
         End Try
     End Sub
 
