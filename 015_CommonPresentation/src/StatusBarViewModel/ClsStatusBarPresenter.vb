@@ -280,7 +280,7 @@ Namespace StatusBarViewModel
 
         Private Sub InitializeView()
             Const ConstMethodName As String = "InitializeView"
-            Dim ProcedureName As String = $"{NameOf(ConstClassName)}- {ConstMethodName}"
+            Dim ProcedureName As String = $"{ConstClassName}- {ConstMethodName}"
             Try
                 ' Replaces "AppStatusBar" only when the application already defines that resource.
                 ' With no Application or no such resource, this instance is not registered.
@@ -302,7 +302,7 @@ Namespace StatusBarViewModel
 
         Public Sub UpdateProgressBarOne(StatusBarInfo As ClsStatusBarInfo)
             Const ConstMethodName As String = "UpdateProgressBarOne"
-            Dim ProcedureName As String = $"{NameOf(ConstClassName)}- {ConstMethodName}"
+            Dim ProcedureName As String = $"{ConstClassName}- {ConstMethodName}"
             Try
                 ' Requests aimed at any other bar are ignored here. Visibility is never changed,
                 ' so the bar must already be visible for the value to show.
@@ -324,7 +324,7 @@ Namespace StatusBarViewModel
         ''' </summary>
         Public Sub UpdateProgressBarTwo(ProgressBarTwo As ClsProgressbar)
             Const ConstMethodName As String = "UpdateProgressBarTwo"
-            Dim ProcedureName As String = $"{NameOf(ConstClassName)}- {ConstMethodName}"
+            Dim ProcedureName As String = $"{ConstClassName}- {ConstMethodName}"
             Try
                 ' The caller's Visibility is copied too, so passing a collapsed bar hides the
                 ' status bar's second bar.
@@ -339,7 +339,7 @@ Namespace StatusBarViewModel
 
         Public Sub UpdateHauptaktivität(StatusBarInfo As ClsStatusBarInfo)
             Const ConstMethodName As String = "UpdateHauptaktivität"
-            Dim ProcedureName As String = $"{NameOf(ConstClassName)}- {ConstMethodName}"
+            Dim ProcedureName As String = $"{ConstClassName}- {ConstMethodName}"
             Try
                 ' Nothing leaves the current activity text; an empty string clears it.
                 If (StatusBarInfo.Hauptaktivität IsNot Nothing) Then

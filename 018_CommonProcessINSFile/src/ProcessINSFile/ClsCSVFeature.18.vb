@@ -120,7 +120,7 @@ Partial Public Class ClsCSVFeature
                 ' Unknown names are logged and get the error image and measurement type 213, so
                 ' the feature still shows up in lists and does not stop the import.
                 Case Else
-                    Dim strMethodName As String = $"{NameOf(ConstClassName)} - {NameOf(GetImageFromName)}"
+                    Dim strMethodName As String = $"{ConstClassName} - {NameOf(GetImageFromName)}"
                     Trace.WriteLine($"{strMethodName} - unknown FeatureType: {_name}")
                     If _csvfeature IsNot Nothing Then
                         _csvfeature.CSVFeatureType = _name
