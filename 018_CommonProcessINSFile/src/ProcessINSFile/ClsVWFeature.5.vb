@@ -279,10 +279,10 @@ Namespace ProcessINSFile
 
                 Dim _ListWithDimensionCommand As New List(Of ClsCommandWrapper)
                 ' Collects the unbroken run of dimension commands that follows the location
-                ' dimension. It stops at the first command that is not a dimension.
+                ' dimension. It stops at the first command that is not a dimension, or at the routine's end.
                 Do While _ReturnCommand.IsDimension = True
                     _ListWithDimensionCommand.Add(New ClsCommandWrapper(_ReturnCommand, Nothing))
-                    _ReturnCommand.Next()
+                    If Not _ReturnCommand.Next() Then Exit Do
                 Loop
                 Dim _ListWithDimensionCommandWr As List(Of ClsDimensionCommandWrapper) = (From x As ClsCommandWrapper In _ListWithDimensionCommand Select x.WDimension).ToList
 
