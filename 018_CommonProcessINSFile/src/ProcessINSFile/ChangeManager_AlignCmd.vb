@@ -295,13 +295,10 @@ Namespace ProcessINSFile
                     ElseIf NumberOfRotTrans = 0 AndAlso NumberOfTrans = 3 AndAlso NumberOfOrigin >= 0 AndAlso NumberOfRotate = 0 AndAlso NumberOfLevel = 0 AndAlso VerifyAlignment.IsNominalShiftAlignment(Me.Item(0)) Then
                         ' Three translations match whatever the origin count is, but only when the
                         ' first command is a nominal shift; otherwise the later branches are tried.
-                        If VerifyAlignment.IsNominalShiftAlignment(Me.Item(0)) Then
-                            _AlignmentType = ENUM_ALGN_TYPE.IS_NOMINAL_SHIFT
-                            ' Only one nominal shift is kept, so a later block replaces an earlier
-                            ' one.
-                            CM_AlignCmds.Aln_NominalShift = Me
-
-                        End If
+                        _AlignmentType = ENUM_ALGN_TYPE.IS_NOMINAL_SHIFT
+                        ' Only one nominal shift is kept, so a later block replaces an earlier
+                        ' one.
+                        CM_AlignCmds.Aln_NominalShift = Me
 
                     ElseIf NumberOfOrigin = 1 AndAlso NumberOfLevel = 1 Then
                         _AlignmentType = ENUM_ALGN_TYPE.IS_LEVEL_FEATURE_AND_ONE_ORIGIN
