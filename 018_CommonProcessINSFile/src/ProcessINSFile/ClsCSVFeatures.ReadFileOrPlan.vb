@@ -293,18 +293,12 @@ Namespace ProcessINSFile
                                 ' write newline
                                 sw.WriteLine(sNewLine)
                             Loop
-                            ' The readers and writers must be closed before the delete and move, because those
-                            ' need the file handles released.
-                            sr.Close()
-                            fs.Close()
-                            sw.Close()
-                            fs2.Close()
                         End Using
                     End Using
                 End Using
             End Using
-            ' The original is deleted only after the temp file is fully written; File.Move then
-            ' gives the temp file the original name.
+            ' The Using blocks have released both files by now. The original is deleted only after
+            ' the temp file is fully written; File.Move then gives the temp file the original name.
             File.Delete(sFile)
             File.Move(sFile2, sFile)
         End Sub
