@@ -498,7 +498,7 @@ Namespace ProcessINSFile
                                         .Type = "10"
                                         .AxisLetter = "X"
                                         .PossibleAxisLetters = {"10"}
-                                        .Nominal = Y
+                                        .Nominal = X
                                         .Upper = Me.CSVSettings.DimensionTolerance.ToString("F3")
                                         .Lower = (-Me.CSVSettings.DimensionTolerance).ToString("F3")
                                         .IsUpperFromDefaultTolerance = True
@@ -515,7 +515,7 @@ Namespace ProcessINSFile
                                         .Type = "11"
                                         .AxisLetter = "Y"
                                         .PossibleAxisLetters = {"11"}
-                                        .Nominal = Z
+                                        .Nominal = Y
                                         .Upper = Me.CSVSettings.DimensionTolerance.ToString("F3")
                                         .Lower = (-Me.CSVSettings.DimensionTolerance).ToString("F3")
                                         .IsUpperFromDefaultTolerance = True
@@ -530,7 +530,7 @@ Namespace ProcessINSFile
                                         .Type = "12"
                                         .AxisLetter = "Z"
                                         .PossibleAxisLetters = {"12"}
-                                        .Nominal = X
+                                        .Nominal = Z
                                         .Upper = Me.CSVSettings.DimensionTolerance.ToString("F3")
                                         .Lower = (-Me.CSVSettings.DimensionTolerance).ToString("F3")
                                         .IsUpperFromDefaultTolerance = True
