@@ -606,8 +606,8 @@ Namespace ProcessINSFile
                 Dim po_1 As New Global.Common.Math.SOLLETIX.Point(ToDouble(Plane.X), ToDouble(Plane.Y), ToDouble(Plane.Z))
                 Dim ve_i As New Vektor3(ToDouble(Plane.I), ToDouble(Plane.J), ToDouble(Plane.K))
                 Dim pl_Section As New Global.Common.Math.SOLLETIX.Plane(po_1, ve_i, "")
-                ' The result is True as soon as the plane is built. Points outside the tolerance
-                ' are only traced and never make it False; an exception leaves the result False.
+                ' The result is True once the plane is built, and a point outside the tolerance
+                ' makes it False; an exception leaves the result False.
                 Verify_ThatAllPointsLayInSectionCutPlane = True
 
                 For Each CSVF As ClsCSVFeature In FeaturesInExecutionOrder
@@ -616,6 +616,7 @@ Namespace ProcessINSFile
 
                     If dDistance > tolerance Then
                         Trace.WriteLine("Point doesn't lay in SectionCutPlane")
+                        Verify_ThatAllPointsLayInSectionCutPlane = False
                     Else
                         ' A distance of 0.0012 becomes "0.00120" and is padded to "   0.00120".
                         Dim sDist As String = dDistance.ToString("F5")
