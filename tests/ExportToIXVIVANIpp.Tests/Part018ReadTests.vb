@@ -33,6 +33,8 @@ Public Class Part018ReadTests
         Try
             AudiplanProperties.XMLSerializeToFile(file, New AudiplanProperties With {.Iterationen = 5})
             Assert.Equal(5, AudiplanProperties.XMLDeserializeFromFile(file).Iterationen)
+            AudiplanProperties.SerializeSoapToFile(New AudiplanProperties With {.Iterationen = 5}, file)
+            Assert.Equal(5, AudiplanProperties.DeserializeSoapFromFile(file).Iterationen)
             Using New FileStream(file, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             End Using
         Finally

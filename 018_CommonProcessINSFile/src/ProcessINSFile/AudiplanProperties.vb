@@ -589,7 +589,7 @@ Namespace ProcessINSFile
 
 
         Public Shared Function DeserializeSoapFromFile(Filename As String) As AudiplanProperties
-            Return DirectCast(ADSoapSerializer.DeserializeFromFile(New FileInfo(Filename)), AudiplanProperties)
+            Return ADSoapSerializer.DeserializeFromFile(Of AudiplanProperties)(New FileInfo(Filename))
         End Function
 
         Public Shared Function XMLDeserializeFromFile(Dateiname As String) As AudiplanProperties
