@@ -172,15 +172,15 @@ Namespace ProcessINSFile
         ''' Previously the method was implemented using the BinaryFormmater, and which success varies depending on the object type and the assembly from it was derived
         ''' </summary>
         Public Shared Function SerializeToByteArray(ByVal [Object] As Object) As Object
-            ' On success this holds a Byte() of UTF-8 JSON. On failure it stays the input object,
-            ' so callers must check the type.
+            ' On success this holds a Byte() of UTF-8 text: the type's assembly-qualified name, a line
+            ' feed, then the JSON. On failure it stays the input object, so callers must check the type.
             Dim byteArray As Object = [Object]
 
             Try
 
                 ' A Nothing input throws at GetType, which is shown in the message box, and
                 ' Nothing is returned.
-                byteArray = System.Text.Encoding.UTF8.GetBytes(
+                byteArray = System.Text.Encoding.UTF8.GetBytes([Object].GetType().AssemblyQualifiedName & vbLf &
                     JsonSerializer.Serialize([Object], [Object].GetType(), s_opts))
 
             Catch notSupported As NotSupportedException
@@ -199,10 +199,11 @@ Namespace ProcessINSFile
         Public Shared Function DeserializeFromByteArray(ByVal by() As Byte) As Object
             Dim DeserializedObject As Object = by
             Try
-                ' The bytes carry no type and s_opts is not passed, so the result is a
-                ' JsonElement, not the serialized type. A Nothing array fails and returns Nothing.
-                DeserializedObject = JsonSerializer.Deserialize(Of Object)(
-                    System.Text.Encoding.UTF8.GetString(by))
+                ' The type named on the first line is read back from the JSON after it. A Nothing
+                ' array fails and returns Nothing.
+                Dim content As String = System.Text.Encoding.UTF8.GetString(by)
+                DeserializedObject = JsonSerializer.Deserialize(content.Substring(content.IndexOf(vbLf) + 1),
+                    Type.GetType(content.Substring(0, content.IndexOf(vbLf)), True), s_opts)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "ADObjectCloner - DeserializeFromByteArray()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

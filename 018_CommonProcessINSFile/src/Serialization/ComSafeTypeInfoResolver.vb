@@ -82,7 +82,8 @@ Namespace Serialization
 
       Try
         ' A Nothing input throws on GetType, shows the warning and returns Nothing.
-        ObjectCopy = Text.Encoding.UTF8.GetBytes(JsonSerializer.Serialize([Object], [Object].GetType(), s_options))
+        ' The bytes name the type on their first line, so DeserializeFromByteArray can rebuild it.
+        ObjectCopy = Text.Encoding.UTF8.GetBytes([Object].GetType().AssemblyQualifiedName & vbLf & JsonSerializer.Serialize([Object], [Object].GetType(), s_options))
       Catch ex As NotSupportedException
         System.Diagnostics.Trace.WriteLine("ADObjectCloner.SerializeToByteArray fallback (COM type): " & ex.Message)
       Catch ex As Exception
@@ -100,9 +101,9 @@ Namespace Serialization
       Dim ObjectCopy As Object = by
 
       Try
-        ' With no target type and no s_options, the result is a JsonElement, not an instance of
-        ' the original type.
-        ObjectCopy = JsonSerializer.Deserialize(Of Object)(Text.Encoding.UTF8.GetString(by))
+        ' The first line names the type that the JSON after it is read back as.
+        Dim content As String = Text.Encoding.UTF8.GetString(by)
+        ObjectCopy = JsonSerializer.Deserialize(content.Substring(content.IndexOf(vbLf) + 1), Type.GetType(content.Substring(0, content.IndexOf(vbLf)), True), s_options)
       Catch ex As Exception
         MessageBox.Show(ex.Message, "ADObjectCloner - DeserializeFromByteArray()", MessageBoxButton.OK, MessageBoxImage.Warning)
       End Try
