@@ -171,7 +171,8 @@ Namespace ProcessINSFile
                     Select Case curCsvOPR.OperationType
                         Case "TELRILIN_EDGE", "DIST", "SYM", "PLN", "PITCH3", "PITCH4",
                              "TELRILIN_DIST_PT_PLN", "ABS", "TELRILIN_REF", "TELRILIN_HOLE", "TELRILIN_PROFILE", "TELRILIN_DIST_PT_2PT", "TELRILIN_DIST_PT_3PT", "TELRILIN_POS_SQUARE",
-                             "CUT", "PROJ", "SPT", "FRM", "TELRILIN_ZZ"
+                             "CUT", "PROJ", "SPT", "FRM", "TELRILIN_ZZ", "DIST-C", "TELRILIN_DIST-PT-PLN",
+                             "PT", "BPT", "LN", "CIR", "SLT", "HEX", "ELL", "UDF", "CYL", "SPH", "CON", "ANG", "MOVE", "CORN", "SWP", "ADIS-C"
                             Dim alreadyAdded As Boolean = False
 
                             'The first Feature is the connection point to the OPR
@@ -240,9 +241,7 @@ Namespace ProcessINSFile
                                 End If
                                 newListOfCsvFeatures.Add(curCsvOPR)
                             End If
-                        ' This list differs from the one in AssignFeaturesToOPRStatements. Types
-                        ' missing here, such as the geometry types, DIST-C or TELRILIN_DIST-PT-PLN,
-                        ' show the warning for every OPR of that type.
+                        ' Types missing here show the warning for every OPR of that type.
                         Case Else
                             Dim msg As String = $"Not yet supported Operation Type: {curCsvOPR.OperationType}{vbNewLine}{vbNewLine}{curCsvOPR.Name}"
                             Trace.WriteLine(msg)
