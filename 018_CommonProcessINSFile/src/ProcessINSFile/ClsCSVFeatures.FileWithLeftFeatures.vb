@@ -366,6 +366,8 @@ Namespace ProcessINSFile
                 ' line.
                 MyMessage = ex.Message & vbNewLine & vbNewLine & "Zeile " & i + 1
                 MessageBox.Show(MyMessage, sProcedureName, MessageBoxButton.OK, MessageBoxImage.Warning)
+                ' Like a line that cannot be read, an error ends the import with this code.
+                iRc = ENUM_IMPORT_ERRORS.LEFT_FEATURES_FOUND
             End Try
 
             Return iRc
