@@ -597,6 +597,9 @@ Namespace ProcessINSFile
                             If TempFeature.LayerValviviaExtensions IsNot Nothing Then
                                 If TempFeature.LayerValviviaExtensions.IsMarkedToMirror Then
                                     Dim CSVOPR_MirroredId As CSV_OPR = CSV_OPR.FindByID(ClsCSVFeature.Get_MirroredFeatureID(CSVOpr.Name), mirroredOPRs)
+                                    ' An OPR left out of the mirror list (no linked feature then) has no mirrored
+                                    ' copy to add; its feature stands alone in the list and is mirrored in its turn.
+                                    If CSVOPR_MirroredId Is Nothing Then Continue For
 
                                     'gibt es CSVFeature (Name OPR = Name Feature) 
 
