@@ -428,7 +428,8 @@ Namespace ProcessINSFile
             Try
 
                 ' This overload takes the type from characters 13–14 of the feature ID, so the ID
-                ' must be at least 14 characters long. Only "AA" sets TELRILIN_Param.
+                ' must be at least 14 characters long. Only "AA" sets TELRILIN_Param; "AC" is
+                ' written as in the overload above.
                 Dim sTELRILIN_Type As String = VWAA.Feature.ID.Substring(12, 2)
                 Dim sTELRILIN As String = String.Empty
                 Dim TELRILIN_Param As AA = Nothing
@@ -438,12 +439,19 @@ Namespace ProcessINSFile
                     Case "AA"
                         sTELRILIN = "TELRILIN_AA"
                         TELRILIN_Param = TELRILIN_DefaultParams.AA
+                    Case "AC"
+                        sTELRILIN_Params = "MST,MST" & iMST & ",1,TELRILIN_AC"
+                        If VWAA.Feature.RMeas IsNot Nothing AndAlso Not String.IsNullOrEmpty(VWAA.Feature.RMeas.ID) Then
+                            sTELRILIN_Params = "MST,MST" & iMST & ",3,TELRILIN_AC,TELRILIN_MEASURE_REF," & VWAA.Feature.RMeas.IDExport
+                        End If
                 End Select
-                sTELRILIN_Params = "MST,MST" & iMST & ",3," & sTELRILIN & ",TELRILIN_OFFSET_PROBING_PT_AA," & TELRILIN_Param.TELRILIN_OFFSET_PROBING_PT_AA
-                If VWAA.Feature.RMeas IsNot Nothing Then
-                    If Not String.IsNullOrEmpty(VWAA.Feature.RMeas.ID) Then
-                        sTELRILIN_Params = "MST,MST" & iMST & ",5," & sTELRILIN & _
-                            ",TELRILIN_OFFSET_PROBING_PT_AA," & TELRILIN_Param.TELRILIN_OFFSET_PROBING_PT_AA & ",TELRILIN_MEASURE_REF," & VWAA.Feature.RMeas.IDExport
+                If TELRILIN_Param IsNot Nothing Then
+                    sTELRILIN_Params = "MST,MST" & iMST & ",3," & sTELRILIN & ",TELRILIN_OFFSET_PROBING_PT_AA," & TELRILIN_Param.TELRILIN_OFFSET_PROBING_PT_AA
+                    If VWAA.Feature.RMeas IsNot Nothing Then
+                        If Not String.IsNullOrEmpty(VWAA.Feature.RMeas.ID) Then
+                            sTELRILIN_Params = "MST,MST" & iMST & ",5," & sTELRILIN & _
+                                ",TELRILIN_OFFSET_PROBING_PT_AA," & TELRILIN_Param.TELRILIN_OFFSET_PROBING_PT_AA & ",TELRILIN_MEASURE_REF," & VWAA.Feature.RMeas.IDExport
+                        End If
                     End If
                 End If
 
