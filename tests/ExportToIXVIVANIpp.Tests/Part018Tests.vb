@@ -1,5 +1,7 @@
 Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.CommonEnumerations
+Imports Common.Math.SOLLETIX
+Imports Common.ProcessINSFile.VWLochmessung
 
 ''' <summary>
 ''' Part 018: how a plan feature finds its measuring strategy and its TELRILIN parameters.
@@ -95,5 +97,32 @@ Public Class Part018RoutineTests
         Assert.True(VerifyIf.IsCommandWrittenInRPSAlignment(inRps))
         Assert.False(VerifyIf.IsCommandWrittenInRPSAlignment(outside))
         Assert.False(VerifyIf.IsCommandWrittenInRPSAlignment(Nothing))
+    End Sub
+    Private Shared Function Hits(ParamArray points() As Point) As ClsVWHits
+        Dim result As New ClsVWHits
+        For Each p In points
+            result.Add(New ClsVWHit With {.VP = New VectorPoint(p, New Vektor3(0, 0, 1)), .ID = $"Z{p.Z}"})
+        Next
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The hole measurement reads its stored hit sets for the side it measures from; a read must
+    ''' give the same answer every time and leave the stored sets as they were.
+    ''' </summary>
+    <Fact>
+    Public Sub HoleHitSetsAreReadWithoutChangingThem()
+        Dim hole As New ClsVWLochMessung With {.CSVFeature = New ClsCSVFeature With {.EnumVWMP = ENUM_VWMP.CA}}
+        hole.SurfHits = Hits(New Point(1, 0, 0), New Point(2, 0, 0))
+        Assert.Equal({2.0, 1.0}, hole.GetPointsForHitsOnSurfaceFlipDependent().Select(Function(p) p.X))
+        Assert.Equal({2.0, 1.0}, hole.GetPointsForHitsOnSurfaceFlipDependent().Select(Function(p) p.X))
+
+        hole.CSVFeature.IsMarkedForFlipVector = True
+        hole.CSVFeature.MathAttibutesMTA = New Common.ProcessINSFile.ClsMathAttributes With {.FeatureVektorCAD = New Vektor3(0, 0, 1)}
+        hole.VapHits = Hits(New Point(0, 0, 0))
+        hole.VapHitsFlipped = Hits(New Point(0, 0, 5))
+        hole.SurfPlaneInPrehitDistanceFlipped = New Plane(New Point(0, 0, 10), New Vektor3(0, 0, 1))
+        Assert.Equal(10.0, hole.GetMoveToApproachVapFlipDependent.Z)
+        Assert.Equal("Z0", hole.VapHit.ID)
     End Sub
 End Class

@@ -971,23 +971,23 @@ Namespace VWLochmessung
             Get
                 Dim l As Line
                 Dim PointVapAnlauf As Point
+                Dim Vap As ClsVWHit
                 If CSVFeature.IsMarkedForFlipVector Then
                     If VapHitsFlipped Is Nothing OrElse VapHitsFlipped.Count = 0 Then
                         Return Nothing
                     Else
-                        ' Assigning through VapHit runs its setter, which writes into item 0 of
-                        ' VapHits.
-                        VapHit = VapHitsFlipped.Item(0)
+                        ' A local holds the flipped VAP, so VapHits keeps its own first hit.
+                        Vap = VapHitsFlipped.Item(0)
                     End If
-                    l = New Line(VapHit.Point, CSVFeature.MathAttibutesMTA.FeatureVektorCAD)
+                    l = New Line(Vap.Point, CSVFeature.MathAttibutesMTA.FeatureVektorCAD)
                     PointVapAnlauf = l.Intersect(SurfPlaneInPrehitDistanceFlipped)
                 Else
                     If VapHits Is Nothing OrElse VapHits.Count = 0 Then
                         Return Nothing
                     Else
-                        VapHit = VapHits.Item(0)
+                        Vap = VapHits.Item(0)
                     End If
-                    l = New Line(VapHit.Point, CSVFeature.MathAttibutesMTA.FeatureVektorCAD)
+                    l = New Line(Vap.Point, CSVFeature.MathAttibutesMTA.FeatureVektorCAD)
                     PointVapAnlauf = l.Intersect(SurfPlaneInPrehitDistance)
                 End If
                 Return PointVapAnlauf
@@ -1021,9 +1021,9 @@ Namespace VWLochmessung
         End Property
         ''' <summary>
         ''' For the listed types, the flipped case returns the points of IstEbene1HitsFlipped rather
-        ''' than SurfHitsFlipped. The non-flipped case calls List.Reverse, which works in place on
-        ''' the stored SurfHits, so the stored order changes with each call. For all other types the
-        ''' SurfHits order is used as stored. A Nothing SurfHits throws.
+        ''' than SurfHitsFlipped. The non-flipped case reverses a copy, so the stored SurfHits keep
+        ''' their order. For all other types the SurfHits order is used as stored. A Nothing SurfHits
+        ''' throws.
         ''' </summary>
         <CategoryAttribute(CategoryMessungFlipDependent)>
         Public Function GetPointsForHitsOnSurfaceFlipDependent() As List(Of Point)
@@ -1035,6 +1035,7 @@ Namespace VWLochmessung
                     If CSVFeature.IsMarkedForFlipVector Then
                         VWHits = IstEbene1HitsFlipped
                     Else
+                        VWHits = New List(Of ClsVWHit)(VWHits)
                         VWHits.Reverse()
                     End If
             End Select
@@ -1046,8 +1047,8 @@ Namespace VWLochmessung
 
         ''' <summary>
         ''' Only the listed types are handled. Any other type shows a warning and returns the
-        ''' non-flipped IstEbene1Hits in their stored order. In the non-flipped case the hits are
-        ''' reversed before they are returned.
+        ''' non-flipped IstEbene1Hits in their stored order. In the non-flipped case a reversed copy
+        ''' is returned, and the stored hits keep their order.
         ''' </summary>
         Public Function GetIstebene1HitsFlipDependent() As ClsVWSurfaceHits
             Dim methodName = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", "ClsVWHits", "GetIstebene1HitsFlipDependent")
@@ -1059,6 +1060,7 @@ Namespace VWLochmessung
                         If CSVFeature.IsMarkedForFlipVector Then
                             IstEbene1Hits = IstEbene1HitsFlipped
                         Else
+                            IstEbene1Hits = New ClsVWSurfaceHits(IstEbene1Hits)
                             IstEbene1Hits.Reverse()
                         End If
                     Case Else
