@@ -33,8 +33,8 @@ Partial Public Class ClsCSVFeatures
 	''' <returns></returns>
 	''' <remarks>adapted to ObservableCollection 18.04.2023</remarks>
 	Private Function Get_TheSortedFeaturesInThePPOrderList(token As CancellationToken, progress As IProgress(Of ClsStatusBarInfo)) As ICSVFeatures
-		' rList is only assigned in the Finally block. After an error the caller gets the part of
-		' the list sorted so far, never Nothing.
+		' rList is only assigned in the Finally block. After an error the caller gets the list as it
+		' was before sorting, never Nothing and never a part of it.
 		Dim rList As ICSVFeatures = Nothing
 		Dim SortedList As New ICSVFeatures
 		Dim strMethodeName As String = String.Format(CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Get_TheSortedFeaturesInThePPOrderList")
@@ -188,8 +188,7 @@ Partial Public Class ClsCSVFeatures
 
 								Case Else
 									' The throw lands in the Catch below and ends the whole loop.
-									' Every later item stays unsorted, and only the partial list
-									' is returned.
+									' The list is then returned as it was before sorting.
 									Throw New Exception("Not yet supported OPR type: " & oCSV_OPR.OperationType)
 							End Select
 
@@ -288,6 +287,9 @@ Partial Public Class ClsCSVFeatures
 			' The error goes out through the messenger instead of a dialog. If no recipient is
 			' registered for SentMessagboxMessage, nothing is shown.
 			WeakReferenceMessenger.Default.Send(oMessage)
+			' A part of the list would drop every item after the error, so the list before sorting
+			' is kept.
+			SortedList = AllCSVFeaturesAndOperationsInExecutionOrder
 
 		Finally
 			rList = SortedList
@@ -309,7 +311,7 @@ Partial Public Class ClsCSVFeatures
 	''' <remarks>created 08.12.2022</remarks>
 	Private Function CreateListOfIppDMSFeaturesInPPOrder(ByVal token As CancellationToken, ByVal progress As IProgress(Of ClsStatusBarInfo)) As ICSVFeatures
 		' Unlike Get_TheSortedFeaturesInThePPOrderList, this returns Nothing after any error, not
-		' a partial list.
+		' the list before sorting.
 		CreateListOfIppDMSFeaturesInPPOrder = Nothing
 
 		Dim strMethodeName As String = String.Format("{0} - {1}", ConstClassName, "CreateListOfIppDMSFeaturesInPPOrder")
