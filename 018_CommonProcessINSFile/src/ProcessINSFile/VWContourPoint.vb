@@ -253,7 +253,7 @@ Namespace ProcessINSFile
                 _IndexInPP = value
             End Set
         End Property
-        <Xml.Serialization.XmlAttribute()>
+        <Xml.Serialization.XmlArray()>
         Public Property ExecutionOrder As List(Of ClsVWFeature)
             Get
                 Return _ExecutionOrder
